@@ -1,5 +1,21 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class FrmMaster
     Inherits System.Windows.Forms.Form
+
+    'Form remplace la méthode Dispose pour nettoyer la liste des composants.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Requise par le Concepteur Windows Form
+    Private components As System.ComponentModel.IContainer
 
     'REMARQUE : la procédure suivante est requise par le Concepteur Windows Form
     'Elle peut être modifiée à l'aide du Concepteur Windows Form.  
@@ -2126,5 +2142,85 @@ Partial Class FrmMaster
         Me.PerformLayout()
 
     End Sub
+    Friend WithEvents cPackageList As System.Windows.Forms.ComboBox
+    Friend WithEvents bImportPackageSQL As System.Windows.Forms.Button
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents chPrecalcSQL As System.Windows.Forms.CheckBox
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents lPriceSQL As System.Windows.Forms.DataGridView
+    Friend WithEvents cSQLPriceList As System.Windows.Forms.DataGridViewComboBoxColumn
+    Friend WithEvents tSQLExpression As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents TabPage3 As System.Windows.Forms.TabPage
+    Friend WithEvents tPrecalcZU As System.Windows.Forms.TextBox
+    Friend WithEvents chPrecalcZU As System.Windows.Forms.CheckBox
+    Friend WithEvents TabPage7 As System.Windows.Forms.TabPage
+    Friend WithEvents cPackageList_Lot As System.Windows.Forms.ComboBox
+    Friend WithEvents bImportPackageLots As System.Windows.Forms.Button
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents bExecZULots As System.Windows.Forms.Button
+    Friend WithEvents bPlanifZuLots As System.Windows.Forms.Button
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents tPrecalcLots As System.Windows.Forms.TextBox
+    Friend WithEvents chPrecalcLots As System.Windows.Forms.CheckBox
+    Friend WithEvents lPriceLots As System.Windows.Forms.DataGridView
+    Friend WithEvents cLotsZU As System.Windows.Forms.DataGridViewComboBoxColumn
+    Friend WithEvents tLotsExpression As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents chUpdateLots As System.Windows.Forms.CheckBox
+    Friend WithEvents pQuery As System.Windows.Forms.Panel
+    Friend WithEvents tPrecalcul As System.Windows.Forms.TextBox
+    Friend WithEvents Label21 As System.Windows.Forms.Label
+    Friend WithEvents Label17 As System.Windows.Forms.Label
+    Friend WithEvents tQuery As System.Windows.Forms.TextBox
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents crRequete As System.Windows.Forms.RadioButton
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents pListe As System.Windows.Forms.Panel
+    Friend WithEvents cBasePriceLotsFromZU As System.Windows.Forms.ComboBox
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents chUpdateBasePriceDocsFromLots As System.Windows.Forms.CheckBox
+    Friend WithEvents crListe As System.Windows.Forms.RadioButton
+    Friend WithEvents gbBoM_SalesPrices As System.Windows.Forms.GroupBox
+    Friend WithEvents chUpdateBasePriceNomVte As System.Windows.Forms.CheckBox
+    Friend WithEvents cBasePriceListNomVte As System.Windows.Forms.ComboBox
+    Friend WithEvents chBasePriceNomVteConvertDPA As System.Windows.Forms.CheckBox
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents cPriceListNomVte As System.Windows.Forms.ComboBox
+    Friend WithEvents Label24 As System.Windows.Forms.Label
+    Friend WithEvents gbBoM_ProductionPrices As System.Windows.Forms.GroupBox
+    Friend WithEvents chBasePriceNomConvertDPA As System.Windows.Forms.CheckBox
+    Friend WithEvents gbBoM_IngredientsPrices As System.Windows.Forms.GroupBox
+    Friend WithEvents chUpdateCompProd As System.Windows.Forms.CheckBox
+    Friend WithEvents gbBoM_IngredientsPrices_Disassembly As System.Windows.Forms.GroupBox
+    Friend WithEvents cBasePriceListNomDisassembly As System.Windows.Forms.ComboBox
+    Friend WithEvents Label25 As System.Windows.Forms.Label
+    Friend WithEvents Label26 As System.Windows.Forms.Label
+    Friend WithEvents cTypeVentilationNomDisassembly As System.Windows.Forms.ComboBox
+    Friend WithEvents chUpdateCompPrice As System.Windows.Forms.CheckBox
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents chUpdateCompModel As System.Windows.Forms.CheckBox
+    Friend WithEvents chUpdateCompAss As System.Windows.Forms.CheckBox
+    Friend WithEvents chUpdateCompVentes As System.Windows.Forms.CheckBox
+    Friend WithEvents gbBoM_IngredientsPrices_Production As System.Windows.Forms.GroupBox
+    Friend WithEvents Label27 As System.Windows.Forms.Label
+    Friend WithEvents cUpdateCompProd_CalculationMethod As System.Windows.Forms.ComboBox
+    Friend WithEvents TabControl3 As System.Windows.Forms.TabControl
+    Friend WithEvents TabPage8 As System.Windows.Forms.TabPage
+    Friend WithEvents pSalesDocUnitPriceRequete As System.Windows.Forms.Panel
+    Friend WithEvents tSalesDocUnitPriceRequete As System.Windows.Forms.TextBox
+    Friend WithEvents Label30 As System.Windows.Forms.Label
+    Friend WithEvents Label29 As System.Windows.Forms.Label
+    Friend WithEvents pSalesDocUnitPriceList As System.Windows.Forms.Panel
+    Friend WithEvents crSalesDocUnitPriceRequete As System.Windows.Forms.RadioButton
+    Friend WithEvents Label28 As System.Windows.Forms.Label
+    Friend WithEvents crSalesDocUnitPriceList As System.Windows.Forms.RadioButton
+    Friend WithEvents TabPage9 As System.Windows.Forms.TabPage
+    Friend WithEvents pPurDocUnitPriceRequete As System.Windows.Forms.Panel
+    Friend WithEvents tPurDocUnitPriceRequete As System.Windows.Forms.TextBox
+    Friend WithEvents Label33 As System.Windows.Forms.Label
+    Friend WithEvents Label32 As System.Windows.Forms.Label
+    Friend WithEvents crPurDocUnitPriceRequete As System.Windows.Forms.RadioButton
+    Friend WithEvents Label31 As System.Windows.Forms.Label
+    Friend WithEvents crPurDocUnitPriceList As System.Windows.Forms.RadioButton
 
 End Class
