@@ -7,8 +7,6 @@ Partial Public Class SBOTools
 #End Region
 
 
-    'DI COMPANY
-    Public Shared Property SBOcomp As SAPbobsCOM.Company
 
 
 #Region "Variables Statiques"

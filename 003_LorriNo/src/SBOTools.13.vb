@@ -3,7 +3,6 @@ Imports SAPbouiCOM
 Imports System.Data.OleDb
 Imports IXVINOR_ClassLib.Objets
 Partial Public Class SBOTools
-    Public Shared Property SBOcomp As SAPbobsCOM.Company
 
     ''' <summary>
     ''' Permet de se connnecter a SQL avec les donnes de connexions presente dans SBO

@@ -6,7 +6,6 @@ Imports System.Reflection
 Partial Public Class SBOTools
 
 
-    Public Shared Property SBOcomp() As SAPbobsCOM.Company
 
 
 #Region "Gestion de pièces commerciales non sérialisées"

@@ -20,7 +20,19 @@ Partial Public Class SBOTools
 
     'COMMON INFOS
     Public Shared ReadOnly Property SBOapp As SAPbouiCOM.Application
+    Private Shared _SBOcomp As SAPbobsCOM.Company
+    ''' <summary>
+    ''' The DI company every helper works on. Setting it also sets IsB1HVersion from its server type.
+    ''' </summary>
     Public Shared Property SBOcomp As SAPbobsCOM.Company
+        Get
+            Return _SBOcomp
+        End Get
+        Set(value As SAPbobsCOM.Company)
+            _SBOcomp = value
+            If value IsNot Nothing Then IsB1HVersion = (value.DbServerType = SAPbobsCOM.BoDataServerTypes.dst_HANADB)
+        End Set
+    End Property
     ''' <summary>
     ''' LogInDB and LogInFile choose where entries go. LogLevel is the highest level still written.
     ''' </summary>
