@@ -1,0 +1,229 @@
+' Stand-in for Microsoft ADO (ADODB), over the SQLite company files of the SAP Business One DI API
+' stand-in: a company is the file <folder>/<database>.sqlite.
+'
+' Connection string (keys case-insensitive, other keys such as Provider, User ID, Password,
+' Integrated Security are accepted and ignored):
+'   Data Source=<folder>;Initial Catalog=<database>
+' "Server" may stand for "Data Source" and "Database" for "Initial Catalog".
+Imports System.Data.Common
+Imports Mono.Data.Sqlite
+
+Public Interface _ADO
+End Interface
+
+Public Interface _Collection
+End Interface
+
+Public Enum CursorLocationEnum
+    adUseNone = 1
+    adUseServer = 2
+    adUseClient = 3
+End Enum
+
+Public Enum CursorTypeEnum
+    adOpenUnspecified = -1
+    adOpenForwardOnly = 0
+    adOpenKeyset = 1
+    adOpenDynamic = 2
+    adOpenStatic = 3
+End Enum
+
+Public Enum LockTypeEnum
+    adLockUnspecified = -1
+    adLockReadOnly = 1
+    adLockPessimistic = 2
+    adLockOptimistic = 3
+    adLockBatchOptimistic = 4
+End Enum
+
+Public Enum ObjectStateEnum
+    adStateClosed = 0
+    adStateOpen = 1
+End Enum
+
+Public Enum DataTypeEnum
+    adEmpty = 0
+    adInteger = 3
+    adDouble = 5
+    adDate = 7
+    adBigInt = 20
+    adLongVarBinary = 205
+    adVarWChar = 202
+End Enum
+
+Public Class Connection
+    Friend Cn As SqliteConnection
+    Public Property ConnectionString As String = ""
+    Public Property CursorLocation As CursorLocationEnum = CursorLocationEnum.adUseServer
+
+    Public ReadOnly Property State As ObjectStateEnum
+        Get
+            Return If(Cn Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+        End Get
+    End Property
+
+    Public Sub Open(Optional ByVal ConnectionString As String = "", Optional ByVal UserID As String = "", Optional ByVal Password As String = "", Optional ByVal Options As Integer = -1)
+        If ConnectionString <> "" Then Me.ConnectionString = ConnectionString
+        If Cn IsNot Nothing Then Throw New InvalidOperationException("La connexion est déjà ouverte.")
+        Dim b As New DbConnectionStringBuilder()
+        b.ConnectionString = Me.ConnectionString
+        Cn = SqliteCompany.OpenCompany(Key(b, "Data Source", "Server"), Key(b, "Initial Catalog", "Database"))
+    End Sub
+
+    Private Shared Function Key(b As DbConnectionStringBuilder, ParamArray names As String()) As String
+        For Each n As String In names
+            If b.ContainsKey(n) Then Return CStr(b(n))
+        Next
+        Return ""
+    End Function
+
+    Public Function Execute(ByVal CommandText As String, Optional ByRef RecordsAffected As Object = Nothing, Optional ByVal Options As Integer = -1) As Recordset
+        If Cn Is Nothing Then Throw New InvalidOperationException("La connexion est fermée.")
+        Dim rs As New Recordset
+        rs.Load(SqliteCompany.Run(Cn, CommandText), CommandText)
+        RecordsAffected = rs.Result.RecordsAffected
+        Return rs
+    End Function
+
+    Public Sub Close()
+        If Cn Is Nothing Then Throw New InvalidOperationException("La connexion est fermée.")
+        Cn.Dispose()
+        Cn = Nothing
+    End Sub
+End Class
+
+Public Class ConnectionClass
+    Inherits Connection
+End Class
+
+Public Class Recordset
+    Friend Result As SqlResult
+    Private Pos As Integer
+    Public Property Source As String = ""
+
+    Public Sub Open(Optional ByVal Source As Object = Nothing, Optional ByVal ActiveConnection As Object = Nothing, Optional ByVal CursorType As CursorTypeEnum = CursorTypeEnum.adOpenUnspecified, Optional ByVal LockType As LockTypeEnum = LockTypeEnum.adLockUnspecified, Optional ByVal Options As Integer = -1)
+        If Result IsNot Nothing Then Throw New InvalidOperationException("L'objet est déjà ouvert.")
+        If Source IsNot Nothing Then Me.Source = CStr(Source)
+        Dim cnx As Connection = CType(ActiveConnection, Connection)
+        Load(SqliteCompany.Run(cnx.Cn, Me.Source), Me.Source)
+    End Sub
+
+    Friend Sub Load(pResult As SqlResult, pSource As String)
+        Result = pResult
+        Source = pSource
+        Pos = 0
+    End Sub
+
+    Private Function Opened() As SqlResult
+        If Result Is Nothing Then Throw New InvalidOperationException("L'objet est fermé.")
+        Return Result
+    End Function
+
+    Public ReadOnly Property State As ObjectStateEnum
+        Get
+            Return If(Result Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+        End Get
+    End Property
+
+    Public ReadOnly Property EOF As Boolean
+        Get
+            Return Pos >= Opened().Rows.Count
+        End Get
+    End Property
+
+    Public ReadOnly Property BOF As Boolean
+        Get
+            Return Pos < 0 OrElse Opened().Rows.Count = 0
+        End Get
+    End Property
+
+    Public ReadOnly Property RecordCount As Integer
+        Get
+            Return Opened().Rows.Count
+        End Get
+    End Property
+
+    Public ReadOnly Property Fields As Fields
+        Get
+            Return New Fields(Me)
+        End Get
+    End Property
+
+    Friend Function Row() As Object()
+        If EOF Then Throw New InvalidOperationException("Aucun enregistrement courant (EOF).")
+        Return Result.Rows(Pos)
+    End Function
+
+    Public Sub MoveNext()
+        If EOF Then Throw New InvalidOperationException("Aucun enregistrement courant (EOF).")
+        Pos += 1
+    End Sub
+
+    Public Sub MoveFirst()
+        Opened()
+        Pos = 0
+    End Sub
+
+    Public Sub Close()
+        Opened()
+        Result = Nothing
+    End Sub
+End Class
+
+Public Class Fields
+    Private ReadOnly Rs As Recordset
+
+    Friend Sub New(pRs As Recordset)
+        Rs = pRs
+    End Sub
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return Rs.Result.Names.Count
+        End Get
+    End Property
+
+    Default Public ReadOnly Property Item(ByVal Index As Object) As Field
+        Get
+            Dim i As Integer = If(TypeOf Index Is String, Rs.Result.IndexOf(CStr(Index)), CInt(Index))
+            If i < 0 OrElse i >= Count Then Throw New IndexOutOfRangeException("Champ " & i & " hors limites.")
+            Return New Field(Rs, i)
+        End Get
+    End Property
+End Class
+
+Public Class Field
+    Private ReadOnly Rs As Recordset
+    Private ReadOnly Idx As Integer
+
+    Friend Sub New(pRs As Recordset, pIdx As Integer)
+        Rs = pRs
+        Idx = pIdx
+    End Sub
+
+    Public ReadOnly Property Name As String
+        Get
+            Return Rs.Result.Names(Idx)
+        End Get
+    End Property
+
+    Public ReadOnly Property Value As Object
+        Get
+            Return Rs.Row()(Idx)
+        End Get
+    End Property
+
+    ' The declared column type, else the type of the first row's value.
+    Public ReadOnly Property Type As DataTypeEnum
+        Get
+            Dim t As String = Rs.Result.DeclTypes(Idx).ToUpperInvariant()
+            Dim v As Object = If(Rs.Result.Rows.Count > 0, Rs.Result.Rows(0)(Idx), Nothing)
+            If t.Contains("INT") OrElse (t = "" AndAlso TypeOf v Is Integer) Then Return DataTypeEnum.adInteger
+            If t.Contains("DATE") OrElse t.Contains("TIME") Then Return DataTypeEnum.adDate
+            If t.Contains("REAL") OrElse t.Contains("NUM") OrElse t.Contains("DEC") OrElse t.Contains("DOUB") OrElse t.Contains("FLOAT") OrElse (t = "" AndAlso TypeOf v Is Double) Then Return DataTypeEnum.adDouble
+            If t = "" AndAlso TypeOf v Is Long Then Return DataTypeEnum.adBigInt
+            If t.Contains("BLOB") OrElse TypeOf v Is Byte() Then Return DataTypeEnum.adLongVarBinary
+            Return DataTypeEnum.adVarWChar
+        End Get
+    End Property
+End Class
