@@ -57,3 +57,9 @@ Public Enum en_CategoryLog
     InfoLogs_Low = 6
     TechnicalFeatures_Low = 6
 End Enum
+
+''' <summary>Message levels, used as log levels (0 error, 1 warning, as the callers' log levels).</summary>
+Public Enum BIS
+    MES_ERROR = 0
+    MES_WARNING = 1
+End Enum
