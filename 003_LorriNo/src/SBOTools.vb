@@ -19,7 +19,19 @@ Partial Public Class SBOTools
     Public Shared LogAutoType As EnumLogType                                                                                                                      ' Filtre sur statusbarmessage en fonction de son type, directement dans le log
 
     'COMMON INFOS
-    Public Shared ReadOnly Property SBOapp As SAPbouiCOM.Application
+    Public Shared Property SBOapp As SAPbouiCOM.Application
+    ''' <summary>
+    ''' The client's active form, or Nothing when there is none or no client.
+    ''' </summary>
+    Public Shared ReadOnly Property SboActiveForm As SAPbouiCOM.Form
+        Get
+            Try
+                Return SBOapp.Forms.ActiveForm
+            Catch ex As Exception
+                Return Nothing
+            End Try
+        End Get
+    End Property
     Private Shared _SBOcomp As SAPbobsCOM.Company
     ''' <summary>
     ''' The DI company every helper works on. Setting it also sets IsB1HVersion from its server type.

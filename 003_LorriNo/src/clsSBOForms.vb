@@ -1,8 +1,8 @@
 Imports IXVINOR_ClassLib.Objets
 Imports SAPbobsCOM
 Imports SAPbouiCOM
-Imports SBOTools
-Imports SBOTools.UI
+Imports LorriNo.SBOTools
+Imports LorriNo.SBOTools.UI
 
 ''' <summary>
 ''' Base class for add-in screens. Subclasses receive the UI events; AutoManage, when set, handles
