@@ -164,6 +164,13 @@ Partial Public Class SBOTools
         Return [Enum].GetName(GetType(SAPbobsCOM.BoDataServerTypes), pType).Substring(4)
     End Function
 
+    ''' <summary>
+    ''' Stream over a file embedded in this library (e.g. "resObjectTypesNames.txt"), Nothing if absent.
+    ''' </summary>
+    Public Shared Function GetEmbeddedFile(ByVal pFileName As String) As IO.Stream
+        Return GetType(SBOTools).Assembly.GetManifestResourceStream(GetType(SBOTools), pFileName)
+    End Function
+
     Public Shared Function GetObjectTypeList() As Hashtable
         Dim hObjType As Hashtable = New Hashtable
         Dim hName As Hashtable
