@@ -144,6 +144,37 @@ Partial Public Class SBOTools
             MsgBox("Attention, informations de connexions SQL ne sont pas valides : " + ex.Message, MsgBoxStyle.Exclamation, My.Application.Info.ProductName)
         End Try
     End Sub
+    ''' <summary>
+    ''' Crée la table IXVINOR_SBOTSQL (U_SQLLogin, U_SQLPass) si elle n'existe pas. False si la création échoue.
+    ''' </summary>
+    Public Shared Function InitIXVINOR_SBOTSQL() As Boolean
+        Dim lRet As Integer
+        Dim UDTMD As SAPbobsCOM.UserTablesMD
+        Dim UDFMD As SAPbobsCOM.UserFieldsMD
+        Dim tmp As String = "IXVINOR_SBOTSQL"
+
+        If UDTExists(tmp) Then Return True
+        UDTMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
+        UDTMD.TableName = tmp
+        UDTMD.TableDescription = "Connexion SQL"
+        UDTMD.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject
+        lRet = UDTMD.Add
+        Marshal.ReleaseComObject(UDTMD)
+        If lRet <> 0 Then Return False
+
+        For Each li_Field As String In {"SQLLogin", "SQLPass"}
+            UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
+            UDFMD.TableName = tmp
+            UDFMD.Name = li_Field
+            UDFMD.Description = li_Field
+            UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
+            UDFMD.EditSize = 250
+            lRet = UDFMD.Add
+            Marshal.ReleaseComObject(UDFMD)
+            If lRet <> 0 Then Return False
+        Next
+        Return True
+    End Function
     Public Shared SQLSaveMode As enSQLSaveMode
     Public Shared Property SQLLogin() As String
         Get

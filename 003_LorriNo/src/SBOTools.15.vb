@@ -190,6 +190,28 @@ Partial Public Class SBOTools
         End Sub
 
         ''' <summary>
+        ''' Choose-from-list (après action) : la valeur choisie (colonne ChooseFromListAlias de l'élément) va
+        ''' dans la source de données utilisateur de l'élément d'en-tête, sinon dans l'élément ou la cellule.
+        ''' </summary>
+        Public Shared Sub ManageCFLEvent(ByRef pVal As SAPbouiCOM.ItemEvent)
+            Dim oCFLEvent As SAPbouiCOM.ChooseFromListEvent = pVal
+            If oCFLEvent.SelectedObjects Is Nothing Then Exit Sub
+            Dim oForm As SAPbouiCOM.Form = SBOTools.SBOapp.Forms.Item(pVal.FormUID)
+            Dim oSrc As Object = oForm.Items.Item(pVal.ItemUID).Specific
+            Dim oDst As Object = oSrc
+            If pVal.ColUID <> "" Then
+                oSrc = oSrc.Columns.Item(pVal.ColUID)
+                oDst = oSrc.Cells.Item(pVal.Row).Specific
+            End If
+            Dim sVal As String = oCFLEvent.SelectedObjects.GetValue(oSrc.ChooseFromListAlias, 0).ToString
+            If pVal.ColUID = "" AndAlso oSrc.DataBind.DataBound AndAlso oSrc.DataBind.TableName = "" Then
+                oForm.DataSources.UserDataSources.Item(oSrc.DataBind.Alias).ValueEx = sVal
+            Else
+                oDst.Value = sVal
+            End If
+        End Sub
+
+        ''' <summary>
         ''' SBOApp_MenuEvent
         ''' </summary>
         ''' <param name="pVal"></param>
