@@ -30,7 +30,7 @@ Partial Public Class SBOTools
             End Sub
 
             Public Shared Sub LoadUDFValidValuesByInLine(ByVal pCB As SAPbouiCOM.ComboBoxColumn, ByVal pTableID As String, ByVal pZUName As String, Optional ByVal pAppend As Boolean = False)
-                LoadValidValuesByInLine(pCB, "SELECT T2.""FldValue"" ,T2.""Descr"" FROM CUFD T1 LEFT JOIN UFD1 T2 ON T1.""TableID""=T2.""TableID"" AND T1.""FieldID""=T2.""FieldID"" WHERE T1.""TableID""='" & IXVINOR_ClassLib.Objets.StrClean(pTableID) & "' AND T1.""AliasID""='" & IXVINOR_ClassLib.Objets.StrClean(pZUName) & "'", pAppend)
+                LoadValidValuesByInLine(pCB, "SELECT T2.""FldValue"" ,T2.""Descr"" FROM CUFD T1 LEFT JOIN UFD1 T2 ON T1.""TableID""=T2.""TableID"" AND T1.""FieldID""=T2.""FieldID"" WHERE T1.""TableID""='" & Objets.StrClean(pTableID) & "' AND T1.""AliasID""='" & Objets.StrClean(pZUName) & "'", pAppend)
             End Sub
 
             ''' <summary>

@@ -928,7 +928,7 @@ Public Class clsEcotaxe
         If SBOTools.ADO.ADOcnSBO Is Nothing Then
             FileWrite(My.Computer.FileSystem.SpecialDirectories.Temp & "\WebconnectDebug.log", Format(Now(), "HH:mm:ss : ") & "PAS DE CONNECTION 2" & vbCrLf, True, False, Nothing)
         End If
-        Dim dt As DataTable = ADOTools.QueryToDataTable(SBOTools.ADO.ADOcnSBO, sReq, "")
+        Dim dt As DataTable = ADOTools.QueryToDataTable(sReq, SBOTools.ADO.ADOcnSBO, "")
         FileWrite(My.Computer.FileSystem.SpecialDirectories.Temp & "\WebconnectDebug.log", Format(Now(), "HH:mm:ss : ") & "fIN REQUETE" & vbCrLf, True, False, Nothing)
         FileWrite(My.Computer.FileSystem.SpecialDirectories.Temp & "\WebconnectDebug.log", Format(Now(), "HH:mm:ss : ") & "GetFretLineNum dt.Rows.Count= " & dt.Rows.Count.ToString & vbCrLf, True, False, Nothing)
 

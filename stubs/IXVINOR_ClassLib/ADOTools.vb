@@ -199,9 +199,6 @@ Public NotInheritable Class ADOTools
         Return dt
     End Function
 
-    Public Shared Function QueryToDataTable(ByVal pCn As ADODB.Connection, ByVal pSQL As String, Optional ByVal pTableName As String = "") As DataTable
-        Return QueryToDataTable(pSQL, pCn, pTableName)
-    End Function
 
     Private Shared Function NameRegex(ByVal pName As String) As Regex
         Return New Regex("(?<![\w@#$])" & Regex.Escape(pName) & "(?![\w@#$])", RegexOptions.IgnoreCase)
