@@ -80,7 +80,7 @@ Public Class Connection
     Public Function Execute(ByVal CommandText As String, Optional ByRef RecordsAffected As Object = Nothing, Optional ByVal Options As Integer = -1) As Recordset
         If Cn Is Nothing Then Throw New InvalidOperationException("La connexion est fermée.")
         Dim rs As New Recordset
-        rs.Load(SqliteCompany.Run(Cn, CommandText), CommandText)
+        rs.Load(SqliteCompany.Run(Cn, CommandText, Nothing), CommandText)
         RecordsAffected = rs.Result.RecordsAffected
         Return rs
     End Function
@@ -105,7 +105,7 @@ Public Class Recordset
         If Result IsNot Nothing Then Throw New InvalidOperationException("L'objet est déjà ouvert.")
         If Source IsNot Nothing Then Me.Source = CStr(Source)
         Dim cnx As Connection = CType(ActiveConnection, Connection)
-        Load(SqliteCompany.Run(cnx.Cn, Me.Source), Me.Source)
+        Load(SqliteCompany.Run(cnx.Cn, Me.Source, Nothing), Me.Source)
     End Sub
 
     Friend Sub Load(pResult As SqlResult, pSource As String)

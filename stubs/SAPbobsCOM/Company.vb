@@ -120,25 +120,7 @@ Public Class Company
 
     ' Runs the project's SQL (adapted in SqliteCompany) or the stand-in's own SQL with values @p0, @p1...
     Friend Function Run(pSql As String, ParamArray pValues As Object()) As SqlResult
-        If pValues.Length = 0 Then Return SqliteCompany.Run(Open(), pSql, Tx)
-        Using cmd As New SqliteCommand(pSql, Open(), Tx)
-            For i As Integer = 0 To pValues.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, If(pValues(i), DBNull.Value))
-            Next
-            Dim res As New SqlResult
-            Using rd As SqliteDataReader = cmd.ExecuteReader()
-                For i As Integer = 0 To rd.FieldCount - 1
-                    res.Names.Add(rd.GetName(i))
-                    res.DeclTypes.Add(rd.GetDataTypeName(i))
-                Next
-                While rd.Read()
-                    Dim row(rd.FieldCount - 1) As Object
-                    rd.GetValues(row)
-                    res.Rows.Add(row)
-                End While
-            End Using
-            Return res
-        End Using
+        Return SqliteCompany.Run(Open(), pSql, Tx, pValues)
     End Function
 
     ' Runs pWork inside the open transaction, or in one of its own; failures become the last error.
@@ -251,7 +233,7 @@ Public Class Recordset
                 For i As Integer = 0 To Res.Names.Count - 1
                     Dim idx As Integer = i
                     Dim t As BoFieldTypes = FieldType(Res.DeclTypes(i))
-                    l.Add(New Field(Res.Names(i), t, Function() Field.OrDefault(If(Pos < Res.Rows.Count, Res.Rows(Pos)(idx), Nothing), t), Nothing))
+                    l.Add(New Field(Res.Names(i), t, Function() If(Pos < Res.Rows.Count, Res.Rows(Pos)(idx), Nothing), Nothing))
                 Next
                 mFields = New Fields(l)
             End If
@@ -340,6 +322,13 @@ Public Class Fields
         Return List(CInt(Index))
     End Function
 
+    ' Fields(i) as well as Fields.Item(i).
+    Default Public ReadOnly Property ByIndex(ByVal Index As Object) As Field
+        Get
+            Return Item(Index)
+        End Get
+    End Property
+
     Public Function GetEnumerator() As IEnumerator
         Return List.GetEnumerator()
     End Function
@@ -350,17 +339,33 @@ Public Class Field
     Private ReadOnly Setter As Action(Of Object)
     Public ReadOnly Property Name As String
     Public ReadOnly Property Type As BoFieldTypes
+    ' For user fields, their default value and linked table (CUFD).
+    Public ReadOnly Property DefaultValue As String
+    Public ReadOnly Property LinkedTable As String
 
-    Friend Sub New(pName As String, pType As BoFieldTypes, pGetter As Func(Of Object), pSetter As Action(Of Object))
+    Friend Sub New(pName As String, pType As BoFieldTypes, pGetter As Func(Of Object), pSetter As Action(Of Object), Optional pDefault As String = "", Optional pLinked As String = "")
         Name = pName
         Type = pType
         Getter = pGetter
         Setter = pSetter
+        DefaultValue = pDefault
+        LinkedTable = pLinked
     End Sub
 
+    ' The DI API gives no NULL: an empty value of the field's type instead.
     Public Property Value As Object
         Get
-            Return Getter()
+            Dim v As Object = Getter()
+            If v IsNot Nothing AndAlso Not TypeOf v Is DBNull Then
+                If Type = BoFieldTypes.db_Date AndAlso TypeOf v Is String Then Return DIRows.ParseDate(CStr(v))
+                Return v
+            End If
+            Select Case Type
+                Case BoFieldTypes.db_Numeric : Return 0
+                Case BoFieldTypes.db_Float : Return 0.0
+                Case BoFieldTypes.db_Date : Return New Date(1899, 12, 30)
+                Case Else : Return ""
+            End Select
         End Get
         Set(value As Object)
             If Setter Is Nothing Then Throw New InvalidOperationException("Le champ " & Name & " est en lecture seule.")
@@ -368,14 +373,8 @@ Public Class Field
         End Set
     End Property
 
-    ' The DI API gives no NULL: an empty value of the field's type instead.
-    Friend Shared Function OrDefault(pValue As Object, pType As BoFieldTypes) As Object
-        If pValue IsNot Nothing AndAlso Not TypeOf pValue Is DBNull Then Return pValue
-        Select Case pType
-            Case BoFieldTypes.db_Numeric : Return 0
-            Case BoFieldTypes.db_Float : Return 0.0
-            Case BoFieldTypes.db_Date : Return New Date(1899, 12, 30)
-            Case Else : Return ""
-        End Select
+    Public Function IsNull() As BoYesNoEnum
+        Dim v As Object = Getter()
+        Return If(v Is Nothing OrElse TypeOf v Is DBNull, BoYesNoEnum.tYES, BoYesNoEnum.tNO)
     End Function
 End Class

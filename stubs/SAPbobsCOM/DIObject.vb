@@ -618,23 +618,22 @@ Public Class UserFields
 
     Public ReadOnly Property Fields As Fields Implements IUserFields.Fields
         Get
-            Dim types As New Dictionary(Of String, BoFieldTypes)(StringComparer.OrdinalIgnoreCase)
-            For Each r As Object() In Owner.Comp.Run("SELECT ""AliasID"", ""TypeID"" FROM CUFD WHERE ""TableID""=@p0", Owner.Table).Rows
-                types("U_" & CStr(r(0))) = CType(DIRows.FromDb(r(1), GetType(BoFieldTypes)), BoFieldTypes)
+            Dim defs As New Dictionary(Of String, Object())(StringComparer.OrdinalIgnoreCase)
+            For Each r As Object() In Owner.Comp.Run("SELECT ""AliasID"", ""TypeID"", ""Dflt"", ""RTable"" FROM CUFD WHERE ""TableID""=@p0", Owner.Table).Rows
+                defs("U_" & CStr(r(0))) = r
             Next
             Dim l As New List(Of Field)
             For Each c As String In Owner.Comp.Columns(Owner.Table)
                 If Not c.StartsWith("U_", StringComparison.OrdinalIgnoreCase) Then Continue For
                 Dim col As String = c
-                Dim t As BoFieldTypes = If(types.ContainsKey(c), types(c), BoFieldTypes.db_Alpha)
-                l.Add(New Field(c, t,
+                Dim d As Object() = If(defs.ContainsKey(c), defs(c), {Nothing, "A", "", ""})
+                l.Add(New Field(c, CType(DIRows.FromDb(d(1), GetType(BoFieldTypes)), BoFieldTypes),
                     Function()
                         Dim v As Object = Nothing
                         Owner.Row.TryGetValue(col, v)
-                        If t = BoFieldTypes.db_Date AndAlso TypeOf v Is String Then v = DIRows.ParseDate(CStr(v))
-                        Return Field.OrDefault(v, t)
+                        Return v
                     End Function,
-                    Sub(v) Owner.Row(col) = DIRows.ToDb(v)))
+                    Sub(v) Owner.Row(col) = DIRows.ToDb(v), Convert.ToString(d(2)), Convert.ToString(d(3))))
             Next
             Return New Fields(l)
         End Get

@@ -169,7 +169,7 @@ Public Class BPAddresses
 End Class
 
 Public Interface IBPBankAccounts
-    ReadOnly Property BPCode As String
+    Property BPCode As String
     Property BankCode As String
     Property AccountNo As String
     Property Branch As String
@@ -182,7 +182,7 @@ End Interface
 Public Class BPBankAccounts
     Inherits DILines
     Implements IBPBankAccounts
-    <Col("CardCode")> Public ReadOnly Property BPCode As String Implements IBPBankAccounts.BPCode
+    <Col("CardCode")> Public Property BPCode As String Implements IBPBankAccounts.BPCode
     Public Property BankCode As String Implements IBPBankAccounts.BankCode
     <Col("Account")> Public Property AccountNo As String Implements IBPBankAccounts.AccountNo
     Public Property Branch As String Implements IBPBankAccounts.Branch

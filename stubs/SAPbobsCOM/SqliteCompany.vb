@@ -55,9 +55,13 @@ Friend Module SqliteCompany
         Return res
     End Function
 
-    Public Function Run(pCn As SqliteConnection, pSql As String, Optional pTrans As SqliteTransaction = Nothing) As SqlResult
+    ' Runs pSql (adapted) with the values @p0, @p1... and reads its rows.
+    Public Function Run(pCn As SqliteConnection, pSql As String, pTrans As SqliteTransaction, ParamArray pValues As Object()) As SqlResult
         Dim res As New SqlResult
         Using cmd As New SqliteCommand(Adapt(pSql), pCn, pTrans)
+            For i As Integer = 0 To pValues.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, If(pValues(i), DBNull.Value))
+            Next
             Using rd As SqliteDataReader = cmd.ExecuteReader()
                 For i As Integer = 0 To rd.FieldCount - 1
                     res.Names.Add(rd.GetName(i))
