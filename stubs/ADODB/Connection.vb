@@ -77,11 +77,10 @@ Public Class Connection
         Return ""
     End Function
 
-    Public Function Execute(ByVal CommandText As String, Optional ByRef RecordsAffected As Object = Nothing, Optional ByVal Options As Integer = -1) As Recordset
+    Public Function Execute(ByVal CommandText As String) As Recordset
         If Cn Is Nothing Then Throw New InvalidOperationException("La connexion est fermée.")
         Dim rs As New Recordset
         rs.Load(SqliteCompany.Run(Cn, CommandText, Nothing), CommandText)
-        RecordsAffected = rs.Result.RecordsAffected
         Return rs
     End Function
 

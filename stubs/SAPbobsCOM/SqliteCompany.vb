@@ -9,7 +9,6 @@ Friend Class SqlResult
     Public Names As New List(Of String)
     Public DeclTypes As New List(Of String)
     Public Rows As New List(Of Object())
-    Public RecordsAffected As Integer
 
     Public Function IndexOf(pName As String) As Integer
         For i As Integer = 0 To Names.Count - 1
@@ -76,7 +75,6 @@ Friend Module SqliteCompany
                     Next
                     res.Rows.Add(row)
                 End While
-                res.RecordsAffected = rd.RecordsAffected
             End Using
         End Using
         Return res
