@@ -181,7 +181,8 @@ Public Class Company
         Dim doc As New XmlDocument()
         If XMLAsString Then doc.LoadXml(FileName) Else doc.Load(FileName)
         Dim bo As XmlNode = doc.SelectNodes("/BOM/BO")(ObjectIndex)
-        Dim o As DIObject = CType(GetBusinessObject(CType(CInt(bo.SelectSingleNode("AdmInfo/Object").InnerText), BoObjectTypes)), DIObject)
+        Dim t As String = bo.SelectSingleNode("AdmInfo/Object").InnerText
+        Dim o As DIObject = CType(GetBusinessObject(CType(If(IsNumeric(t), CInt(t), [Enum].Parse(GetType(BoObjectTypes), t)), BoObjectTypes)), DIObject)
         o.FromXml(bo)
         Return o
     End Function

@@ -128,7 +128,7 @@ Public Class UserTables
 
     Public ReadOnly Property Count As Integer
         Get
-            Return Comp.Run("SELECT COUNT(*) FROM OUTB").Rows.Count
+            Return CInt(Comp.Run("SELECT COUNT(*) FROM OUTB").Rows(0)(0))
         End Get
     End Property
 
