@@ -41,16 +41,6 @@ Public Enum ObjectStateEnum
     adStateOpen = 1
 End Enum
 
-Public Enum DataTypeEnum
-    adEmpty = 0
-    adInteger = 3
-    adDouble = 5
-    adDate = 7
-    adBigInt = 20
-    adLongVarBinary = 205
-    adVarWChar = 202
-End Enum
-
 Public Class Connection
     Friend Cn As SqliteConnection
     Public Property ConnectionString As String = ""
@@ -117,12 +107,6 @@ Public Class Recordset
         If Result Is Nothing Then Throw New InvalidOperationException("L'objet est fermé.")
         Return Result
     End Function
-
-    Public ReadOnly Property State As ObjectStateEnum
-        Get
-            Return If(Result Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
-        End Get
-    End Property
 
     Public ReadOnly Property EOF As Boolean
         Get
@@ -209,20 +193,6 @@ Public Class Field
     Public ReadOnly Property Value As Object
         Get
             Return Rs.Row()(Idx)
-        End Get
-    End Property
-
-    ' The declared column type, else the type of the first row's value.
-    Public ReadOnly Property Type As DataTypeEnum
-        Get
-            Dim t As String = Rs.Result.DeclTypes(Idx).ToUpperInvariant()
-            Dim v As Object = If(Rs.Result.Rows.Count > 0, Rs.Result.Rows(0)(Idx), Nothing)
-            If t.Contains("INT") OrElse (t = "" AndAlso TypeOf v Is Integer) Then Return DataTypeEnum.adInteger
-            If t.Contains("DATE") OrElse t.Contains("TIME") Then Return DataTypeEnum.adDate
-            If t.Contains("REAL") OrElse t.Contains("NUM") OrElse t.Contains("DEC") OrElse t.Contains("DOUB") OrElse t.Contains("FLOAT") OrElse (t = "" AndAlso TypeOf v Is Double) Then Return DataTypeEnum.adDouble
-            If t = "" AndAlso TypeOf v Is Long Then Return DataTypeEnum.adBigInt
-            If t.Contains("BLOB") OrElse TypeOf v Is Byte() Then Return DataTypeEnum.adLongVarBinary
-            Return DataTypeEnum.adVarWChar
         End Get
     End Property
 End Class

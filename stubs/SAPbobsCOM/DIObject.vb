@@ -126,7 +126,7 @@ Public MustInherit Class DIRows
         If TypeOf v Is Date Then
             Dim d As Date = CDate(v)
             If d <= New Date(1899, 12, 30) Then Return Nothing
-            Return d.ToString(If(d.TimeOfDay = TimeSpan.Zero, "yyyy-MM-dd", "yyyy-MM-dd HH:mm:ss"), CultureInfo.InvariantCulture)
+            Return SqliteCompany.DateText(d)
         End If
         If v.GetType().IsEnum Then
             Dim a As DbAttribute = CType(Attribute.GetCustomAttribute(v.GetType().GetField(v.ToString()), GetType(DbAttribute)), DbAttribute)
@@ -570,31 +570,10 @@ Public Class DataBrowser
         End Get
     End Property
 
-    Public ReadOnly Property BoF As Boolean
-        Get
-            Return Recordset Is Nothing OrElse Recordset.BoF
-        End Get
-    End Property
-
-    Public ReadOnly Property RecordCount As Integer
-        Get
-            Return If(Recordset Is Nothing, 0, Recordset.RecordCount)
-        End Get
-    End Property
-
-    Public Sub MoveFirst()
-        Recordset.MoveFirst()
-        Load()
-    End Sub
-
     Public Sub MoveNext()
         Recordset.MoveNext()
         Load()
     End Sub
-
-    Public Function GetAsXML() As String
-        Return Obj.GetAsXML()
-    End Function
 
     Public Sub ReadXml(ByVal FileName As String, ByVal ObjectIndex As Integer)
         Dim doc As New XmlDocument()

@@ -126,16 +126,6 @@ Public Enum BoDocSpecialLineType
     <Db("S")> dslt_Subtotal = 1
 End Enum
 
-Public Enum BoDocumentTypes
-    <Db("I")> dDocument_Items = 0
-    <Db("S")> dDocument_Service = 1
-End Enum
-
-Public Enum BoStatus
-    <Db("O")> bost_Open = 0
-    <Db("C")> bost_Close = 1
-End Enum
-
 Public Enum BoCardTypes
     <Db("C")> cCustomer = 0
     <Db("S")> cSupplier = 1

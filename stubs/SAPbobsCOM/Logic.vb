@@ -178,7 +178,6 @@ End Class
 
 Public Class DocumentTypeParams
     Public Property Document As String = ""
-    Public Property DocumentSubType As String = ""
 End Class
 
 Public Class Series
@@ -235,10 +234,6 @@ Public Class GeneralData
         Values(Name) = DIRows.ToDb(Value)
     End Sub
 
-    Public Function GetProperty(ByVal Name As String) As Object
-        Return Values(Name)
-    End Function
-
     Public Function Child(ByVal Name As String) As GeneralDataCollection
         If Not Children.ContainsKey(Name) Then Children(Name) = New GeneralDataCollection
         Return Children(Name)
@@ -252,12 +247,6 @@ Public Class GeneralDataCollection
         Items.Add(New GeneralData)
         Return Items(Items.Count - 1)
     End Function
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Items.Count
-        End Get
-    End Property
 End Class
 
 ' The bridge object (BoBridge): company-wide helpers answered from the company's tables.

@@ -54,12 +54,19 @@ Friend Module SqliteCompany
         Return res
     End Function
 
+    ' Dates are kept as text, 'yyyy-MM-dd' (with the time when there is one), as SQLite compares them.
+    Public Function DateText(pDate As Date) As String
+        Return pDate.ToString(If(pDate.TimeOfDay = TimeSpan.Zero, "yyyy-MM-dd", "yyyy-MM-dd HH:mm:ss"), Globalization.CultureInfo.InvariantCulture)
+    End Function
+
     ' Runs pSql (adapted) with the values @p0, @p1... and reads its rows.
     Public Function Run(pCn As SqliteConnection, pSql As String, pTrans As SqliteTransaction, ParamArray pValues As Object()) As SqlResult
         Dim res As New SqlResult
         Using cmd As New SqliteCommand(Adapt(pSql), pCn, pTrans)
             For i As Integer = 0 To pValues.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, If(pValues(i), DBNull.Value))
+                Dim v As Object = If(pValues(i), DBNull.Value)
+                If TypeOf v Is Date Then v = DateText(CDate(v))
+                cmd.Parameters.AddWithValue("@p" & i, v)
             Next
             Using rd As SqliteDataReader = cmd.ExecuteReader()
                 For i As Integer = 0 To rd.FieldCount - 1
