@@ -1,7 +1,6 @@
 ' Stand-in for the SAP Business One DI API over a SQLite company file: the company (connection,
 ' errors, transactions, business objects) and the recordset. A company is the file
 ' <Server>/<CompanyDB>.sqlite; Server is a folder of this machine.
-Imports System.IO
 Imports System.Xml
 Imports Mono.Data.Sqlite
 
@@ -145,7 +144,7 @@ Public Class Company
         For Each r As Object() In Run("PRAGMA table_info(""" & pTable.Replace("""", """""") & """)").Rows
             res.Add(CStr(r(1)))
         Next
-        ColCache(pTable) = res
+        If res.Count > 0 Then ColCache(pTable) = res
         Return res
     End Function
 
@@ -353,12 +352,13 @@ Public Class Field
         LinkedTable = pLinked
     End Sub
 
-    ' The DI API gives no NULL: an empty value of the field's type instead.
+    ' The DI API gives no NULL (an empty value of the field's type instead) and numbers as Double.
     Public Property Value As Object
         Get
             Dim v As Object = Getter()
             If v IsNot Nothing AndAlso Not TypeOf v Is DBNull Then
                 If Type = BoFieldTypes.db_Date AndAlso TypeOf v Is String Then Return DIRows.ParseDate(CStr(v))
+                If TypeOf v Is Decimal Then Return CDbl(v)
                 Return v
             End If
             Select Case Type
