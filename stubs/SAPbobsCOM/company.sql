@@ -47,7 +47,7 @@ CREATE TABLE SRI1 ("BaseType" NVARCHAR(20), "BaseEntry" INTEGER, "BaseLinNum" IN
 
 -- Business partners
 CREATE TABLE OCRD ("CardCode" NVARCHAR(15) PRIMARY KEY, "CardName" NVARCHAR(100), "CardType" NVARCHAR(1), "FrozenFor" NVARCHAR(1) DEFAULT 'N', "ListNum" INTEGER, "ECVatGroup" NVARCHAR(8), "CntctPrsn" NVARCHAR(90), "ShipToDef" NVARCHAR(50), "BillToDef" NVARCHAR(50), "PymCode" NVARCHAR(15), "PaymBlock" NVARCHAR(1), "PaymBlkDsc" INTEGER, "BankCode" NVARCHAR(30), "DflAccount" NVARCHAR(50), "DflBranch" NVARCHAR(50), "BankCountr" NVARCHAR(3));
-CREATE TABLE OCPR ("CntctCode" INTEGER PRIMARY KEY, "CardCode" NVARCHAR(15), "Name" NVARCHAR(50));
+CREATE TABLE OCPR ("CardCode" NVARCHAR(15), "CntctCode" INTEGER, "Name" NVARCHAR(50), PRIMARY KEY ("CardCode", "CntctCode"));
 CREATE TABLE CRD1 ("CardCode" NVARCHAR(15), "LineNum" INTEGER, "Address" NVARCHAR(50), "AdresType" NVARCHAR(1), "Street" NVARCHAR(100), "StreetNo" NVARCHAR(100), "Block" NVARCHAR(100), "Building" NVARCHAR(100), "City" NVARCHAR(100), "ZipCode" NVARCHAR(100), "County" NVARCHAR(100), "State" NVARCHAR(100), "Country" NVARCHAR(100), "GlblLocNum" NVARCHAR(100), PRIMARY KEY ("CardCode", "Address", "AdresType"));
 CREATE TABLE OCRB ("AbsEntry" INTEGER, "CardCode" NVARCHAR(15), "BankCode" NVARCHAR(30), "Account" NVARCHAR(50), "Branch" NVARCHAR(50), "Country" NVARCHAR(3));
 CREATE TABLE OSPG ("CardCode" NVARCHAR(15), "ObjType" NVARCHAR(20), "ObjKey" NVARCHAR(20), "Discount" NUMERIC(19,6));
