@@ -140,6 +140,15 @@ End Class
 Public Interface IBPAddresses
     Property AddressName As String
     Property AddressType As BoAddressType
+    Property Street As String
+    Property StreetNo As String
+    Property Block As String
+    Property BuildingFloorRoom As String
+    Property City As String
+    Property ZipCode As String
+    Property County As String
+    Property State As String
+    Property Country As String
     ReadOnly Property Count As Integer
     Sub SetCurrentLine(ByVal LineNum As Integer)
     Sub Add()
@@ -150,6 +159,15 @@ Public Class BPAddresses
     Implements IBPAddresses
     <Col("Address")> Public Property AddressName As String Implements IBPAddresses.AddressName
     <Col("AdresType")> Public Property AddressType As BoAddressType Implements IBPAddresses.AddressType
+    Public Property Street As String Implements IBPAddresses.Street
+    Public Property StreetNo As String Implements IBPAddresses.StreetNo
+    Public Property Block As String Implements IBPAddresses.Block
+    <Col("Building")> Public Property BuildingFloorRoom As String Implements IBPAddresses.BuildingFloorRoom
+    Public Property City As String Implements IBPAddresses.City
+    Public Property ZipCode As String Implements IBPAddresses.ZipCode
+    Public Property County As String Implements IBPAddresses.County
+    Public Property State As String Implements IBPAddresses.State
+    Public Property Country As String Implements IBPAddresses.Country
 
     Friend Sub New()
         MyBase.New("CRD1", "LineNum", "CardCode", "CardCode")
