@@ -37,8 +37,8 @@ Partial Public Class SBOTools
             If contract.GetByKey(pContractID) = False Then
                 LastErrorNum = -1
                 LastErrorString = "Contrat N°" & pContractID.ToString & " introuvable ou inaccessible"
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(contract)
+                SBOTools.ReleaseComObject(rs)
+                SBOTools.ReleaseComObject(contract)
                 Return False
             End If
             ' Restoring only proceeds while the contract is still serial-number based. Otherwise
@@ -93,22 +93,22 @@ Partial Public Class SBOTools
             If SBOcomp.GetLastErrorCode <> 0 Then
                 SBOcomp.GetLastError(LastErrorNum, LastErrorString)
                 LastErrorSource = "ReLinkServiceContract"
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(contract)
+                SBOTools.ReleaseComObject(rs)
+                SBOTools.ReleaseComObject(contract)
                 Return False
             End If
             ' The backup entry is dropped only after a successful Update, so a failed relink can
             ' be retried.
             colBackupLinkServiceContract.Remove(pContractID)
             AddLog("SBOTools:ReLinkServiceContract(" & pContractID.ToString & ") Ok", 4)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(contract)
+            SBOTools.ReleaseComObject(rs)
+            SBOTools.ReleaseComObject(contract)
             Return True
         Catch ex As Exception
             LastErrorNum = Err.Number : LastErrorString = ex.Message : LastErrorSource = ex.StackTrace
             AddLog("SBOTools:ReLinkServiceContract(" & pContractID.ToString & ") FAILED : " & ex.Message, 0)
-            If rs IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
-            If contract IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(contract)
+            If rs IsNot Nothing Then SBOTools.ReleaseComObject(rs)
+            If contract IsNot Nothing Then SBOTools.ReleaseComObject(contract)
             Return False
         End Try
     End Function
@@ -149,14 +149,14 @@ Partial Public Class SBOTools
             ' returns False.
             colBackupLinkCustomerEquipmentCard.Add(s, pInsID.ToString())
             AddLog("SBOTools:UnLinkCustomerEquipmentCard(" & pInsID.ToString & ") Ok", 5)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(contract)
+            SBOTools.ReleaseComObject(rs)
+            SBOTools.ReleaseComObject(contract)
             Return True
         Catch ex As Exception
             LastErrorNum = Err.Number : LastErrorString = ex.Message : LastErrorSource = ex.StackTrace
             AddLog("SBOTools:UnLinkCustomerEquipmentCard(" & pInsID.ToString & ") FAILED : " & ex.Message, 0)
-            If rs IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
-            If contract IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(contract)
+            If rs IsNot Nothing Then SBOTools.ReleaseComObject(rs)
+            If contract IsNot Nothing Then SBOTools.ReleaseComObject(contract)
             Return False
         End Try
     End Function
@@ -250,13 +250,13 @@ Partial Public Class SBOTools
                         If pUDFname <> "" Then lDocument.UserFields.Fields.Item(pUDFname).Value = pUDFvalue
                         If lDocument.Update() <> 0 Then
                             SBOcomp.GetLastError(LastErrorNum, LastErrorString)
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(lDocument)
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(lNewDocument)
+                            SBOTools.ReleaseComObject(lDocument)
+                            SBOTools.ReleaseComObject(lNewDocument)
                             Return ""
                         End If
                     End If
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(lDocument)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(lNewDocument)
+                    SBOTools.ReleaseComObject(lDocument)
+                    SBOTools.ReleaseComObject(lNewDocument)
                     Return pDocEntry
                 End If
             End If
@@ -350,16 +350,16 @@ Partial Public Class SBOTools
         End If
         ' Add returns 0 on success, and GetNewObjectKey then gives the new quotation's DocEntry.
         If lNewDocument.Add = 0 Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(lDocument)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(lNewDocument)
+            SBOTools.ReleaseComObject(lDocument)
+            SBOTools.ReleaseComObject(lNewDocument)
             Return SBOcomp.GetNewObjectKey()
         End If
         SBOcomp.GetLastError(LastErrorNum, LastErrorString)
         ' On a failed Add, the edited XML is written to the temp folder under a fixed name,
         ' replacing the file from any earlier failure.
         lXdoc.Save(My.Computer.FileSystem.SpecialDirectories.Temp & "\dbg_qut_xml.xml")
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(lDocument)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(lNewDocument)
+        SBOTools.ReleaseComObject(lDocument)
+        SBOTools.ReleaseComObject(lNewDocument)
         Return ""
     End Function
 
@@ -388,12 +388,12 @@ Partial Public Class SBOTools
         If lRs.EoF Then
             LastErrorString = "Devis N°" & pDocNum & " introuvable."
             LastErrorNum = -1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(lRs)
+            SBOTools.ReleaseComObject(lRs)
             Return ""
         End If
         lResult = QuotationSuperUpdate_ByDocEntry(lRs.Fields.Item("DocEntry").Value.ToString, pNewCardCode, True, True, pShipTo, pUDFname, pUDFvalue, pNewSouche, pInitDate, pForceNouveauDevis, pUDF2name, pUDF2value)
         If lResult = "" Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(lRs)
+            SBOTools.ReleaseComObject(lRs)
             Return ""
         End If
         ' The result is a DocEntry and is converted back to a DocNum for the caller.
@@ -401,11 +401,11 @@ Partial Public Class SBOTools
         If lRs.EoF Then
             LastErrorString = "Nouvau devis DocEntry=" & lResult & " introuvable."
             LastErrorNum = -1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(lRs)
+            SBOTools.ReleaseComObject(lRs)
             Return ""
         End If
         Dim ldevOrig As String = lRs.Fields.Item("DocNum").Value
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(lRs)
+        SBOTools.ReleaseComObject(lRs)
         Return ldevOrig
     End Function
 #End Region

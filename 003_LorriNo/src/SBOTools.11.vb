@@ -82,8 +82,8 @@ Partial Public Class SBOTools
             DuplicateClosedQuotations_ByDocEntry = ""
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(vQut)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(vNewQut)
+        SBOTools.ReleaseComObject(vQut)
+        SBOTools.ReleaseComObject(vNewQut)
     End Function
 
     ''' -----------------------------------------------------------------------------
@@ -108,12 +108,12 @@ Partial Public Class SBOTools
         If vRcs.EoF Then
             LastErrorString = "Devis N°" & pDocNum & " introuvable."
             LastErrorNum = -1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(vRcs)
+            SBOTools.ReleaseComObject(vRcs)
             Return ("")
         End If
         vQutNum = DuplicateClosedQuotations_ByDocEntry(vRcs.Fields.Item("DocEntry").Value.ToString, pNewSouche, pInitDate)
         If vQutNum = "" Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(vRcs)
+            SBOTools.ReleaseComObject(vRcs)
             Return ("")
         End If
         ' vQutNum holds the new DocEntry here. It is read back so the caller gets the DocNum.
@@ -121,12 +121,12 @@ Partial Public Class SBOTools
         If vRcs.EoF Then
             LastErrorString = "Nouvau devis DocEntry=" & vQutNum & " introuvable."
             LastErrorNum = -1
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(vRcs)
+            SBOTools.ReleaseComObject(vRcs)
             Return ("")
         End If
         ' The DocNum field value is converted to String for the return value.
         DuplicateClosedQuotations_ByDocNum = vRcs.Fields.Item("DocNum").Value
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(vRcs)
+        SBOTools.ReleaseComObject(vRcs)
     End Function
 
 
@@ -147,13 +147,13 @@ Partial Public Class SBOTools
             ' no rows, MAX yields NULL.
             vRcs.DoQuery("UPDATE ""ONNM"" SET ""AutoKey""=(SELECT MAX(""ContractID"")+1 FROM ""OCTR"") WHERE ""ObjectCode""='190'")
             CorrectServiceContractNextKey = True
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(vRcs)
+            SBOTools.ReleaseComObject(vRcs)
         Catch ex As Exception
             LastErrorNum = -1
             ' LastErrorSource gets the stack trace here, not a function name.
             LastErrorSource = ex.StackTrace
             LastErrorString = "Echec à la correction du prochain numéro de contrat : " & ex.Message
-            If vRcs IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(vRcs)
+            If vRcs IsNot Nothing Then SBOTools.ReleaseComObject(vRcs)
             Return (False)
         End Try
     End Function
@@ -431,7 +431,7 @@ Partial Public Class SBOTools
         Next
         ' Changes stay on oBP in memory. Nothing is written to the database here.
         If oBP.DefaultBankCode.Trim = "-1" Then oBP.DefaultBankCode = Nothing
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(vRcs)
+        SBOTools.ReleaseComObject(vRcs)
     End Sub
 
 End Class

@@ -97,7 +97,7 @@ Partial Public Class SBOTools
             ' Returns True only when a row exists and its first column is exactly "Y". Any error
             ' also gives False.
             IsSuperUser = If(oRs.EoF OrElse oRs.Fields.Item(0).Value.ToString <> "Y", False, True)
-            Marshal.ReleaseComObject(oRs)
+            SBOTools.ReleaseComObject(oRs)
         Catch ex As Exception
             Return False
         End Try
@@ -159,7 +159,7 @@ Partial Public Class SBOTools
         UDTMD.TableDescription = "Connexion SQL"
         UDTMD.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject
         lRet = UDTMD.Add
-        Marshal.ReleaseComObject(UDTMD)
+        SBOTools.ReleaseComObject(UDTMD)
         If lRet <> 0 Then Return False
 
         For Each li_Field As String In {"SQLLogin", "SQLPass"}
@@ -170,7 +170,7 @@ Partial Public Class SBOTools
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
             UDFMD.EditSize = 250
             lRet = UDFMD.Add
-            Marshal.ReleaseComObject(UDFMD)
+            SBOTools.ReleaseComObject(UDFMD)
             If lRet <> 0 Then Return False
         Next
         Return True

@@ -118,7 +118,7 @@ Partial Public Class SBOTools
             UDTMD.TableDescription = "Paramètres B1A"
             UDTMD.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject
             lRet = UDTMD.Add
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(UDTMD)
+            SBOTools.ReleaseComObject(UDTMD)
             If lRet <> 0 Then Return False
 
             UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -128,7 +128,7 @@ Partial Public Class SBOTools
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
             UDFMD.EditSize = 1
             lRet = UDFMD.Add
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(UDFMD)
+            SBOTools.ReleaseComObject(UDFMD)
             If lRet <> 0 Then Return False
 
             UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -138,7 +138,7 @@ Partial Public Class SBOTools
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
             UDFMD.EditSize = 250
             lRet = UDFMD.Add
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(UDFMD)
+            SBOTools.ReleaseComObject(UDFMD)
             If lRet <> 0 Then Return False
 
             UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -148,7 +148,7 @@ Partial Public Class SBOTools
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
             UDFMD.EditSize = 250
             lRet = UDFMD.Add
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(UDFMD)
+            SBOTools.ReleaseComObject(UDFMD)
             If lRet <> 0 Then Return False
 
             UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -158,7 +158,7 @@ Partial Public Class SBOTools
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
             UDFMD.EditSize = 250
             lRet = UDFMD.Add
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(UDFMD)
+            SBOTools.ReleaseComObject(UDFMD)
             If lRet <> 0 Then Return False
 
             UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -168,7 +168,7 @@ Partial Public Class SBOTools
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
             UDFMD.EditSize = 250
             lRet = UDFMD.Add
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(UDFMD)
+            SBOTools.ReleaseComObject(UDFMD)
             If lRet <> 0 Then Return False
 
         End If

@@ -113,7 +113,7 @@ Partial Public Class SBOTools
                 pCLB.Items.Add(oRS.Fields.Item("WhsName").Value.ToString, False)
                 oRS.MoveNext()
             End While
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRS)
+            SBOTools.ReleaseComObject(oRS)
         End If
     End Sub
 
@@ -131,10 +131,10 @@ Partial Public Class SBOTools
                     oRS.MoveNext()
                 End While
             End If
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRS)
+            SBOTools.ReleaseComObject(oRS)
 
         Catch ex As Exception
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRS)
+            SBOTools.ReleaseComObject(oRS)
             SBOTools.SetStatusBarMessage("SBOTools : CLBLoadZU : " & ex.Message, CType(20, SAPbouiCOM.BoMessageTime), True)
         End Try
     End Sub
@@ -150,7 +150,7 @@ Partial Public Class SBOTools
                 pCB.Items.Add(oRS.Fields.Item("ListName").Value.ToString)
                 oRS.MoveNext()
             End While
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRS)
+            SBOTools.ReleaseComObject(oRS)
         End If
     End Sub
 

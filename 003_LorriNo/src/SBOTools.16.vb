@@ -56,7 +56,7 @@ Partial Public Class SBOTools
             Dim myTable As System.Data.DataTable = RecordsetToDatatable(recSet)
             ' The recordset is released as soon as its rows are in the DataTable, before the file
             ' is written.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(recSet)
+            SBOTools.ReleaseComObject(recSet)
             Call WriteDataTableInFile(myTable, pFileName, pSeparator, pIncludeFieldName, pEncoding, pAppend)
         End Sub
         ''' <summary>

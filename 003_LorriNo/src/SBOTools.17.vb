@@ -101,7 +101,7 @@ Partial Public Class SBOTools
                     ' rest.
                     For Each obj In ColObject
                         Try
-                            Runtime.InteropServices.Marshal.ReleaseComObject(obj)
+                            SBOTools.ReleaseComObject(obj)
                         Catch ex As Exception
                         End Try
                     Next
@@ -299,7 +299,7 @@ Partial Public Class SBOTools
                 dt.TableName = "UKD1"
                 ds.Tables.Add(dt)
                 ' The same recordset serves all five queries and is released once at the end.
-                Runtime.InteropServices.Marshal.ReleaseComObject(rs)
+                SBOTools.ReleaseComObject(rs)
             End Sub
 
             Public Sub LoadDefs(ByVal pFileName As String)

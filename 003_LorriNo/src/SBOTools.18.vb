@@ -89,7 +89,7 @@ Partial Public Class SBOTools
 
                 Next
 
-                Runtime.InteropServices.Marshal.ReleaseComObject(rs)
+                SBOTools.ReleaseComObject(rs)
 
                 Return (ColTablesToCreate.Count > 0 OrElse ColFieldsToCreate.Count > 0 OrElse ColIndexsToCreate.Count > 0)
             End Function
@@ -194,7 +194,7 @@ Partial Public Class SBOTools
                     ' A non-zero return code means failure; the DI last-error text is put into the
                     ' message.
                     If rc <> 0 Then Throw New Exception("Impossible de créer la table " & CurElt & " : " & SBOcomp.GetLastErrorDescription)
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oCT)
+                    SBOTools.ReleaseComObject(oCT)
 
                     FieldCounter += 1
                     If b1ProgressBar Then
@@ -281,7 +281,7 @@ Partial Public Class SBOTools
                     Next
                     rc = oCP30.Add
                     If rc <> 0 Then Throw New Exception("Impossible de créer le champ " & CurElt & " : " & SBOcomp.GetLastErrorDescription)
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oCP30)
+                    SBOTools.ReleaseComObject(oCP30)
 
                     FieldCounter += 1
                     If b1ProgressBar Then
@@ -322,7 +322,7 @@ Partial Public Class SBOTools
                     Next
                     rc = oIndex.Add
                     If rc <> 0 Then Throw New Exception("Impossible de créer l'index " & CurElt & " : " & SBOcomp.GetLastErrorDescription)
-                    Runtime.InteropServices.Marshal.ReleaseComObject(oIndex)
+                    SBOTools.ReleaseComObject(oIndex)
 
                     FieldCounter += 1
                     If b1ProgressBar Then
@@ -337,7 +337,7 @@ Partial Public Class SBOTools
                     ' The progress bar must be stopped before it is released, or it stays on the
                     ' client status bar.
                     pb.Stop()
-                    Runtime.InteropServices.Marshal.ReleaseComObject(pb)
+                    SBOTools.ReleaseComObject(pb)
                 End If
                 If B1Connected Then
                     If MetadataAutoRefresh Then SBOapp.MetadataAutoRefresh = MetadataAutoRefresh

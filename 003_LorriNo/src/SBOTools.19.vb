@@ -173,10 +173,10 @@ Partial Public Class SBOTools
                 End If
 
                 If oUserFields.Remove <> 0 Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFields)
+                    SBOTools.ReleaseComObject(oUserFields)
                     Throw New Exception("Erreur lors de la suppression de la ZU " & pTableID & ".U_" & pZUName & " avec le message suivant : " & DirectCast(SBOTools.SBOcomp, SAPbobsCOM.Company).GetLastErrorDescription)
                 End If
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFields)
+                SBOTools.ReleaseComObject(oUserFields)
             End Sub
 
             ''' <summary>
@@ -205,11 +205,11 @@ Partial Public Class SBOTools
                     oValidValue.Description = pDescription
                     If oUserFields.Update() <> 0 Then Throw New Exception("L'élément '" & pValidValue & "' n'a pas pu être ajouté dans la ZU " & pTableID & ".U_" & pZUName)
                     Interaction.MsgBox("Ajout dans la ZU " & pTableID & ".U_" & pZUName & " de l'élément '" & pValidValue & "'", MsgBoxStyle.Information)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFields)
+                    SBOTools.ReleaseComObject(oUserFields)
                     Return True
                 Else
                     oValidValue = Nothing
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFields)
+                    SBOTools.ReleaseComObject(oUserFields)
                     Return False
                 End If
             End Function
@@ -548,7 +548,7 @@ Partial Public Class SBOTools
                 oRecordSet = DirectCast(SBOTools.SBOcomp, SAPbobsCOM.Company).GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 oRecordSet.DoQuery("SELECT 1 from ""@OPT1_CTR_STATUS"" ")
                 If oRecordSet.EoF Then oRecordSet.DoQuery("Insert into ""@OPT1_CTR_STATUS"" (""Code"", ""Name"") values ('1','1')")
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecordSet)
+                SBOTools.ReleaseComObject(oRecordSet)
                 Return blnRB1
             End Function
 

@@ -347,7 +347,7 @@ Partial Public Class SBOTools
         fQue.DoQuery("SELECT 1 FROM ""CUFD"" WHERE UPPER(""TableID"") =UPPER('" & IXVINOR_ClassLib.Objets.StrClean(fTable, False) & "') AND UPPER(""AliasID"") =UPPER('" & IXVINOR_ClassLib.Objets.StrClean(fUDF, False) & "')")
         Dim fTmp As Boolean = Not fQue.EoF
         ' The recordset is released right away rather than left for the garbage collector.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(fQue)
+        SBOTools.ReleaseComObject(fQue)
         Return (fTmp)
     End Function
 
@@ -408,7 +408,7 @@ Partial Public Class SBOTools
         ' The value is compared ignoring case.
         fQue.DoQuery("SELECT 1 FROM ""CUFD"" INNER JOIN ""UFD1"" ON ""UFD1"".""TableID""=""CUFD"".""TableID"" AND ""UFD1"".""FieldID""=""CUFD"".""FieldID"" WHERE UPPER(""CUFD"".""TableID"")=UPPER('" & IXVINOR_ClassLib.Objets.StrClean(fTable, False) & "') AND UPPER(""CUFD"".""AliasID"")=UPPER('" & IXVINOR_ClassLib.Objets.StrClean(fUDF, False) & "')AND UPPER(""UFD1"".""FldValue"")=UPPER('" & IXVINOR_ClassLib.Objets.StrClean(pValue, False) & "')")
         Dim fTmp As Boolean = Not fQue.EoF
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(fQue)
+        SBOTools.ReleaseComObject(fQue)
         Return (fTmp)
     End Function
 
@@ -435,7 +435,7 @@ Partial Public Class SBOTools
             fQue.DoQuery("select * from ""OUKD""  where UPPER(""TableName"") = UPPER('@" & IXVINOR_ClassLib.Objets.StrClean(pTable, False) & "') and UPPER(""KeyName"") =UPPER('" & IXVINOR_ClassLib.Objets.StrClean(pIndexName, False) & "')")
         End If
         Dim fTmp As Boolean = Not fQue.EoF
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(fQue)
+        SBOTools.ReleaseComObject(fQue)
         Return (fTmp)
     End Function
 
@@ -479,7 +479,7 @@ Partial Public Class SBOTools
         ' This is the DI result code, where 0 means created. Details are available through the
         ' company's GetLastError.
         CreateIndex = oIndex.Add
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oIndex)
+        SBOTools.ReleaseComObject(oIndex)
     End Function
 
     ''' <summary>
@@ -497,7 +497,7 @@ Partial Public Class SBOTools
         Else
             RenameUDT = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oTable)
+        SBOTools.ReleaseComObject(oTable)
     End Function
 
     ''' <summary>
@@ -513,7 +513,7 @@ Partial Public Class SBOTools
         Else
             RemoveUDT = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oTable)
+        SBOTools.ReleaseComObject(oTable)
     End Function
 
     ''' <summary>
@@ -540,7 +540,7 @@ Partial Public Class SBOTools
         Else
             RenameUDF = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oColumn)
+        SBOTools.ReleaseComObject(oColumn)
     End Function
 
     ''' <summary>
@@ -564,7 +564,7 @@ Partial Public Class SBOTools
         Else
             RemoveUDF = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oColumn)
+        SBOTools.ReleaseComObject(oColumn)
     End Function
 
     ''' <summary>
@@ -592,7 +592,7 @@ Partial Public Class SBOTools
         Else
             ResizeUDF = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oColumn)
+        SBOTools.ReleaseComObject(oColumn)
     End Function
 
     ''' <summary>
@@ -609,7 +609,7 @@ Partial Public Class SBOTools
         Else
             GetUDTDescription = CStr(fQue.Fields.Item(0).Value)
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(fQue)
+        SBOTools.ReleaseComObject(fQue)
     End Function
 #End Region
 

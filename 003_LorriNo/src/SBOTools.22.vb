@@ -110,7 +110,7 @@ Partial Public Class SBOTools
 						' Each Add stands alone. Rows added before a failing one are not undone
 						' here, and the COM object is released before the throw.
 						If oUserTable_DEEE.Add() <> 0 Then
-							System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTable_DEEE)
+							SBOTools.ReleaseComObject(oUserTable_DEEE)
 							Throw New Exception("Erreur lors de l'ajout de la ligne suivante dans la table 'OPT1_DEEE' : '" & Ligne & "'" & Chr(13) & Chr(10) & "Avec le message suivant : " & SBOcomp.GetLastErrorDescription())
 						End If
 
@@ -118,7 +118,7 @@ Partial Public Class SBOTools
 						If Ligne Is Nothing Then Exit Do
 						l_str_Tab_Ligne = Ligne.Split(vbTab)
 					Loop
-					System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTable_DEEE)
+					SBOTools.ReleaseComObject(oUserTable_DEEE)
 
 					CheckInstallDEEE = True
 
@@ -220,7 +220,7 @@ Partial Public Class SBOTools
 						oUserTable_SORECOP.UserFields.Fields.Item("U_MontantS").Value = l_str_Tab_Ligne(6)
 
 						If oUserTable_SORECOP.Add() <> 0 Then
-							System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTable_SORECOP)
+							SBOTools.ReleaseComObject(oUserTable_SORECOP)
 							Throw New Exception("Erreur lors de l'ajout de la ligne suivante dans la table 'OPT1_SORECOP' : '" & Ligne & "'" & Chr(13) & Chr(10) & "Avec le message suivant : " & SBOcomp.GetLastErrorDescription())
 						End If
 
@@ -228,7 +228,7 @@ Partial Public Class SBOTools
 						If Ligne Is Nothing Then Exit Do
 						l_str_Tab_Ligne = Ligne.Split(vbTab)
 					Loop
-					System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTable_SORECOP)
+					SBOTools.ReleaseComObject(oUserTable_SORECOP)
 
 					CheckInstallSORECOP = True
 
@@ -542,7 +542,7 @@ Partial Public Class SBOTools
 				End If
 			Catch ex As Exception
 				' The COM object is released before the exception is rethrown unchanged.
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(ooUDFMD) : Throw
+				SBOTools.ReleaseComObject(ooUDFMD) : Throw
 			End Try
 		End Sub
 

@@ -37,7 +37,7 @@ Partial Public Class SBOTools
         Else
             GetUDFDescription = oRst.Fields.Item(0).Value
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRst)
+        SBOTools.ReleaseComObject(oRst)
     End Function
 #End Region
 #Region "GetUDFSize - Retourne la taille d'une UDF"
@@ -62,7 +62,7 @@ Partial Public Class SBOTools
         Else
             GetUDFSize = oRst.Fields.Item(0).Value
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRst)
+        SBOTools.ReleaseComObject(oRst)
     End Function
 #End Region
 #Region "GetFieldID - Retourne l'identifiant d'un champ"
@@ -85,7 +85,7 @@ Partial Public Class SBOTools
         Else
             GetFieldID = oRst.Fields.Item(0).Value
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRst)
+        SBOTools.ReleaseComObject(oRst)
     End Function
 #End Region
 #Region "Vérifie si une fenêtre existe déjà"
@@ -423,8 +423,8 @@ Partial Public Class SBOTools
                     ' is recorded in the LastError fields.
                     rs = oCompDistrib.Format_MoneyToString(CDbl(pValue), SAPbobsCOM.BoMoneyPrecisionTypes.mpt_Price)
                     SBOforms.Item(pFormUID).DataSources.UserDataSources.Item(pBindAlias).ValueEx = rs.Fields.Item(0).Value.ToString
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oCompDistrib)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
+                    SBOTools.ReleaseComObject(oCompDistrib)
+                    SBOTools.ReleaseComObject(rs)
             End Select
         Catch ex As Exception
             LastErrorNum = -1

@@ -24,7 +24,7 @@ Partial Public Class SBOTools
             If ThousSepStr <> "" AndAlso ThousSepStr <> " " Then ThousSepNeeded = True
             If DecSepStr <> "." Then DecSepNeeded = True
             IsInit = True
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+            SBOTools.ReleaseComObject(oRset)
         End If
 
         If ThousSepNeeded Then
@@ -55,7 +55,7 @@ Partial Public Class SBOTools
             If Not oRset.EoF Then DecSepStr = oRset.Fields.Item("DecSep").Value
             If DecSepStr <> "." Then DecSepNeeded = True
             IsInit = True
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+            SBOTools.ReleaseComObject(oRset)
 
             ' Niveau régional des formatages numériques 
             ' Par défaut les formats numériques sont positionnés selon le format souhaité
@@ -120,7 +120,7 @@ Partial Public Class SBOTools
         End If
 
         GetIntituleSerie = If(oRset.EoF, "N/A", oRset.Fields.Item("SeriesName").Value)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oRset)
     End Function
 
     Public Shared Function GetUnitCode(ByVal pStrUnite As String, Optional ByVal pLike As Boolean = False) As Integer
@@ -132,7 +132,7 @@ Partial Public Class SBOTools
             oRset.DoQuery("SELECT ""UnitCode"" FROM ""OWGT"" WHERE ""UnitDisply"" LIKE '" & pStrUnite.Replace("'", "''") & "'")
         End If
         GetUnitCode = If(oRset.EoF, -1, oRset.Fields.Item("UnitCode").Value)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oRset)
     End Function
 
     Public Shared Function GetListNum(ByVal pIntitule As String, Optional ByVal pLike As Boolean = False) As Integer
@@ -148,7 +148,7 @@ Partial Public Class SBOTools
         Else
             GetListNum = -1
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oRset)
     End Function
 
     Public Shared Function GetItemPrice(ByVal pItemCode As String, _
@@ -161,8 +161,8 @@ Partial Public Class SBOTools
         oRset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         oRset = oSboBob.GetItemPrice(pCardCode, pItemCode, pQte, pDateTransaction)
         GetItemPrice = oRset.Fields.Item(0).Value
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oSboBob)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oSboBob)
+        SBOTools.ReleaseComObject(oRset)
     End Function
 
     Public Shared Function GetItemDevise(ByVal pItemCode As String, _
@@ -175,8 +175,8 @@ Partial Public Class SBOTools
         oRset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         oRset = oSboBob.GetItemPrice(pCardCode, pItemCode, pQte, pDateTransaction)
         GetItemDevise = oRset.Fields.Item(1).Value
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oSboBob)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oSboBob)
+        SBOTools.ReleaseComObject(oRset)
     End Function
 
     Public Function GetInstallLocationContrat(ByVal pContractID As Integer) As String
@@ -184,7 +184,7 @@ Partial Public Class SBOTools
         oRset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         oRset.DoQuery("SELECT ""instLction"" FROM ""CTR1"" INNER JOIN ""OINS"" ON OINS.""insID""=CTR1.""InsID"" WHERE ""CTR1"".""ContractID""=" & pContractID.ToString)
         GetInstallLocationContrat = If(oRset.EoF, "", oRset.Fields.Item(0).Value)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oRset)
     End Function
 
     Public Function GetCardName(ByVal pCardCode As String) As String
@@ -192,7 +192,7 @@ Partial Public Class SBOTools
         oRset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         oRset.DoQuery("SELECT ""CardName"" FROM ""OCRD"" WHERE ""CardCode""='" & Objets.StrClean(pCardCode, False) & "'")
         GetCardName = If(oRset.EoF, "", oRset.Fields.Item(0).Value)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oRset)
     End Function
 
     Public Shared Function GetSelectFromWhere(ByVal pRequestField As String, ByVal pTable As String, ByVal pKeyField As String, ByVal pValueKey As String) As String
@@ -206,9 +206,9 @@ Partial Public Class SBOTools
         Try
             oRset.DoQuery(pReqSql)
             GetSelect = If(oRset.EoF, "", oRset.Fields.Item(0).Value.ToString)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+            SBOTools.ReleaseComObject(oRset)
         Catch ex As Exception
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+            SBOTools.ReleaseComObject(oRset)
             Throw
         End Try
     End Function
@@ -216,7 +216,7 @@ Partial Public Class SBOTools
     Public Shared Sub SQLExec(ByVal pReqSql As String)
         Dim oRset As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         oRset.DoQuery(pReqSql)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oRset)
     End Sub
 
     Public Shared Function DStr2Date(ByVal pStr As String) As Date
@@ -303,14 +303,14 @@ Partial Public Class SBOTools
         Else
             CheckAuth = 0
         End If
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUPT)
+        SBOTools.ReleaseComObject(oUPT)
     End Function
 
     Public Shared Function RemoveAuth(ByVal PermKey As String) As Integer
         Dim oUPT As SAPbobsCOM.UserPermissionTree
         oUPT = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserPermissionTree)
         If oUPT.GetByKey(PermKey) Then RemoveAuth = oUPT.Remove
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUPT)
+        SBOTools.ReleaseComObject(oUPT)
     End Function
 
 #End Region

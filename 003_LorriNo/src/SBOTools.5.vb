@@ -32,19 +32,19 @@ Partial Public Class SBOTools
       oCatEncours = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oQueryCategories)
       oCatEncours.Name = CatName
       If oCatEncours.Add <> 0 Then
-        Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
-        Runtime.InteropServices.Marshal.ReleaseComObject(oCatEncours)
+        SBOTools.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oCatEncours)
         Return -1
       End If
       ' Add does not return the new key here, so the category is read back by name to get its
       ' CategoryId.
       oRset.DoQuery("SELECT ""CategoryId"" FROM ""OQCN"" WHERE ""CatName""='" & StrClean(CatName, False) & "'")
       If oRset.EoF Then
-        Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
-        Runtime.InteropServices.Marshal.ReleaseComObject(oCatEncours)
+        SBOTools.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oCatEncours)
         Return -1
       End If
-      Runtime.InteropServices.Marshal.ReleaseComObject(oCatEncours)
+      SBOTools.ReleaseComObject(oCatEncours)
     End If
     CategoryId = oRset.Fields.Item("CategoryId").Value
     oQREncours = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserQueries)
@@ -73,15 +73,15 @@ Partial Public Class SBOTools
     End If
 
     If resultatLog <> 0 Then
-      Runtime.InteropServices.Marshal.ReleaseComObject(oQREncours)
-      Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+      SBOTools.ReleaseComObject(oQREncours)
+      SBOTools.ReleaseComObject(oRset)
       Return -1
     Else
       ' The key is read again by name so the same path works after both Add and Update.
       oRset.DoQuery("SELECT ""IntrnalKey"" FROM ""OUQR"" WHERE ""QCategory""=" & CategoryId.ToString & " AND ""QName""='" & StrClean(QueryName, False) & "'")
       If oRset.EoF Then
-        Runtime.InteropServices.Marshal.ReleaseComObject(oQREncours)
-        Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oQREncours)
+        SBOTools.ReleaseComObject(oRset)
         Return -1
       End If
       QueryID = oRset.Fields.Item("IntrnalKey").Value
@@ -132,17 +132,17 @@ Partial Public Class SBOTools
           End If
         End If
         If resultatLog <> 0 Then
-          Runtime.InteropServices.Marshal.ReleaseComObject(oQREncours)
-          Runtime.InteropServices.Marshal.ReleaseComObject(oCFLs)
-          Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+          SBOTools.ReleaseComObject(oQREncours)
+          SBOTools.ReleaseComObject(oCFLs)
+          SBOTools.ReleaseComObject(oRset)
           Return -1
         Else
-          Runtime.InteropServices.Marshal.ReleaseComObject(oCFLs)
+          SBOTools.ReleaseComObject(oCFLs)
         End If
       End If
     End If
-    Runtime.InteropServices.Marshal.ReleaseComObject(oQREncours)
-    Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+    SBOTools.ReleaseComObject(oQREncours)
+    SBOTools.ReleaseComObject(oRset)
     Return 0
   End Function
 
@@ -215,14 +215,14 @@ Partial Public Class SBOTools
         ' TblNum used elsewhere while TblNum stays below 1000.
         oAccEncours.UserPermissionForms.FormType = "11" & oRset.Fields.Item("TblNum").Value.ToString.PadLeft(3, "0"c)
         oAccEncours.Options = CType(0, SAPbobsCOM.BoUPTOptions)
-        Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oRset)
         Return oAccEncours.Add
       Else
-        Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+        SBOTools.ReleaseComObject(oRset)
         Return 0
       End If
     Else
-      Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+      SBOTools.ReleaseComObject(oRset)
       Return -1
     End If
   End Function
@@ -240,7 +240,7 @@ Partial Public Class SBOTools
     ' The numeric BoPermission value is turned into its valid-value string. GetAuth returns the
     ' enum itself instead.
     HasAuth = oSBObob.ConvertEnumValueToValidValue("BoPermission", oRset.Fields.Item(0).Value)
-    Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+    SBOTools.ReleaseComObject(oRset)
   End Function
 
   ''' <summary>
@@ -254,7 +254,7 @@ Partial Public Class SBOTools
     oSBObob = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoBridge)
     oRset = oSBObob.GetSystemPermission(SBOcomp.UserName, PermKey)
     GetAuth = CType(oRset.Fields.Item(0).Value, SAPbobsCOM.BoPermission)
-    Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+    SBOTools.ReleaseComObject(oRset)
   End Function
 
   ''' <summary>
@@ -275,7 +275,7 @@ Partial Public Class SBOTools
       ' A table that does not exist is reported as "N", the same as no access.
       HasAuthOnUDT = "N"
     End If
-    Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+    SBOTools.ReleaseComObject(oRset)
   End Function
 
   ''' <summary>
@@ -291,11 +291,11 @@ Partial Public Class SBOTools
     oRset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
     oRset.DoQuery("SELECT CAST(11000+""TblNum"" AS VARCHAR(5)) AS ""FormID"" FROM ""OUTB"" WHERE ""TableName""='" & StrClean(UserTable, False) & "'")
     If oRset.EoF Then
-      Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+      SBOTools.ReleaseComObject(oRset)
       Throw New Exception("Table utilisateur '" & pUserTable & "' inexistante")
     Else
       GetUserTableFormID = oRset.Fields.Item(0).Value
-      Runtime.InteropServices.Marshal.ReleaseComObject(oRset)
+      SBOTools.ReleaseComObject(oRset)
     End If
   End Function
 

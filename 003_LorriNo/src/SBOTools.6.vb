@@ -375,10 +375,10 @@ Partial Public Class SBOTools
                         If Not oUfSource Is Nothing Then
                             ' Both Field wrappers are released on every pass, so each field's COM
                             ' references are freed before the next one is fetched.
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUfSource)
+                            SBOTools.ReleaseComObject(oUfSource)
                         End If
                         If Not oUfDest Is Nothing Then
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUfDest)
+                            SBOTools.ReleaseComObject(oUfDest)
                         End If
                     Else
                         ' With ModifOnlyOne, the line loop stops at the start of the line after

@@ -280,8 +280,8 @@ Partial Public Class SBOTools
         If oCS.GetByKey(pContractID) = False Then
             LastErrorNum = -1
             LastErrorString = "Contrat N°" & pContractID.ToString & " introuvable ou inaccessible"
-            Runtime.InteropServices.Marshal.ReleaseComObject(rssCS)
-            Runtime.InteropServices.Marshal.ReleaseComObject(oCS)
+            SBOTools.ReleaseComObject(rssCS)
+            SBOTools.ReleaseComObject(oCS)
             Return False
         End If
 
@@ -289,8 +289,8 @@ Partial Public Class SBOTools
         ' recorded for them.
         If oCS.ContractType = SAPbobsCOM.BoContractTypes.ct_ItemGroup Or oCS.ContractType = SAPbobsCOM.BoContractTypes.ct_Customer Then
             AddLog("SBOTools:UnLinkServiceContract(" & pContractID.ToString & ") : Contrat déjà de type groupe d'article ou client ; délinkage inutile", IXVINOR_LogType.EXECUTE)
-            Runtime.InteropServices.Marshal.ReleaseComObject(rssCS)
-            Runtime.InteropServices.Marshal.ReleaseComObject(oCS)
+            SBOTools.ReleaseComObject(rssCS)
+            SBOTools.ReleaseComObject(oCS)
             Return True
         End If
 
@@ -340,8 +340,8 @@ Partial Public Class SBOTools
             rssCS.DoQuery("DELETE FROM ""CTR1"" WHERE ""ContractID""=" & CInt(pContractID).ToString & " and Line>1")
             AddLog("SBOTools:UnLinkServiceContract(" & pContractID.ToString & ") Ok", IXVINOR_LogType.EXECUTE)
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(rssCS)
-            Runtime.InteropServices.Marshal.ReleaseComObject(oCS)
+            SBOTools.ReleaseComObject(rssCS)
+            SBOTools.ReleaseComObject(oCS)
             Return True
         Else
             ' Overwrites LastErrorNum and LastErrorString with the DI API error from the failed
@@ -350,8 +350,8 @@ Partial Public Class SBOTools
             LastErrorSource = "UnLinkServiceContract"
             AddLog("SBOTools:UnLinkServiceContract(" & pContractID.ToString & ") FAILED : " & LastErrorString, IXVINOR_LogType.CRITICAL_ERROR)
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(rssCS)
-            Runtime.InteropServices.Marshal.ReleaseComObject(oCS)
+            SBOTools.ReleaseComObject(rssCS)
+            SBOTools.ReleaseComObject(oCS)
             Return False
         End If
 

@@ -153,10 +153,10 @@ Partial Public Class SBOTools
                         SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_Commit)
                     End If
                     If Not oDocTreated Is Nothing Then
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(oDocTreated)
+                        SBOTools.ReleaseComObject(oDocTreated)
                     End If
                     If Not oDocOriginal Is Nothing Then
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(oDocOriginal)
+                        SBOTools.ReleaseComObject(oDocOriginal)
                     End If
 
                     Return iRetCode

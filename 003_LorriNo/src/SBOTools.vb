@@ -46,6 +46,13 @@ Partial Public Class SBOTools
         End Set
     End Property
     ''' <summary>
+    ''' Releases a COM object of the SAP APIs. An object that is not a COM object holds nothing to release.
+    ''' </summary>
+    Public Shared Function ReleaseComObject(ByVal o As Object) As Integer
+        If Not System.Runtime.InteropServices.Marshal.IsComObject(o) Then Return 0
+        Return System.Runtime.InteropServices.Marshal.ReleaseComObject(o)
+    End Function
+    ''' <summary>
     ''' LogInDB and LogInFile choose where entries go. LogLevel is the highest level still written.
     ''' </summary>
     Public Shared LogInDB As Boolean, LogInFile As Boolean, LogLevel As Integer
@@ -69,52 +76,52 @@ Partial Public Class SBOTools
                 oUserTablesMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
                 ' Each metadata object is released right after Add, before the next one is
                 ' fetched, so only one is alive at a time.
-                oUserTablesMD.TableName = IXVINOR_SBOToolsLogTable : oUserTablesMD.TableDescription = "Logs IXVINOR_SBOTools" : oUserTablesMD.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject : RetVal = oUserTablesMD.Add() : Marshal.ReleaseComObject(oUserTablesMD)
+                oUserTablesMD.TableName = IXVINOR_SBOToolsLogTable : oUserTablesMD.TableDescription = "Logs IXVINOR_SBOTools" : oUserTablesMD.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject : RetVal = oUserTablesMD.Add() : SBOTools.ReleaseComObject(oUserTablesMD)
                 If RetVal <> 0 Then Return False                                                         ' FIN EN ERREUR
                 oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
                 ' Date and time are stored as text, in the format AddLog writes.
-                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "DateTime" : oUserFieldsMD.Description = "Date et heure" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.EditSize = 50 : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False                          ' FIN EN ERREUR
+                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "DateTime" : oUserFieldsMD.Description = "Date et heure" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.EditSize = 50 : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False                          ' FIN EN ERREUR
                 oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "Login" : oUserFieldsMD.Description = "Login SBO" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.EditSize = 30 : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False                          ' FIN EN ERREUR
+                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "Login" : oUserFieldsMD.Description = "Login SBO" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.EditSize = 30 : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False                          ' FIN EN ERREUR
                 oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "UserName" : oUserFieldsMD.Description = "Utilisateur Win" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.EditSize = 100 : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False ' FIN EN ERREUR
+                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "UserName" : oUserFieldsMD.Description = "Utilisateur Win" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.EditSize = 100 : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False ' FIN EN ERREUR
                 oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "HostName" : oUserFieldsMD.Description = "Poste" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.EditSize = 100 : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False ' FIN EN ERREUR
+                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "HostName" : oUserFieldsMD.Description = "Poste" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.EditSize = 100 : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False ' FIN EN ERREUR
                 oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "Details" : oUserFieldsMD.Description = "Details" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Memo : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD)
+                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "Details" : oUserFieldsMD.Description = "Details" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Memo : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD)
                 oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
                 If RetVal <> 0 Then Return False                             ' FIN EN ERREUR
-                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "Level" : oUserFieldsMD.Description = "Level" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Numeric : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False ' FIN EN ERREUR
+                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "Level" : oUserFieldsMD.Description = "Level" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Numeric : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False ' FIN EN ERREUR
                 oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "TypeSBO" : oUserFieldsMD.Description = "Type SBO" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.Size = 30 : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False ' FIN EN ERREUR 
+                oUserFieldsMD.TableName = IXVINOR_SBOToolsLogTable : oUserFieldsMD.Name = "TypeSBO" : oUserFieldsMD.Description = "Type SBO" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.Size = 30 : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False ' FIN EN ERREUR 
             End If
         Next
 
         'Infos log (Table pour stocker les paramètres)
         If Not UDTExists(IXVINOR_SBOTLogP) Then
             oUserTablesMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
-            oUserTablesMD.TableName = IXVINOR_SBOTLogP : oUserTablesMD.TableDescription = "Paramètres Logs IXVINOR_SBOTools" : oUserTablesMD.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject : RetVal = oUserTablesMD.Add() : Marshal.ReleaseComObject(oUserTablesMD) : If RetVal <> 0 Then Return False
+            oUserTablesMD.TableName = IXVINOR_SBOTLogP : oUserTablesMD.TableDescription = "Paramètres Logs IXVINOR_SBOTools" : oUserTablesMD.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject : RetVal = oUserTablesMD.Add() : SBOTools.ReleaseComObject(oUserTablesMD) : If RetVal <> 0 Then Return False
             oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "Username" : oUserFieldsMD.Description = "Username" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.Size = 30 : oUserFieldsMD.DefaultValue = "*" : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
+            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "Username" : oUserFieldsMD.Description = "Username" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.Size = 30 : oUserFieldsMD.DefaultValue = "*" : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
             oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "Hostname" : oUserFieldsMD.Description = "Hostname" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.Size = 30 : oUserFieldsMD.DefaultValue = "*" : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
+            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "Hostname" : oUserFieldsMD.Description = "Hostname" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.Size = 30 : oUserFieldsMD.DefaultValue = "*" : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
             oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "LogInFile" : oUserFieldsMD.Description = "LogInFile" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.Size = 1 : oUserFieldsMD.ValidValues.Value = "Y" : oUserFieldsMD.ValidValues.Description = "Yes" : oUserFieldsMD.ValidValues.Add() : oUserFieldsMD.ValidValues.Value = "N" : oUserFieldsMD.ValidValues.Description = "No" : oUserFieldsMD.ValidValues.Add() : oUserFieldsMD.ValidValues.Value = "-" : oUserFieldsMD.ValidValues.Description = "UserReg Pref." : oUserFieldsMD.DefaultValue = "-" : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
+            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "LogInFile" : oUserFieldsMD.Description = "LogInFile" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.Size = 1 : oUserFieldsMD.ValidValues.Value = "Y" : oUserFieldsMD.ValidValues.Description = "Yes" : oUserFieldsMD.ValidValues.Add() : oUserFieldsMD.ValidValues.Value = "N" : oUserFieldsMD.ValidValues.Description = "No" : oUserFieldsMD.ValidValues.Add() : oUserFieldsMD.ValidValues.Value = "-" : oUserFieldsMD.ValidValues.Description = "UserReg Pref." : oUserFieldsMD.DefaultValue = "-" : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
             oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "LogInDB" : oUserFieldsMD.Description = "LogInDB" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.ValidValues.Value = "Y" : oUserFieldsMD.ValidValues.Description = "Yes" : oUserFieldsMD.ValidValues.Add() : oUserFieldsMD.ValidValues.Value = "N" : oUserFieldsMD.ValidValues.Description = "No" : oUserFieldsMD.ValidValues.Add() : oUserFieldsMD.ValidValues.Value = "-" : oUserFieldsMD.ValidValues.Description = "UserReg Pref." : oUserFieldsMD.Size = 1 : oUserFieldsMD.DefaultValue = "-" : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
+            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "LogInDB" : oUserFieldsMD.Description = "LogInDB" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.ValidValues.Value = "Y" : oUserFieldsMD.ValidValues.Description = "Yes" : oUserFieldsMD.ValidValues.Add() : oUserFieldsMD.ValidValues.Value = "N" : oUserFieldsMD.ValidValues.Description = "No" : oUserFieldsMD.ValidValues.Add() : oUserFieldsMD.ValidValues.Value = "-" : oUserFieldsMD.ValidValues.Description = "UserReg Pref." : oUserFieldsMD.Size = 1 : oUserFieldsMD.DefaultValue = "-" : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
             oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             ' The -1 defaults, like "-" for the Y/N fields, mark a parameter row that sets no
             ' value.
-            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "LogLevel" : oUserFieldsMD.Description = "LogLevel" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Numeric : oUserFieldsMD.DefaultValue = -1 : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
+            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "LogLevel" : oUserFieldsMD.Description = "LogLevel" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Numeric : oUserFieldsMD.DefaultValue = -1 : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
             oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "LogAutoType" : oUserFieldsMD.Description = "LogAutoType" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Numeric : oUserFieldsMD.DefaultValue = -1 : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
+            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "LogAutoType" : oUserFieldsMD.Description = "LogAutoType" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Numeric : oUserFieldsMD.DefaultValue = -1 : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
             oUserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "LogFile" : oUserFieldsMD.Description = "LogFile" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.Size = 250 : oUserFieldsMD.DefaultValue = "" : RetVal = oUserFieldsMD.Add() : Marshal.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
+            oUserFieldsMD.TableName = IXVINOR_SBOTLogP : oUserFieldsMD.Name = "LogFile" : oUserFieldsMD.Description = "LogFile" : oUserFieldsMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha : oUserFieldsMD.Size = 250 : oUserFieldsMD.DefaultValue = "" : RetVal = oUserFieldsMD.Add() : SBOTools.ReleaseComObject(oUserFieldsMD) : If RetVal <> 0 Then Return False
         End If
 
         'Ménage
-        If oUserTablesMD IsNot Nothing Then Marshal.ReleaseComObject(oUserTablesMD)
-        If oUserFieldsMD IsNot Nothing Then Marshal.ReleaseComObject(oUserFieldsMD)
+        If oUserTablesMD IsNot Nothing Then SBOTools.ReleaseComObject(oUserTablesMD)
+        If oUserFieldsMD IsNot Nothing Then SBOTools.ReleaseComObject(oUserFieldsMD)
         oUserTablesMD = Nothing : oUserFieldsMD = Nothing : GC.Collect()
 
         'Proc stock
@@ -157,8 +164,8 @@ Partial Public Class SBOTools
                 End If
             End If
             ' The recordset is released both on success and in the Catch.
-            Marshal.ReleaseComObject(rset)
-        Catch ex As Exception : Marshal.ReleaseComObject(rset) : Throw ex : End Try
+            SBOTools.ReleaseComObject(rset)
+        Catch ex As Exception : SBOTools.ReleaseComObject(rset) : Throw ex : End Try
 
 
         Return True                                                                                 ' TOUT EST OK
@@ -254,8 +261,8 @@ Partial Public Class SBOTools
                 NextCode = Format(xVal(GetStr(NextCode, False)) + 1, "00000000")
             Next
             If IsB1HVersion Then rset.DoQuery("COMMIT")
-            Marshal.ReleaseComObject(rset)
-        Catch ex As Exception : Marshal.ReleaseComObject(rset) : Throw : End Try
+            SBOTools.ReleaseComObject(rset)
+        Catch ex As Exception : SBOTools.ReleaseComObject(rset) : Throw : End Try
         ' The queue is cleared only after the loop finishes. If the lock, the code lookup or the
         ' release throws, the entries stay queued for the next flush.
         logs.Clear()

@@ -57,7 +57,7 @@ Partial Public Class SBOTools
                     oForm.Items.Item("1").Click(SAPbouiCOM.BoCellClickType.ct_Regular)
                 End If
             End If
-            Marshal.ReleaseComObject(rstTemp)
+            SBOTools.ReleaseComObject(rstTemp)
         End Function
         ''' <summary>
         ''' Replaces the client's whole filter set with the one read from the file. Lines before the

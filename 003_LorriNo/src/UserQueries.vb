@@ -18,7 +18,7 @@ Partial Public Class SBOTools
                 Dim oRecordSet As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 oRecordSet.DoQuery("SELECT IntrnalKey FROM OUQR WHERE QName='" & StrClean(QueryName) & "'")
                 If oRecordSet.EoF Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecordSet)
+                    SBOTools.ReleaseComObject(oRecordSet)
                     Return -1
                 End If
                 Dim iQueryID As Integer = oRecordSet.Fields.Item("IntrnalKey").Value
@@ -62,13 +62,13 @@ Partial Public Class SBOTools
                         lErr = oFormattedSearches.Update()
                     End If
                     If lErr <> 0 Then
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(oFormattedSearches)
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecordSet)
+                        SBOTools.ReleaseComObject(oFormattedSearches)
+                        SBOTools.ReleaseComObject(oRecordSet)
                         Return -1
                     End If
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oFormattedSearches)
+                    SBOTools.ReleaseComObject(oFormattedSearches)
                 End If
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecordSet)
+                SBOTools.ReleaseComObject(oRecordSet)
                 Return 0
             End Function
             Public Shared Function GetAssignedFormatedSearchName(Form As String, Item As String, Optional Col As String = "-1") As String

@@ -242,7 +242,7 @@ Public Class XMLHelper2_TEST
         ''' </summary>
         Public Sub Dispose() Implements IDisposable.Dispose
             If oDoc IsNot Nothing Then
-                Marshal.ReleaseComObject(oDoc)
+                SBOTools.ReleaseComObject(oDoc)
                 oDoc = Nothing
             End If
         End Sub
@@ -518,7 +518,7 @@ Public Class XMLHelper2_TEST
                     "Détail=" & SBOcomp.GetLastErrorDescription)
                 End If
             End If
-            Marshal.ReleaseComObject(lDoc)
+            SBOTools.ReleaseComObject(lDoc)
         End Sub
         ''' <summary>
         ''' Aligns prices, discounts and weights of the saved document with the values the caller

@@ -199,7 +199,7 @@ Partial Public Class SBOTools
                 CodeEtatFederal = RstAdrFormat.Fields.Item("Code").Value
                 EtatFederal = RstAdrFormat.Fields.Item("Name").Value
             End If
-            Marshal.ReleaseComObject(RstAdrFormat)
+            SBOTools.ReleaseComObject(RstAdrFormat)
             RstAdrFormat = Nothing
             Return ToString(sFormat)
         End Function

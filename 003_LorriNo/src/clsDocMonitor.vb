@@ -58,7 +58,7 @@ Public Class clsDocMonitor
 
             If rc <> 0 Then _
                 Throw New Exception("Impossible de créer la table IXVINOR_DocOuverts : " & SBOcomp.GetLastErrorDescription)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTable)
+            SBOTools.ReleaseComObject(oUserTable)
             pResult = True
         End If
 
@@ -77,7 +77,7 @@ Public Class clsDocMonitor
             If rc <> 0 Then _
                 Throw New Exception("Impossible de créer le champ 'AppName' pour la table 'IXVINOR_DocOuverts' : " & SBOcomp.GetLastErrorDescription)
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+            SBOTools.ReleaseComObject(oUserField)
             pResult = True
         End If
 
@@ -94,7 +94,7 @@ Public Class clsDocMonitor
             If rc <> 0 Then _
                 Throw New Exception("Impossible de créer le champ 'HostName' pour la table 'IXVINOR_DocOuverts' : " & SBOcomp.GetLastErrorDescription)
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+            SBOTools.ReleaseComObject(oUserField)
             pResult = True
         End If
 
@@ -111,7 +111,7 @@ Public Class clsDocMonitor
             If rc <> 0 Then _
                 Throw New Exception("Impossible de créer le champ 'ProcessID' pour la table 'IXVINOR_DocOuverts' : " & SBOcomp.GetLastErrorDescription)
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+            SBOTools.ReleaseComObject(oUserField)
             pResult = True
         End If
 
@@ -128,7 +128,7 @@ Public Class clsDocMonitor
             If rc <> 0 Then _
                 Throw New Exception("Impossible de créer le champ 'LoginWin' pour la table 'IXVINOR_DocOuverts' : " & SBOcomp.GetLastErrorDescription)
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+            SBOTools.ReleaseComObject(oUserField)
             pResult = True
         End If
 
@@ -145,7 +145,7 @@ Public Class clsDocMonitor
             If rc <> 0 Then _
                 Throw New Exception("Impossible de créer le champ 'LoginSBO' pour la table 'IXVINOR_DocOuverts' : " & SBOcomp.GetLastErrorDescription)
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+            SBOTools.ReleaseComObject(oUserField)
             pResult = True
         End If
 
@@ -162,7 +162,7 @@ Public Class clsDocMonitor
             If rc <> 0 Then _
                 Throw New Exception("Impossible de créer le champ 'Series' pour la table 'IXVINOR_DocOuverts' : " & SBOcomp.GetLastErrorDescription)
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+            SBOTools.ReleaseComObject(oUserField)
             pResult = True
         End If
 
@@ -179,7 +179,7 @@ Public Class clsDocMonitor
             If rc <> 0 Then _
                 Throw New Exception("Impossible de créer le champ 'DocNum' pour la table 'IXVINOR_DocOuverts' : " & SBOcomp.GetLastErrorDescription)
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+            SBOTools.ReleaseComObject(oUserField)
             pResult = True
         End If
 
@@ -196,7 +196,7 @@ Public Class clsDocMonitor
             If rc <> 0 Then _
                 Throw New Exception("Impossible de créer le champ 'FirstSeen' pour la table 'IXVINOR_DocOuverts' : " & SBOcomp.GetLastErrorDescription)
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+            SBOTools.ReleaseComObject(oUserField)
             pResult = True
         End If
 
@@ -213,7 +213,7 @@ Public Class clsDocMonitor
             If rc <> 0 Then _
                 Throw New Exception("Impossible de créer le champ 'LastSeen' pour la table 'IXVINOR_DocOuverts' : " & SBOcomp.GetLastErrorDescription)
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserField)
+            SBOTools.ReleaseComObject(oUserField)
             pResult = True
         End If
 
@@ -276,7 +276,7 @@ Public Class clsDocMonitor
         Else
             Dim rec As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             rec.DoQuery(req)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rec)
+            SBOTools.ReleaseComObject(rec)
         End If
     End Sub
 #End Region
@@ -294,7 +294,7 @@ Public Class clsDocMonitor
         Else
             Dim rec As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             rec.DoQuery(req)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rec)
+            SBOTools.ReleaseComObject(rec)
         End If
     End Sub
 #End Region
@@ -310,7 +310,7 @@ Public Class clsDocMonitor
         Else
             Dim rec As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             rec.DoQuery(req)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rec)
+            SBOTools.ReleaseComObject(rec)
         End If
     End Sub
 #End Region
@@ -333,7 +333,7 @@ Public Class clsDocMonitor
                 If SBOcomp Is Nothing Then SBOcomp = SBOTools.SBOcomp
                 Dim rec As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 rec.DoQuery(req)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rec)
+                SBOTools.ReleaseComObject(rec)
             Catch ex As Exception
                 SBOTools.AddLog("clsDocMonitor.ClearForProcess : " & ex.Message)
             End Try
@@ -393,7 +393,7 @@ Public Class clsDocMonitor
                 End If
                 recX.MoveNext()
             End While
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(recX)
+            SBOTools.ReleaseComObject(recX)
         End If
 
     End Sub
@@ -414,7 +414,7 @@ Public Class clsDocMonitor
         Else
             Dim rec As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             rec.DoQuery(req)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rec)
+            SBOTools.ReleaseComObject(rec)
         End If
     End Sub
 #End Region

@@ -79,7 +79,7 @@ Public Class clsEcotaxe
                         ResultAction = True
                     End If
 
-                    Call System.Runtime.InteropServices.Marshal.ReleaseComObject(UDF)
+                    Call SBOTools.ReleaseComObject(UDF)
                 End If
             Else
                 'Installation des ZUs
@@ -101,7 +101,7 @@ Public Class clsEcotaxe
 
                         If UDF.Add() <> 0 Then Throw New Exception("Impossible de créer le champ 'SYMETIX_Ecotaxe" & i.ToString & "' pour la table 'OITM' : " & SBOTools.SBOcomp.GetLastErrorDescription)
 
-                        Call System.Runtime.InteropServices.Marshal.ReleaseComObject(UDF)
+                        Call SBOTools.ReleaseComObject(UDF)
                         ResultAction = True
                     End If
                 Next i
@@ -149,7 +149,7 @@ Public Class clsEcotaxe
                 ResultAction = True
             End If
 
-            Call System.Runtime.InteropServices.Marshal.ReleaseComObject(UDO)
+            Call SBOTools.ReleaseComObject(UDO)
             UDO = Nothing
 
             sName = "UDO \ Fret SAP associé"
@@ -302,7 +302,7 @@ Public Class clsEcotaxe
                     End Try
                 End If
 
-                Call System.Runtime.InteropServices.Marshal.ReleaseComObject(oGS)
+                Call SBOTools.ReleaseComObject(oGS)
             Catch ex As Exception
                 Throw New Exception("Erreur lors de la récupération des règles d'ecotaxe (ancien système vers le nouveau) : " & ex.Message, ex)
             End Try
@@ -682,9 +682,9 @@ Public Class clsEcotaxe
                     words = line.Split(New [Char]() {vbTab})
 
                     'libération de la mémoire
-                    Marshal.ReleaseComObject(oGD1)
-                    Marshal.ReleaseComObject(oGDC)
-                    Marshal.ReleaseComObject(oGD)
+                    SBOTools.ReleaseComObject(oGD1)
+                    SBOTools.ReleaseComObject(oGDC)
+                    SBOTools.ReleaseComObject(oGD)
                 Loop
             End If
         Catch ex As Exception
@@ -757,9 +757,9 @@ Public Class clsEcotaxe
                     words = line.Split(New [Char]() {vbTab})
 
                     'libération de la mémoire
-                    Marshal.ReleaseComObject(oGD1)
-                    Marshal.ReleaseComObject(oGDC)
-                    Marshal.ReleaseComObject(oGD)
+                    SBOTools.ReleaseComObject(oGD1)
+                    SBOTools.ReleaseComObject(oGDC)
+                    SBOTools.ReleaseComObject(oGD)
                 Loop
             End If
         Catch ex As Exception
@@ -867,7 +867,7 @@ Public Class clsEcotaxe
         ' otherwise None. The COM object is released on both branches.
         If Not UDO.GetByKey("SYMETIX_ECOTAXE") Then
             SBOTools.AddLog("L'UDO ""SYMETIX_ECOTAXE"" n'existe pas => vérification par présence de l'UDT ""SYMETIX_DEEE""", en_CategoryLog.InfoLogs_Low)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(UDO)
+            SBOTools.ReleaseComObject(UDO)
 
             If SBOTools.UDTExists("SYMETIX_DEEE") Then
                 SBOTools.AddLog("L'UDT ""SYMETIX_DEEE"" existe => mode de gestion = " & en_EcotaxeManagement.DEEE_SORECOP_UDT.ToString, en_CategoryLog.InfoLogs_Low)
@@ -878,7 +878,7 @@ Public Class clsEcotaxe
             End If
         Else
             SBOTools.AddLog("L'UDO ""SYMETIX_ECOTAXE"" existe => mode de gestion = " & en_EcotaxeManagement.Ecotaxe_UDO.ToString, en_CategoryLog.InfoLogs_Low)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(UDO)
+            SBOTools.ReleaseComObject(UDO)
             GetEcotaxeManagementInCompany = en_EcotaxeManagement.Ecotaxe_UDO
         End If
     End Function

@@ -365,14 +365,14 @@ Public MustInherit Class clsSBOForms
 
             Select Case Rset.RecordCount
                 Case 1
-                    Runtime.InteropServices.Marshal.ReleaseComObject(Rset)
+                    SBOTools.ReleaseComObject(Rset)
                     If KeyField = "Code" Then
                         Load(Rset.Fields.Item("Code").Value)
                     Else
                         Load(Rset.Fields.Item("U_" & KeyField).Value)
                     End If
                 Case Is > 1
-                    Runtime.InteropServices.Marshal.ReleaseComObject(Rset)
+                    SBOTools.ReleaseComObject(Rset)
                     Dim Frm As String = SBOTools.UI.Forms.LoadFromXML("frmSelect.srf", "")
                     With SBOTools.SBOforms.Item(Frm)
                         .Title = "Recherche " & MyForm.SBOForm.Title

@@ -76,13 +76,13 @@ Public Class frmEcotaxeFretApplicationCountry
                 If oUT.Add() <> 0 Then
                     MsgBox("Erreur à l'enregistrement de la ligne " & i.ToString & " : " & SBOTools.SBOcomp.GetLastErrorDescription, MsgBoxStyle.Exclamation)
                     SBOTools.SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oUT)
+                    SBOTools.ReleaseComObject(oUT)
                     Exit Sub
                 End If
             End If
         Next
         SBOTools.SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_Commit)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(oUT)
+        SBOTools.ReleaseComObject(oUT)
         Me.Close()
     End Sub
 End Class

@@ -175,22 +175,13 @@ Public NotInheritable Class ADOTools
         Dim dt As New DataTable(pTableName)
         Dim rs As ADODB.Recordset = pCn.Execute(pSQL)
         For i As Integer = 0 To rs.Fields.Count - 1
-            Dim t As Type
-            Select Case rs.Fields(i).Type
-                Case ADODB.DataTypeEnum.adInteger : t = GetType(Integer)
-                Case ADODB.DataTypeEnum.adBigInt : t = GetType(Long)
-                Case ADODB.DataTypeEnum.adDouble : t = GetType(Double)
-                Case ADODB.DataTypeEnum.adDate : t = GetType(Date)
-                Case ADODB.DataTypeEnum.adLongVarBinary : t = GetType(Byte())
-                Case Else : t = GetType(String)
-            End Select
-            dt.Columns.Add(rs.Fields(i).Name, t)
+            dt.Columns.Add(rs.Fields(i).Name, GetType(Object))
         Next
         While Not rs.EOF
             Dim row As DataRow = dt.NewRow
             For i As Integer = 0 To rs.Fields.Count - 1
                 Dim v As Object = rs.Fields(i).Value
-                row(i) = If(v Is Nothing OrElse IsDBNull(v), DBNull.Value, If(dt.Columns(i).DataType Is GetType(Date) AndAlso TypeOf v Is String, Date.Parse(CStr(v), Globalization.CultureInfo.InvariantCulture), v))
+                row(i) = If(v Is Nothing, DBNull.Value, v)
             Next
             dt.Rows.Add(row)
             rs.MoveNext()
