@@ -351,8 +351,10 @@ Public Class Item
         End Get
     End Property
 
-    ''' <summary>A click: et_CLICK, and et_ITEM_PRESSED for buttons, each before then after; a handler can cancel.</summary>
+    ''' <summary>A click: et_CLICK, and et_ITEM_PRESSED for buttons, each before then after; a handler can cancel.
+    ''' A disabled item takes no click.</summary>
     Public Sub Click(Optional ClickType As BoCellClickType = BoCellClickType.ct_Regular)
+        If Not Enabled Then Exit Sub
         Dim evs As New List(Of BoEventTypes) From {BoEventTypes.et_CLICK}
         If Type = BoFormItemTypes.it_BUTTON OrElse Type = BoFormItemTypes.it_BUTTON_COMBO Then evs.Add(BoEventTypes.et_ITEM_PRESSED)
         For Each et In evs
