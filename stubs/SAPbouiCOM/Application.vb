@@ -37,13 +37,13 @@ Public Class Application
         End Get
     End Property
 
-    ''' <summary>Starts the client, logged into the given DI company (a connected SAPbobsCOM.Company).</summary>
-    Public Shared Function Start(DICompany As Object) As Application
+    ''' <summary>Starts the client, logged into the given (connected) DI company.</summary>
+    Public Shared Function Start(DICompany As SAPbobsCOM.Company) As Application
         mRunning = New Application(DICompany)
         Return mRunning
     End Function
 
-    Private Sub New(DICompany As Object)
+    Private Sub New(DICompany As SAPbobsCOM.Company)
         Company = New Company(DICompany)
         Forms = New Forms(Me)
         Menus = New Menus(Me)
@@ -174,15 +174,26 @@ End Class
 
 ''' <summary>The client's company: the DI company it is logged into.</summary>
 Public Class Company
-    Private ReadOnly mDI As Object
+    Private ReadOnly mDI As SAPbobsCOM.Company
     Public Property EnableAlerts As Boolean = True
 
-    Friend Sub New(DICompany As Object)
+    Friend Sub New(DICompany As SAPbobsCOM.Company)
         mDI = DICompany
     End Sub
 
     Public Function GetDICompany() As Object
         Return mDI
+    End Function
+
+    ''' <summary>The context that a DI company, given this cookie, passes to SetSboLoginContext to log into the client's company.</summary>
+    Public Function GetConnectionContext(strCookie As String) As String
+        If String.IsNullOrEmpty(strCookie) Then Throw New ArgumentException("GetConnectionContext: no cookie")
+        Dim b As New System.Data.Common.DbConnectionStringBuilder
+        b("Server") = mDI.Server
+        b("CompanyDB") = mDI.CompanyDB
+        b("DbServerType") = mDI.DbServerType.ToString
+        b("UserName") = mDI.UserName
+        Return b.ConnectionString
     End Function
 
     Public ReadOnly Property UserName As String

@@ -29,6 +29,31 @@ Public Class DataTable
         Data(rowIndex)(i) = Columns.Item(i).ToValue(Value)
     End Sub
 
+    ''' <summary>Replaces the columns and rows with the result of the query, run on the client's DI company.</summary>
+    Public Sub ExecuteQuery(Query As String)
+        Dim rs As SAPbobsCOM.Recordset = CType(mForm.App.Company.GetDICompany(), SAPbobsCOM.Company).GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+        rs.DoQuery(Query)
+        Clear()
+        For i As Integer = 0 To rs.Fields.Count - 1
+            Dim t As BoFieldsType
+            Select Case rs.Fields.Item(i).Type
+                Case SAPbobsCOM.BoFieldTypes.db_Numeric : t = BoFieldsType.ft_Integer
+                Case SAPbobsCOM.BoFieldTypes.db_Float : t = BoFieldsType.ft_Float
+                Case SAPbobsCOM.BoFieldTypes.db_Date : t = BoFieldsType.ft_Date
+                Case SAPbobsCOM.BoFieldTypes.db_Memo : t = BoFieldsType.ft_Text
+                Case Else : t = BoFieldsType.ft_AlphaNumeric
+            End Select
+            Columns.Add(rs.Fields.Item(i).Name, t, If(t = BoFieldsType.ft_AlphaNumeric, 254, 0))
+        Next
+        While Not rs.EoF
+            Rows.Add()
+            For i As Integer = 0 To Columns.Count - 1
+                Data(Data.Count - 1)(i) = Columns.Item(i).ToValue(rs.Fields.Item(i).Value)
+            Next
+            rs.MoveNext()
+        End While
+    End Sub
+
     Public Sub Clear()
         Data.Clear()
         Columns.RemoveAll()
