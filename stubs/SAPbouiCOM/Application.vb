@@ -291,6 +291,13 @@ Public Class ItemEvent
     Public Property Modifiers As BoModifiersEnum
 End Class
 
+''' <summary>The item event of a choose-from-list: the rows chosen are in SelectedObjects (Nothing when none).</summary>
+Public Class ChooseFromListEvent
+    Inherits ItemEvent
+    Public Property ChooseFromListUID As String = ""
+    Public Property SelectedObjects As DataTable
+End Class
+
 Public Class MenuEvent
     Public Property MenuUID As String = ""
     Public Property BeforeAction As Boolean

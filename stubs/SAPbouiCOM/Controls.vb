@@ -46,6 +46,16 @@ Public Class EditText
         End Get
     End Property
 
+    ''' <summary>The column of the chosen object whose value a choose-from-list puts in this item.</summary>
+    Public Property ChooseFromListAlias As String
+        Get
+            Return mItem.CflAlias
+        End Get
+        Set(v As String)
+            mItem.CflAlias = v
+        End Set
+    End Property
+
     ''' <summary>Raises et_PICKER_CLICKED before, and after unless a handler cancels.</summary>
     Public Sub ClickPicker()
         Dim f As Form = mItem.Form
@@ -317,7 +327,7 @@ Public Class Matrix
     Friend Sub Apply(sp As Xml.XmlElement)
         For Each a In BatchXml.Kids(sp, "columns/action")
             For Each c In BatchXml.Kids(a, "column")
-                Columns.Add(BatchXml.Attr(c, "uid"), CType(BatchXml.Num(c, "type", BoFormItemTypes.it_EDIT), BoFormItemTypes))
+                Columns.Add(BatchXml.Attr(c, "uid"), CType(BatchXml.Num(c, "type", BoFormItemTypes.it_EDIT), BoFormItemTypes)).ChooseFromListAlias = If(BatchXml.Attr(c, "ChooseFromListAlias"), "")
             Next
         Next
     End Sub
@@ -365,6 +375,7 @@ Public Class Column
     Public ReadOnly Property Cells As Cells
     Public Property Editable As Boolean = True
     Public Property Width As Integer = 80
+    Public Property ChooseFromListAlias As String = ""
 End Class
 
 Public Class Cells

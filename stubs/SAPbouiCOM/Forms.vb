@@ -315,6 +315,7 @@ Public Class Item
     Friend ReadOnly Bind As New DataBind
     Friend ReadOnly ValidValues As New ValidValues
     Friend Caption As String = ""
+    Friend CflAlias As String = ""
     Friend ValOn As String = "Y"
     Friend ValOff As String = "N"
 
@@ -390,6 +391,7 @@ Public Class Item
         If BatchXml.Attr(x, "enabled") IsNot Nothing Then Enabled = BatchXml.Attr(x, "enabled") = "1"
         For Each sp In BatchXml.Kids(x, "specific")
             Caption = If(BatchXml.Attr(sp, "caption"), Caption)
+            CflAlias = If(BatchXml.Attr(sp, "ChooseFromListAlias"), CflAlias)
             ValOn = If(BatchXml.Attr(sp, "val_on"), ValOn)
             ValOff = If(BatchXml.Attr(sp, "val_off"), ValOff)
             For Each b In BatchXml.Kids(sp, "databind")
