@@ -47,7 +47,11 @@ Public Class Application
         Company = New Company(DICompany)
         Forms = New Forms(Me)
         Menus = New Menus(Me)
+        ' The client's main menu is a form (type 169) that stays open, so Forms.Item(0) always exists.
+        Forms.Add(MainMenuType).Visible = True
     End Sub
+
+    Friend Const MainMenuType As String = "169"
 
     Public Event ItemEvent(FormUID As String, ByRef pVal As Global.SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean)
     Public Event MenuEvent(ByRef pVal As Global.SAPbouiCOM.MenuEvent, ByRef BubbleEvent As Boolean)
@@ -70,7 +74,8 @@ Public Class Application
         Return If(MessageBoxReply <> 0, MessageBoxReply, DefaultBtn)
     End Function
 
-    ''' <summary>Setting it to True makes the client reload its metadata, which closes the open forms.</summary>
+    ''' <summary>Setting it to True makes the client reload its metadata, which closes the open forms
+    ''' but the main menu.</summary>
     Public Property MetadataAutoRefresh As Boolean
         Get
             Return mAutoRefresh
@@ -79,7 +84,7 @@ Public Class Application
             mAutoRefresh = value
             If value Then
                 For Each f In Forms.All.ToArray()
-                    f.Close()
+                    If f.TypeEx <> MainMenuType Then f.Close()
                 Next
             End If
         End Set
