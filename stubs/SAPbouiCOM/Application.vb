@@ -318,6 +318,5 @@ End Class
 Public Class ContextMenuInfo
     Public Property FormUID As String = ""
     Public Property ItemUID As String = ""
-    Public Property Row As Integer = -1
     Public Property BeforeAction As Boolean
 End Class

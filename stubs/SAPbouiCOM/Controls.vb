@@ -106,15 +106,6 @@ Public Class ButtonCombo
         mItem = it
     End Sub
 
-    Public Property Caption As String
-        Get
-            Return mItem.Caption
-        End Get
-        Set(v As String)
-            mItem.Caption = v
-        End Set
-    End Property
-
     Public ReadOnly Property ValidValues As ValidValues
         Get
             Return mItem.ValidValues
@@ -155,7 +146,7 @@ Public Class ComboBox
         End Get
     End Property
 
-    ''' <summary>Selects a valid value by its value, description or position.</summary>
+    ''' <summary>Selects a valid value by its value or its position.</summary>
     Public Sub [Select](Index As Object, Optional SearchKey As BoSearchKey = BoSearchKey.psk_ByValue)
         mItem.Value = mItem.ValidValues.Pick(Index, SearchKey).Value
     End Sub
@@ -168,6 +159,7 @@ Public Class CheckBox
         mItem = it
     End Sub
 
+    ''' <summary>Checked when its value (or its data source's) equals the val_on of its XML ("Y" by default).</summary>
     Public Property Checked As Boolean
         Get
             Return mItem.Value = mItem.ValOn
@@ -175,39 +167,6 @@ Public Class CheckBox
         Set(v As Boolean)
             mItem.Value = If(v, mItem.ValOn, mItem.ValOff)
         End Set
-    End Property
-
-    Public Property Caption As String
-        Get
-            Return mItem.Caption
-        End Get
-        Set(v As String)
-            mItem.Caption = v
-        End Set
-    End Property
-
-    Public Property ValOn As String
-        Get
-            Return mItem.ValOn
-        End Get
-        Set(v As String)
-            mItem.ValOn = v
-        End Set
-    End Property
-
-    Public Property ValOff As String
-        Get
-            Return mItem.ValOff
-        End Get
-        Set(v As String)
-            mItem.ValOff = v
-        End Set
-    End Property
-
-    Public ReadOnly Property DataBind As DataBind
-        Get
-            Return mItem.Bind
-        End Get
     End Property
 End Class
 
@@ -238,15 +197,6 @@ Public Class OptionBtn
         End Get
         Set(v As String)
             mItem.ValOn = v
-        End Set
-    End Property
-
-    Public Property Caption As String
-        Get
-            Return mItem.Caption
-        End Get
-        Set(v As String)
-            mItem.Caption = v
         End Set
     End Property
 
@@ -290,7 +240,6 @@ Public Class ValidValues
         Dim v As ValidValue
         Select Case SearchKey
             Case BoSearchKey.psk_ByValue : v = Find(CStr(Index))
-            Case BoSearchKey.psk_ByDescription : v = mList.Find(Function(x) x.Description = CStr(Index))
             Case Else : v = If(CInt(Index) >= 0 AndAlso CInt(Index) < mList.Count, mList(CInt(Index)), Nothing)
         End Select
         If v Is Nothing Then Throw New Exception("ValidValues: no valid value " & CStr(Index))
@@ -366,15 +315,11 @@ End Class
 Public Class Column
     Friend Sub New(m As Matrix, f As Form, UID As String, pType As BoFormItemTypes)
         UniqueID = UID
-        Type = pType
         Cells = New Cells(m, f, UID, pType)
     End Sub
 
     Public ReadOnly Property UniqueID As String
-    Public ReadOnly Property Type As BoFormItemTypes
     Public ReadOnly Property Cells As Cells
-    Public Property Editable As Boolean = True
-    Public Property Width As Integer = 80
     Public Property ChooseFromListAlias As String = ""
 End Class
 

@@ -185,7 +185,7 @@ Public Class DataColumn
                 If s = "" Then Return New Date
                 If s.Length = 8 AndAlso IsNumeric(s) Then Return Date.ParseExact(s, "yyyyMMdd", CultureInfo.InvariantCulture)
                 Return Date.Parse(s, CultureInfo.InvariantCulture)
-            Case BoFieldsType.ft_AlphaNumeric, BoFieldsType.ft_Text, BoFieldsType.ft_NotDefined
+            Case BoFieldsType.ft_AlphaNumeric, BoFieldsType.ft_Text
                 Return s
             Case Else
                 Return ToValue(If(s = "", 0, Double.Parse(s, CultureInfo.InvariantCulture)))

@@ -12,9 +12,6 @@ Public Enum BoEventTypes
     et_RIGHT_CLICK = 28
     et_MENU_CLICK = 32
     et_FORM_DATA_ADD = 33
-    et_FORM_DATA_UPDATE = 34
-    et_FORM_DATA_DELETE = 35
-    et_FORM_DATA_LOAD = 36
     et_PICKER_CLICKED = 37
 End Enum
 
@@ -28,11 +25,9 @@ End Enum
 Public Enum BoMessageTime
     bmt_Short = 0
     bmt_Medium = 1
-    bmt_Long = 2
 End Enum
 
 Public Enum BoStatusBarMessageType
-    smt_None = 0
     smt_Warning = 1
     smt_Error = 2
     smt_Success = 3
@@ -42,12 +37,8 @@ Public Enum BoFormItemTypes
     it_BUTTON = 4
     it_STATIC = 8
     it_EDIT = 16
-    it_FOLDER = 99
-    it_RECTANGLE = 100
     it_COMBO_BOX = 113
-    it_LINKED_BUTTON = 116
     it_PICTURE = 117
-    it_EXTEDIT = 118
     it_CHECK_BOX = 121
     it_OPTION_BUTTON = 122
     it_MATRIX = 127
@@ -70,7 +61,6 @@ Public Enum BoDataType
 End Enum
 
 Public Enum BoFieldsType
-    ft_NotDefined = 0
     ft_AlphaNumeric = 1
     ft_Integer = 2
     ft_Text = 3
@@ -119,8 +109,6 @@ End Enum
 Public Enum BoModifiersEnum
     mt_None = 0
     mt_SHIFT = 1
-    mt_CTRL = 2
-    mt_ALT = 4
 End Enum
 
 Public Enum BoOrderType
@@ -130,13 +118,11 @@ End Enum
 
 Public Enum BoCellClickType
     ct_Regular = 0
-    ct_Double = 1
 End Enum
 
 Public Enum BoSearchKey
     psk_Index = 0
     psk_ByValue = 1
-    psk_ByDescription = 2
 End Enum
 
 Public Enum BoDataTableXmlSelect
@@ -144,7 +130,6 @@ Public Enum BoDataTableXmlSelect
 End Enum
 
 Public Enum BoMenuType
-    mt_SEPERATOR = 0
     mt_STRING = 1
     mt_POPUP = 2
 End Enum

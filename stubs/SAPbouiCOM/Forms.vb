@@ -324,7 +324,7 @@ Public Class Item
         UniqueID = UID
         Type = pType
         Select Case pType
-            Case BoFormItemTypes.it_EDIT, BoFormItemTypes.it_EXTEDIT : mSpecific = New EditText(Me)
+            Case BoFormItemTypes.it_EDIT : mSpecific = New EditText(Me)
             Case BoFormItemTypes.it_STATIC : mSpecific = New StaticText(Me)
             Case BoFormItemTypes.it_BUTTON : mSpecific = New Button(Me)
             Case BoFormItemTypes.it_BUTTON_COMBO : mSpecific = New ButtonCombo(Me)

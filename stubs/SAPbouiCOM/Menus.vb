@@ -68,8 +68,7 @@ Public Class MenuItem
         UID = p.UniqueID
         [String] = p.String
         Type = p.Type
-        Enabled = p.Enabled
-        Image = p.Image
+        Enabled = True
         If p.Type = BoMenuType.mt_POPUP Then SubMenus = New Menus(pApp)
     End Sub
 
@@ -77,7 +76,6 @@ Public Class MenuItem
     Public ReadOnly Property Type As BoMenuType
     Public Property [String] As String
     Public Property Enabled As Boolean
-    Public Property Image As String
     ''' <summary>The menus under a pop-up menu; Nothing for other menus.</summary>
     Public ReadOnly Property SubMenus As Menus
 
@@ -91,6 +89,5 @@ Public Class MenuCreationParams
     Public Property [String] As String = ""
     Public Property Type As BoMenuType = BoMenuType.mt_STRING
     Public Property Position As Integer = -1
-    Public Property Enabled As Boolean = True
     Public Property Image As String = ""
 End Class
