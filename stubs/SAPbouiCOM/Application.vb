@@ -1,6 +1,7 @@
 ' Stand-in for the SAP Business One client UI API (SAPbouiCOM): the client application, its connection and events.
 ' No SAP client runs here. A driver (a test, the example) starts a plain in-memory client with
-' Application.Start(diCompany); SboGuiApi.Connect/GetApplication attach to it. Nothing is rendered.
+' Application.Start(diCompany); SboGuiApi.Connect/GetApplication attach to it. Nothing is rendered; the client
+' starts with its main menu form (type 169) open and no menus.
 ' The events reach the handlers when the driver raises them (RaiseItemEvent, RaiseMenuEvent, RaiseFormDataEvent,
 ' RaiseRightClickEvent, RaiseAppEvent) or when the client's own actions cause them (Item.Click, Form.Close,
 ' ActivateMenuItem, EditText.ClickPicker). Event filters set with SetFilter are honoured.
