@@ -379,7 +379,7 @@ Partial Public Class FrmMaster
     End Sub
 
     Private Sub cUpdateCompProd_CalculationMethod_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        gbBoM_IngredientsPrices_Disassembly.Visible = (cUpdateCompProd_CalculationMethod.Text = [Enum].GetName(GetType(B1PriceLists.en_UpdateNomenclatureProdComp_CalculationMethod), B1PriceLists.en_UpdateNomenclatureProdComp_CalculationMethod.DisassemblyManagement))
+        gbBoM_IngredientsPrices_Disassembly.Visible = (cUpdateCompProd_CalculationMethod.Text = [Enum].GetName(GetType(B1PriceLists.en_UpdateNomenclatureProdComp_CalculationMethod), B1PriceLists.en_UpdateNomenclatureProdComp_CalculationMethod.Disassembly))
     End Sub
 
     Private Sub crPurDocUnitPriceList_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)

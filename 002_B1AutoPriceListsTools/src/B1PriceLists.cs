@@ -111,7 +111,7 @@ namespace B1_AutoPriceLists_Tools
                                         // still to come are not processed.
                                         if (item.PriceList.PriceList != priceListNum)
                                         {
-                                            this.addlogs("Mise à jour SQL : La liste de prix " + this[listIndex] + " est introuvable (Recherche liste de prix)", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.Errors, pInfos, RuntimeHelpers.GetObjectValue(pMyApp));
+                                            this.addlogs("Mise à jour SQL : La liste de prix " + this.get_SQL_ListName(listIndex) + " est introuvable (Recherche liste de prix)", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.Errors, pInfos, RuntimeHelpers.GetObjectValue(pMyApp));
                                             return false;
                                         }
                                         // This runs only at file log level 6 or above. It logs the
