@@ -185,7 +185,7 @@ Partial Public Class FrmMaster
         End Try
     End Sub
 
-    Private Sub frmMaster_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmMaster_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Chargement de la Clé
         IXVINOR_GeneralServiceSettings.clsGeneralSetting.Key = B1AutoPrixAchatKey
         Me.Timer1.Start()
