@@ -124,6 +124,19 @@ Partial Public Class SBOTools
         If oUserFieldsMD IsNot Nothing Then SBOTools.ReleaseComObject(oUserFieldsMD)
         oUserTablesMD = Nothing : oUserFieldsMD = Nothing : GC.Collect()
 
+        'Paramètres : lignes "*" puis celles de l'utilisateur et du poste ; "-", -1 et "" laissent le réglage en cours
+        Dim rPrm As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+        rPrm.DoQuery("SELECT ""U_LogInFile"", ""U_LogInDB"", ""U_LogLevel"", ""U_LogAutoType"", ""U_LogFile"" FROM ""@IXVINOR_SBOTLOGP"" WHERE ""U_Username"" IN ('*','" & StrClean(SBOcomp.UserName, False) & "') AND ""U_Hostname"" IN ('*','" & StrClean(Environment.MachineName, False) & "') ORDER BY CASE WHEN ""U_Username""='*' THEN 0 ELSE 1 END, CASE WHEN ""U_Hostname""='*' THEN 0 ELSE 1 END")
+        While Not rPrm.EoF
+            If rPrm.Fields.Item(0).Value = "Y" Or rPrm.Fields.Item(0).Value = "N" Then LogInFile = (rPrm.Fields.Item(0).Value = "Y")
+            If rPrm.Fields.Item(1).Value = "Y" Or rPrm.Fields.Item(1).Value = "N" Then LogInDB = (rPrm.Fields.Item(1).Value = "Y")
+            If rPrm.Fields.Item(2).Value <> -1 Then LogLevel = rPrm.Fields.Item(2).Value
+            If rPrm.Fields.Item(3).Value <> -1 Then LogAutoType = rPrm.Fields.Item(3).Value
+            If rPrm.Fields.Item(4).Value <> "" Then LogFile = rPrm.Fields.Item(4).Value
+            rPrm.MoveNext()
+        End While
+        SBOTools.ReleaseComObject(rPrm)
+
         'Proc stock
         Dim rset As SAPbobsCOM.Recordset : rset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         Try
@@ -177,9 +190,9 @@ Partial Public Class SBOTools
     ''' <summary>
     ''' Saved copies used to restore the collections after a rollback.
     ''' </summary>
-    Public Shared colBackupLinkServiceContract As Collection : Private Shared SAVcolBackupLinkServiceContract As Collection : Public Shared InTransaction As Boolean                 'Log auto
-    Public Shared colBackupLinkCustomerEquipmentCard As Collection : Private Shared SAVcolBackupLinkCustomerEquipmentCard As Collection                               'Log auto    
-    Public Shared logs As Collection
+    Public Shared colBackupLinkServiceContract As Collection = New Collection : Private Shared SAVcolBackupLinkServiceContract As Collection : Public Shared InTransaction As Boolean                 'Log auto
+    Public Shared colBackupLinkCustomerEquipmentCard As Collection = New Collection : Private Shared SAVcolBackupLinkCustomerEquipmentCard As Collection                               'Log auto    
+    Public Shared logs As Collection = New Collection
     Public Shared Sub AddLog(ByVal pMessage As String, ByVal pLevel As Integer, ByVal Type As SAPbouiCOM.BoStatusBarMessageType)
         ' Lower levels are more important: 0 is error, 1 is warning, 3 is success. An entry is
         ' dropped when its level is above LogLevel.
@@ -227,6 +240,7 @@ Partial Public Class SBOTools
         AddLog(GetSystemInfos(), pLevel)
     End Sub
     Public Shared Sub FlushLog()
+        If logs.Count = 0 Then Exit Sub                                                            ' rien à écrire : pas de verrou sur une table peut-être absente
         Dim NextCode, Addons As String : NextCode = "00000000"
         Dim rset As SAPbobsCOM.Recordset : rset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         Try

@@ -34,6 +34,9 @@ End Class
 
 Partial Public Class UserTablesMD
     Friend Overrides Sub AddRow()
+        ' The company keeps user table names in upper case.
+        TableName = TableName.ToUpperInvariant()
+        Row("TableName") = TableName
         Row("TblNum") = CInt(Comp.Run("SELECT IFNULL(MAX(""TblNum""),0)+1 FROM OUTB").Rows(0)(0))
         MyBase.AddRow()
         Dim cols As String
@@ -78,6 +81,9 @@ Partial Public Class UserFieldsMD
     End Function
 
     Friend Overrides Sub AddRow()
+        ' The fields of a user table are kept under "@NAME", however the caller wrote its name.
+        Dim udt As String = TableName.TrimStart("@"c).ToUpperInvariant()
+        If Comp.Run("SELECT 1 FROM OUTB WHERE ""TableName""=@p0", udt).Rows.Count > 0 Then TableName = "@" & udt : Row("TableID") = TableName
         If Comp.Columns(TableName).Count = 0 Then Throw New DIException(-1, "Table inexistante : " & TableName)
         If Comp.Columns(TableName).Contains("U_" & Name) Then Throw New DIException(-2035, "Le champ U_" & Name & " existe déjà dans " & TableName)
         Row("FieldID") = CInt(Comp.Run("SELECT IFNULL(MAX(""FieldID""),-1)+1 FROM CUFD WHERE ""TableID""=@p0", TableName).Rows(0)(0))

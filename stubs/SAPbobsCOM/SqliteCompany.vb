@@ -34,8 +34,13 @@ Friend Module SqliteCompany
     End Function
 
     ' The one place where the project's SQL (T-SQL / HANA) is adapted to SQLite, outside string literals:
-    ' TOP n -> LIMIT n, ISNULL -> IFNULL, GETDATE() -> the local date and time.
+    ' TOP n -> LIMIT n, ISNULL -> IFNULL, GETDATE() -> the local date and time; LOCK TABLE, COMMIT.
     Public Function Adapt(pSql As String) As String
+        ' HANA's LOCK TABLE only checks the table here (SQLite lets one writer in at a time); a COMMIT
+        ' run on its own has nothing to end, as each statement outside a transaction is committed.
+        Dim lk As Match = Regex.Match(pSql, "^\s*LOCK\s+TABLE\s+(\S+)\s+IN\s+\w+\s+MODE\s*;?\s*$", RegexOptions.IgnoreCase)
+        If lk.Success Then Return "SELECT 1 FROM " & lk.Groups(1).Value & " LIMIT 0"
+        If Regex.IsMatch(pSql, "^\s*COMMIT\s*;?\s*$", RegexOptions.IgnoreCase) Then Return "SELECT 1 LIMIT 0"
         Dim parts As String() = Regex.Split(pSql, "('(?:[^']|'')*')")
         Dim top As String = Nothing
         For i As Integer = 0 To parts.Length - 1 Step 2
