@@ -316,7 +316,7 @@ Partial Public Class SBOTools
             While fc_TCours < fCount - 1 And pSBO_Objet.UserFields.Fields.Item(fc_TCours).Name.ToString.ToUpper <> fNUDF
                 fc_TCours = fc_TCours + 1
             End While
-            Return (pSBO_Objet.UserFields.Fields.Item(fc_TCours).Name = fNUDF)
+            Return (pSBO_Objet.UserFields.Fields.Item(fc_TCours).Name.ToString.ToUpper = fNUDF)
         Else
             Return (False)
         End If

@@ -88,9 +88,16 @@ Partial Public Class UserFieldsMD
         If Comp.Columns(TableName).Contains("U_" & Name) Then Throw New DIException(-2035, "Le champ U_" & Name & " existe déjà dans " & TableName)
         Row("FieldID") = CInt(Comp.Run("SELECT IFNULL(MAX(""FieldID""),-1)+1 FROM CUFD WHERE ""TableID""=@p0", TableName).Rows(0)(0))
         If Type = BoFieldTypes.db_Alpha AndAlso EditSize = 0 Then Row("EditSize") = If(Size > 0, Size, 10)
+        ' An alphanumeric field's size in the database is its edit size.
+        If Type = BoFieldTypes.db_Alpha Then Row("SizeID") = Row("EditSize")
         MyBase.AddRow()
         Comp.Run("ALTER TABLE """ & TableName & """ ADD COLUMN ""U_" & Name & """ " & SqlType() & If(DefaultValue = "", "", " DEFAULT '" & DefaultValue.Replace("'", "''") & "'"))
         Comp.ForgetColumns()
+    End Sub
+
+    Friend Overrides Sub UpdateRow()
+        If Type = BoFieldTypes.db_Alpha Then Row("SizeID") = EditSize
+        MyBase.UpdateRow()
     End Sub
 
     Friend Overrides Sub RemoveRow()
