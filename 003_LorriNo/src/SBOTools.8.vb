@@ -89,7 +89,7 @@ Partial Public Class SBOTools
                                 Dim objvalueSource = oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectSource, Nothing)
                                 Dim objvalueDest = oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing)
                                 'Parcours IObject qui ne sont ni des properties ni des ObjectsList
-                                If Not CompareSboObjectFromAnother(objvalueSource, objvalueDest, oProperty.PropertyType.ToString.Substring("SAPbobsCOM.".Length), exclusions, ofileLog, pConcordanceSrc, pConcordanceDst) Then
+                                If Not CompareSboObjectFromAnother(objvalueSource, objvalueDest, oProperty.PropertyType.ToString.Substring("SAPbobsCOM.".Length), exclusions, ofileLog, pConcordanceSrc, pConcordanceDst, pConcordanceDstReverse) Then
                                     If ofileLog Is Nothing Then
                                         Return False
                                     Else
@@ -244,7 +244,7 @@ Partial Public Class SBOTools
                                             Dim objvalueDest = oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing)
 
                                             'Parcours IObject qui ne sont ni des properties ni des ObjectsList
-                                            If Not CompareSboObjectFromAnother(objvalueSource, objvalueDest, oProperty.PropertyType.ToString.Substring("SAPbobsCOM.".Length), exclusions, ofileLog, pConcordanceSrc, pConcordanceDst) Then
+                                            If Not CompareSboObjectFromAnother(objvalueSource, objvalueDest, oProperty.PropertyType.ToString.Substring("SAPbobsCOM.".Length), exclusions, ofileLog, pConcordanceSrc, pConcordanceDst, pConcordanceDstReverse) Then
                                                 If ofileLog Is Nothing Then
                                                     Return False
                                                 Else

@@ -59,6 +59,7 @@ End Class
 
 Public Interface IBusinessPartners
     Property CardCode As String
+    Property CardName As String
     Property CardType As BoCardTypes
     Property ContactPerson As String
     Property ShipToDefault As String
@@ -70,6 +71,7 @@ Public Interface IBusinessPartners
     Property DefaultAccount As String
     Property DefaultBranch As String
     Property BankCountry As String
+    Property Series As Integer
     ReadOnly Property ContactEmployees As ContactEmployees
     ReadOnly Property Addresses As BPAddresses
     ReadOnly Property BPBankAccounts As BPBankAccounts
@@ -81,6 +83,7 @@ Public Class BusinessPartners
     Inherits DIObject
     Implements IBusinessPartners
     Public Property CardCode As String Implements IBusinessPartners.CardCode
+    Public Property CardName As String Implements IBusinessPartners.CardName
     Public Property CardType As BoCardTypes Implements IBusinessPartners.CardType
     <Col("CntctPrsn")> Public Property ContactPerson As String Implements IBusinessPartners.ContactPerson
     <Col("ShipToDef")> Public Property ShipToDefault As String Implements IBusinessPartners.ShipToDefault
@@ -92,6 +95,7 @@ Public Class BusinessPartners
     <Col("DflAccount")> Public Property DefaultAccount As String Implements IBusinessPartners.DefaultAccount
     <Col("DflBranch")> Public Property DefaultBranch As String Implements IBusinessPartners.DefaultBranch
     <Col("BankCountr")> Public Property BankCountry As String Implements IBusinessPartners.BankCountry
+    Public Property Series As Integer Implements IBusinessPartners.Series
     Public ReadOnly Property ContactEmployees As New ContactEmployees Implements IBusinessPartners.ContactEmployees
     Public ReadOnly Property Addresses As New BPAddresses Implements IBusinessPartners.Addresses
     Public ReadOnly Property BPBankAccounts As New BPBankAccounts Implements IBusinessPartners.BPBankAccounts

@@ -1,0 +1,80 @@
+Imports LorriNo
+
+Public Class DIObjectCopyTests
+    Private Const Partners As String =
+        "INSERT INTO OCRD (CardCode, CardName, CardType, CntctPrsn, ShipToDef, PymCode, BankCode) VALUES ('C1', 'Un', 'C', 'Paul', 'LIV', 'VIR', 'BNP'), ('C2', 'Deux', 'S', '', '', '', '');" &
+        "INSERT INTO OCPR (CardCode, CntctCode, Name) VALUES ('C1', 1, 'Paul'), ('C1', 2, 'Anne');" &
+        "INSERT INTO CRD1 (CardCode, LineNum, Address, AdresType, Street, City, Country) VALUES ('C1', 0, 'LIV', 'S', '1 rue A', 'Lyon', 'FR');" &
+        "INSERT INTO OCRB (AbsEntry, CardCode, BankCode, Account) VALUES (1, 'C1', 'BNP', '123'), (2, 'C2', 'BNPP', '123');"
+
+    Private Shared Function Partner(ByVal pCode As String) As SAPbobsCOM.BusinessPartners
+        Dim bp As SAPbobsCOM.BusinessPartners = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oBusinessPartners)
+        Assert.True(bp.GetByKey(pCode))
+        Return bp
+    End Function
+
+    <Fact>
+    Public Sub UpdateCopiesAPartnerThatCompareThenFindsEqual()
+        Using c As New TestCompany(pSql:=Partners)
+            Dim excl As New ArrayList From {"CardCode", "BPCode"}
+            Dim log As New StringWriter
+            Using w As New StreamWriter(New MemoryStream)
+                Assert.False(SBOTools.CompareSboObjectFromAnother(Partner("C1"), Partner("C2"), "BusinessPartners", excl, w))
+            End Using
+            Dim bp2 As SAPbobsCOM.BusinessPartners = Partner("C2")
+            SBOTools.LastErrorNum = 0
+            SBOTools.UpdateSboObjectFromAnother(Partner("C1"), bp2, "BusinessPartners", excl)
+            Assert.Equal(0, SBOTools.LastErrorNum)
+            Assert.Equal(0, bp2.Update())
+            Assert.Equal("Lyon", c.Scalar("SELECT City FROM CRD1 WHERE CardCode = 'C2'"))
+            Assert.Equal(2L, c.Scalar("SELECT COUNT(*) FROM OCPR WHERE CardCode = 'C2'"))
+            Assert.True(SBOTools.CompareSboObjectFromAnother(Partner("C1"), Partner("C2"), "BusinessPartners", excl), SBOTools.LastErrorString)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CompareMapsCodesInsideSubObjects()
+        Using c As New TestCompany(pSql:="INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('C1', 'X', 'C'), ('C2', 'X', 'C');" &
+                                         "INSERT INTO OCRB (AbsEntry, CardCode, BankCode, Account) VALUES (1, 'C1', 'BNP', '123'), (2, 'C2', 'BNPP', '123');")
+            Dim src As New Hashtable From {{"BankCode", New Hashtable From {{"BNP", "K"}}}}
+            Dim dst As New Hashtable From {{"BankCode", New Hashtable From {{"K", "BNPP"}}}}
+            Dim rev As New Hashtable From {{"BankCode", New Hashtable From {{"BNPP", "K"}}}}
+            Assert.True(SBOTools.CompareSboObjectFromAnother(Partner("C1"), Partner("C2"), "BusinessPartners", New ArrayList From {"CardCode", "BPCode"}, Nothing, src, dst, rev))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CopiesOfContractAndEquipmentCardAreAddedAsNewOnes()
+        Using c As New TestCompany(pSql:="INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('C1', 'X', 'C');" &
+                                         "INSERT INTO OCTR (ContractID, CstmrCode, Descriptio, CntrcType, Status, StartDate, EndDate) VALUES (1, 'C1', 'Maintenance', 'S', 'A', '2024-01-01', '2024-12-31');" &
+                                         "INSERT INTO CTR1 (ContractID, Line, ItemCode, InternalSN, InsID, StartDate, EndDate) VALUES (1, 0, 'PUMP', 'SN1', 1, '2024-01-01', '2024-12-31');" &
+                                         "INSERT INTO OINS (insID, customer, itemCode, internalSN, instLction) VALUES (1, 'C1', 'PUMP', 'SN1', 'Atelier');")
+            Dim ctr As SAPbobsCOM.ServiceContracts = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oServiceContracts)
+            Assert.True(ctr.GetByKey(1))
+            Dim copy As SAPbobsCOM.ServiceContracts = SBOTools.CopyServiceContracts(ctr)
+            Assert.NotNull(copy)
+            Assert.Equal(0, copy.Add())
+            Assert.Equal("Maintenance", c.Scalar("SELECT Descriptio FROM OCTR WHERE ContractID = 2"))
+            Assert.Equal("SN1", c.Scalar("SELECT InternalSN FROM CTR1 WHERE ContractID = 2"))
+            Dim card As SAPbobsCOM.CustomerEquipmentCards = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oCustomerEquipmentCards)
+            Assert.True(card.GetByKey(1))
+            Dim cardCopy As SAPbobsCOM.CustomerEquipmentCards = SBOTools.CopyCustomerEquipmentCards(card)
+            Assert.Equal(0, cardCopy.Add())
+            Assert.Equal("Atelier", c.Scalar("SELECT instLction FROM OINS WHERE insID = 2"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CopyOfAPartnerIsAddedInAnotherCompany()
+        Using src As New TestCompany("SRC", pSql:=Partners), dst As New TestCompany("DST")
+            Dim bp As SAPbobsCOM.BusinessPartners = src.Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oBusinessPartners)
+            Assert.True(bp.GetByKey("C1"))
+            SBOTools.LastErrorNum = 0
+            Dim copy As SAPbobsCOM.BusinessPartners = SBOTools.CopyBusinessPartner(bp, src.Company, dst.Company)
+            Assert.NotNull(copy)
+            Assert.Equal(0, copy.Add())
+            Assert.Equal("Un", dst.Scalar("SELECT CardName FROM OCRD WHERE CardCode = 'C1'"))
+            Assert.Equal("Lyon", dst.Scalar("SELECT City FROM CRD1 WHERE CardCode = 'C1'"))
+        End Using
+    End Sub
+End Class
