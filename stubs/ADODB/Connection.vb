@@ -4,7 +4,10 @@
 ' Connection string (keys case-insensitive, other keys such as Provider, User ID, Password,
 ' Integrated Security are accepted and ignored):
 '   Data Source=<folder>;Initial Catalog=<database>
-' "Server" may stand for "Data Source" and "Database" for "Initial Catalog".
+' "Server" may stand for "Data Source" and "Database" for "Initial Catalog"; a HANA ODBC string's
+' ServerNode=<folder>:<port> names the folder too. As on the servers, SQL authentication (a User ID
+' or UID key without Integrated Security) is refused when the login name is empty.
+Imports System.Text.RegularExpressions
 Imports System.Data.Common
 Imports Mono.Data.Sqlite
 
@@ -57,7 +60,10 @@ Public Class Connection
         If Cn IsNot Nothing Then Throw New InvalidOperationException("La connexion est déjà ouverte.")
         Dim b As New DbConnectionStringBuilder()
         b.ConnectionString = Me.ConnectionString
-        Cn = SqliteCompany.OpenCompany(Key(b, "Data Source", "Server"), Key(b, "Initial Catalog", "Database"))
+        If Regex.IsMatch(Me.ConnectionString, "(?:^|;)\s*(?:User ID|UID)\s*=\s*(?:;|$)", RegexOptions.IgnoreCase) AndAlso Not b.ContainsKey("Integrated Security") Then Throw New InvalidOperationException("Échec de l'ouverture de session : nom de connexion vide.")
+        Dim folder As String = Key(b, "Data Source", "Server")
+        If folder = "" Then folder = Regex.Replace(Key(b, "ServerNode"), ":\d+$", "")
+        Cn = SqliteCompany.OpenCompany(folder, Key(b, "Initial Catalog", "Database"))
     End Sub
 
     Private Shared Function Key(b As DbConnectionStringBuilder, ParamArray names As String()) As String

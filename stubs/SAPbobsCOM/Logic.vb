@@ -78,6 +78,11 @@ Partial Public Class UserFieldsMD
     End Function
 
     Friend Overrides Sub AddRow()
+        ' A field of a user table may name the table without its "@".
+        If Comp.Columns(TableName).Count = 0 AndAlso Comp.Columns("@" & TableName).Count > 0 Then
+            TableName = "@" & TableName
+            Row("TableID") = TableName
+        End If
         If Comp.Columns(TableName).Count = 0 Then Throw New DIException(-1, "Table inexistante : " & TableName)
         If Comp.Columns(TableName).Contains("U_" & Name) Then Throw New DIException(-2035, "Le champ U_" & Name & " existe déjà dans " & TableName)
         Row("FieldID") = CInt(Comp.Run("SELECT IFNULL(MAX(""FieldID""),-1)+1 FROM CUFD WHERE ""TableID""=@p0", TableName).Rows(0)(0))

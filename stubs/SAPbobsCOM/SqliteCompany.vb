@@ -30,7 +30,41 @@ Friend Module SqliteCompany
         If String.IsNullOrEmpty(pDatabase) OrElse Not File.Exists(f) Then Throw New FileNotFoundException("Base de la société introuvable : " & f, f)
         Dim cn As New SqliteConnection("Data Source=" & f & ";FailIfMissing=True;Default Timeout=30")
         cn.Open()
+        For Each v As String In CatalogViews
+            Using cmd As New SqliteCommand(String.Format(v, "'" & pDatabase.Replace("'", "''") & "'"), cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        Next
         Return cn
+    End Function
+
+    ' The catalog views of SQL Server and HANA that the project's schema probes read, as temporary
+    ' views over sqlite_master ({0}: the company, which is its HANA schema).
+    Private ReadOnly CatalogViews As String() = {
+        "CREATE TEMP VIEW ""sys.objects"" AS SELECT name, CASE type WHEN 'table' THEN 'U' WHEN 'view' THEN 'V' ELSE 'TR' END AS type FROM main.sqlite_master WHERE type IN ('table','view','trigger')",
+        "CREATE TEMP VIEW ""INFORMATION_SCHEMA.TABLES"" AS SELECT name AS TABLE_NAME, CASE type WHEN 'table' THEN 'BASE TABLE' ELSE 'VIEW' END AS TABLE_TYPE FROM main.sqlite_master WHERE type IN ('table','view')",
+        "CREATE TEMP VIEW table_columns AS SELECT m.name AS TABLE_NAME, c.name AS COLUMN_NAME, rtrim(substr(c.type, 1, instr(c.type || '(', '(') - 1)) AS TYPE_NAME, " &
+            "CASE WHEN instr(c.type, '(') > 0 THEN CAST(substr(c.type, instr(c.type, '(') + 1) AS INTEGER) END AS LENGTH, " &
+            "CASE WHEN instr(c.type, ',') > 0 THEN CAST(substr(c.type, instr(c.type, ',') + 1) AS INTEGER) END AS SCALE FROM main.sqlite_master m JOIN pragma_table_info(m.name) c WHERE m.type IN ('table','view')",
+        "CREATE TEMP VIEW ""INFORMATION_SCHEMA.COLUMNS"" AS SELECT TABLE_NAME, COLUMN_NAME, lower(TYPE_NAME) AS DATA_TYPE, CASE WHEN SCALE IS NULL THEN LENGTH END AS CHARACTER_MAXIMUM_LENGTH, " &
+            "CASE WHEN SCALE IS NOT NULL THEN LENGTH END AS NUMERIC_PRECISION, SCALE AS NUMERIC_SCALE FROM table_columns",
+        "CREATE TEMP VIEW ""PUBLIC.OBJECTS"" AS SELECT {0} AS SCHEMA_NAME, name AS OBJECT_NAME, upper(type) AS OBJECT_TYPE FROM main.sqlite_master WHERE type IN ('table','view','trigger')",
+        "CREATE TEMP VIEW ""PUBLIC.TABLES"" AS SELECT {0} AS SCHEMA_NAME, name AS TABLE_NAME FROM main.sqlite_master WHERE type = 'table'",
+        "CREATE TEMP VIEW ""PUBLIC.TABLE_COLUMNS"" AS SELECT {0} AS SCHEMA_NAME, TABLE_NAME, COLUMN_NAME, upper(TYPE_NAME) AS DATA_TYPE_NAME, LENGTH, SCALE FROM table_columns"}
+
+    ' The company file is its one database and schema: a qualifier naming it ("<db>". or "<db>"..,
+    ' as HANA and SQL Server write it) is dropped, and USE or SET SCHEMA naming it leaves nothing to
+    ' run. The catalog names read the views above; HANA's ALTER TABLE ... ADD (<column>) loses its
+    ' parentheses.
+    Public Function AdaptToCompany(pSql As String, pDatabase As String) As String
+        Dim own As String = "(?:""" & Regex.Escape(pDatabase) & """|\[" & Regex.Escape(pDatabase) & "\])"
+        If Regex.IsMatch(pSql, "^\s*(?:USE|SET\s+SCHEMA)\s+(?:" & own & "|" & Regex.Escape(pDatabase) & ")\s*;?\s*$", RegexOptions.IgnoreCase) Then Return ""
+        Dim parts As String() = Regex.Split(pSql, "('(?:[^']|'')*')")
+        For i As Integer = 0 To parts.Length - 1 Step 2
+            parts(i) = Regex.Replace(parts(i), own & "\s*\.\.?", "", RegexOptions.IgnoreCase)
+            parts(i) = Regex.Replace(parts(i), "\b(sys\.objects|INFORMATION_SCHEMA\.(?:TABLES|COLUMNS)|PUBLIC\.(?:OBJECTS|TABLES|TABLE_COLUMNS))\b", """$1""", RegexOptions.IgnoreCase)
+        Next
+        Return Regex.Replace(String.Join("", parts), "^(\s*ALTER\s+TABLE\s+.+?\s+ADD)\s*\(\s*(.*)\)\s*$", "$1 $2", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
     End Function
 
     ' The one place where the project's SQL (T-SQL / HANA) is adapted to SQLite, outside string literals:
@@ -62,7 +96,9 @@ Friend Module SqliteCompany
     ' Runs pSql (adapted) with the values @p0, @p1... and reads its rows.
     Public Function Run(pCn As SqliteConnection, pSql As String, pTrans As SqliteTransaction, ParamArray pValues As Object()) As SqlResult
         Dim res As New SqlResult
-        Using cmd As New SqliteCommand(Adapt(pSql), pCn, pTrans)
+        Dim sql As String = AdaptToCompany(Adapt(pSql), pCn.DataSource)
+        If sql = "" Then Return res
+        Using cmd As New SqliteCommand(sql, pCn, pTrans)
             For i As Integer = 0 To pValues.Length - 1
                 Dim v As Object = If(pValues(i), DBNull.Value)
                 If TypeOf v Is Date Then v = DateText(CDate(v))
