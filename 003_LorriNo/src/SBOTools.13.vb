@@ -111,7 +111,7 @@ Partial Public Class SBOTools
         Dim UDFMD As SAPbobsCOM.UserFieldsMD
         Dim tmp As String
 
-        tmp = "IXVINOR_B1A_PARAMS"
+        tmp = "IXVINOR_SBO_READPARAMS"
         If UDTExists(tmp) = False Then
             UDTMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
             UDTMD.TableName = tmp
