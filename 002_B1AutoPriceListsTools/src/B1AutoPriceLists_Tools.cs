@@ -98,12 +98,14 @@ namespace B1_AutoPriceLists_Tools
 
         /// <summary>
         /// Installs in the company what the add-on needs and it lacks: the table of the instances'
-        /// settings and the item flag U_IXVINOR_B1APL_TOUPD, from B1AutoPriceLists.o1umd.
+        /// settings and the item flag U_IXVINOR_B1APL_TOUPD, from B1AutoPriceLists.o1umd. True once
+        /// the company holds them; an install that fails throws.
         /// </summary>
         public static bool CheckInstall_UMD(string pDBName)
         {
             LorriNo.SBOTools.SBOcomp = GetConnection(pDBName, null);
-            return LorriNo.SBOTools.CheckInstall(IXVINOR_ClassLib.Objets.AppPath(true) + "B1AutoPriceLists.o1umd", false, false, false, false, null, null);
+            LorriNo.SBOTools.CheckInstall(IXVINOR_ClassLib.Objets.AppPath(true) + "B1AutoPriceLists.o1umd", false, false, false, false, null, null);
+            return true;
         }
 
         /// <summary>

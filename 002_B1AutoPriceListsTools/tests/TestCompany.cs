@@ -25,7 +25,7 @@ public sealed class TestCompany : IDisposable
         string password = Objets.StrCrypt("", clsGeneralSetting.Key);
         Objets.GlobalSaveSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings",
             "<GeneralSetting LogFile=\"" + Path.Combine(Folder, "Log.txt") + "\" LogInFileLevel=\"6\"><DB name=\"" + pName + "\" Server=\"" + Folder + "\" CompanyDB=\"" + pName
-            + "\" DbServerType=\"" + pServerType + "\" UserName=\"manager\" DbPassword=\"" + password + "\" Password=\"" + password + "\" S_SERVEUR_Password=\"" + password + "\" /></GeneralSetting>", null);
+            + "\" DbServerType=\"" + pServerType + "\" UserName=\"manager\" DbUserName=\"sa\" DbPassword=\"" + password + "\" Password=\"" + password + "\" S_SERVEUR_Password=\"" + password + "\" /></GeneralSetting>", null);
         B1AutoPriceLists_Tools.Settings(true);
         B1AutoPriceLists_Tools._Logger = null;
         LorriNo.LicenseLib.Options = "";

@@ -277,15 +277,19 @@ Public Class Recordset
     End Sub
 
     ' <BOM><BO><AdmInfo><Object>oRecordset</Object></AdmInfo><Recordset><row>columns...</row></Recordset></BO></BOM>
+    ' A recordset without rows gives one row of empty columns, as a DI object at its end does.
     Public Function GetAsXML() As String
         Dim doc As New XmlDocument()
         Dim bo As XmlElement = DIObject.NewBO(doc, "oRecordset")
         Dim sect As XmlElement = doc.CreateElement("Recordset")
         bo.AppendChild(sect)
-        For Each r As Object() In Res.Rows
+        For Each r As Object() In If(Res.Rows.Count = 0, {New Object(Res.Names.Count - 1) {}}.ToList, Res.Rows)
             Dim row As XmlElement = doc.CreateElement("row")
             For i As Integer = 0 To Res.Names.Count - 1
-                row.AppendChild(doc.CreateElement(XmlConvert.EncodeName(Res.Names(i)))).InnerText = DIObject.ToXmlText(r(i))
+                Dim col As XmlElement = doc.CreateElement(XmlConvert.EncodeName(Res.Names(i)))
+                col.InnerText = DIObject.ToXmlText(r(i))
+                col.IsEmpty = False
+                row.AppendChild(col)
             Next
             sect.AppendChild(row)
         Next
