@@ -201,6 +201,11 @@ End Enum
 
 Public Enum ServiceTypes
     SeriesService = 1
+    BatchNumberDetailsService = 2
+End Enum
+
+Public Enum BatchNumberDetailsServiceDataInterfaces
+    bndsBatchNumberDetailParams = 0
 End Enum
 
 Public Enum SeriesServiceDataInterfaces

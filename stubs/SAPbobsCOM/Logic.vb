@@ -1,6 +1,6 @@
 ' Stand-in for the SAP Business One DI API over a SQLite company file: what some objects do beyond
 ' keeping their rows (documents, user metadata that changes the company's tables, user tables) and
-' the services (company service, series, UDO general services, SBObob bridge).
+' the services (company service, series, batch details, UDO general services, SBObob bridge).
 Imports System.Globalization
 Imports System.Reflection
 
@@ -148,6 +148,7 @@ Public Class CompanyService
     End Sub
 
     Public Function GetBusinessService(ByVal serviceCode As ServiceTypes) As Object
+        If serviceCode = ServiceTypes.BatchNumberDetailsService Then Return New BatchNumberDetailsService(Comp)
         Return New SeriesService(Comp)
     End Function
 
@@ -173,6 +174,61 @@ Public Class SeriesService
         Dim r As SqlResult = Comp.Run("SELECT ""DfltSeries"" FROM ONNM WHERE ""ObjectCode""=@p0", pDocumentTypeParams.Document)
         If r.Rows.Count = 0 Then Throw New ArgumentException("Type de document sans numérotation : " & pDocumentTypeParams.Document)
         Return New Series With {.Series = Convert.ToInt32(r.Rows(0)(0))}
+    End Function
+End Class
+
+' The details of the batches (OBTN, by AbsEntry): their user fields are read and written here.
+Public Class BatchNumberDetailsService
+    Private ReadOnly Comp As Company
+
+    Friend Sub New(pComp As Company)
+        Comp = pComp
+    End Sub
+
+    Public Function GetDataInterface(ByVal [Interface] As BatchNumberDetailsServiceDataInterfaces) As Object
+        Return New BatchNumberDetailParams
+    End Function
+
+    Public Function [Get](ByVal BatchNumberDetailParams As BatchNumberDetailParams) As BatchNumberDetail
+        Dim d As New BatchNumberDetail()
+        d.Attach(Comp)
+        If Not d.GetByKey(BatchNumberDetailParams.DocEntry) Then Throw New InvalidOperationException(Comp.GetLastErrorDescription())
+        Return d
+    End Function
+
+    Public Sub Update(ByVal BatchNumberDetail As BatchNumberDetail)
+        If BatchNumberDetail.Update() <> 0 Then Throw New InvalidOperationException(Comp.GetLastErrorDescription())
+    End Sub
+End Class
+
+Public Class BatchNumberDetailParams
+    Public Property DocEntry As Integer
+End Class
+
+Public Interface IBatchNumberDetail
+    ReadOnly Property DocEntry As Integer
+    ReadOnly Property UserFields As Fields
+End Interface
+
+Public Class BatchNumberDetail
+    Inherits DIObject
+    Implements IBatchNumberDetail
+    <Col("AbsEntry")> Public ReadOnly Property DocEntry As Integer Implements IBatchNumberDetail.DocEntry
+
+    Friend Sub New()
+        MyBase.New("OBTN", "AbsEntry")
+    End Sub
+
+    ' A service's data gives its user fields by UserFields.Item(name).
+    Public ReadOnly Property UserFields As Fields Implements IBatchNumberDetail.UserFields
+        Get
+            Return New UserFields(Me).Fields
+        End Get
+    End Property
+
+    ' The object type of batch details (10000044), which BoObjectTypes does not list.
+    Friend Overrides Function TypeCode() As BoObjectTypes
+        Return CType(10000044, BoObjectTypes)
     End Function
 End Class
 
@@ -260,6 +316,21 @@ Public Class SBObob
     Private Function Result(pSql As String, ParamArray pValues As Object()) As Recordset
         Dim rs As New Recordset(Comp)
         rs.Res = Comp.Run(pSql, pValues)
+        Return rs
+    End Function
+
+    Public Function GetLocalCurrency() As Recordset
+        Return Result("SELECT ""MainCurncy"" FROM OADM")
+    End Function
+
+    Public Function GetSystemCurrency() As Recordset
+        Return Result("SELECT ""SysCurrncy"" FROM OADM")
+    End Function
+
+    ' The rate of a currency at a date (ORTT: local currency for one unit); an error when none is set.
+    Public Function GetCurrencyRate(ByVal Currency As String, ByVal RateDate As Date) As Recordset
+        Dim rs As Recordset = Result("SELECT ""Rate"" FROM ORTT WHERE ""Currency""=@p0 AND ""RateDate""=@p1", Currency, RateDate.Date)
+        If rs.EoF Then Throw New InvalidOperationException("Taux de change de " & Currency & " au " & RateDate.ToShortDateString() & " non défini")
         Return rs
     End Function
 

@@ -559,6 +559,7 @@ Public Interface IDocument_Lines
     Property UnitPrice As Double
     Property DiscountPercent As Double
     Property LineTotal As Double
+    Property Currency As String
     Property Weight1 As Double
     Property TreeType As BoItemTreeTypes
     ReadOnly Property VisualOrder As Integer
@@ -583,6 +584,7 @@ Public Class Document_Lines
     <Col("PriceBefDi")> Public Property UnitPrice As Double Implements IDocument_Lines.UnitPrice
     <Col("DiscPrcnt")> Public Property DiscountPercent As Double Implements IDocument_Lines.DiscountPercent
     Public Property LineTotal As Double Implements IDocument_Lines.LineTotal
+    Public Property Currency As String Implements IDocument_Lines.Currency
     Public Property Weight1 As Double Implements IDocument_Lines.Weight1
     Public Property TreeType As BoItemTreeTypes Implements IDocument_Lines.TreeType
     <Col("VisOrder")> Public ReadOnly Property VisualOrder As Integer Implements IDocument_Lines.VisualOrder

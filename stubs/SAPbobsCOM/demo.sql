@@ -1,6 +1,6 @@
 -- Stand-in for the SAP Business One DI API: a small demo company, loaded after company.sql:
 --   cat company.sql demo.sql | sqlite3 <folder>/<CompanyDB>.sqlite
-INSERT INTO OADM VALUES ('Démo', 'EUR', ',', ' ', 2, 2, 4, 3, 2, 3, 'N');
+INSERT INTO OADM VALUES ('Démo', 'EUR', ',', ' ', 2, 2, 4, 3, 2, 3, 'N', 'EUR');
 INSERT INTO OUSR VALUES (1, 'manager', 'Gestionnaire', 'Y'), (2, 'vendeur', 'Vendeur', 'N');
 INSERT INTO OCRN VALUES ('EUR', 'Euro'), ('USD', 'Dollar US'), ('GBP', 'Livre sterling'), ('CHF', 'Franc suisse');
 INSERT INTO OPLN VALUES (1, 'Prix de revient'), (2, 'Prix de vente'), (3, 'Prix revendeurs');
