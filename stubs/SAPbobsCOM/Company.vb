@@ -5,6 +5,7 @@ Imports System.Xml
 Imports Mono.Data.Sqlite
 
 Public Class Company
+    Inherits MarshalByRefObject ' other application domains (extensions) reach it by reference, as they reach the COM object
     Public Property Server As String = ""
     Public Property CompanyDB As String = ""
     Public Property UserName As String = ""

@@ -26,6 +26,7 @@ Public Class SboGuiApiClass
 End Class
 
 Public Class Application
+    Inherits MarshalByRefObject ' other application domains (extensions) reach it by reference, as they reach the COM object
     Private Shared mRunning As Application
     Private mFilters As New EventFilters
     Private mBatchResult As String = ""
