@@ -283,7 +283,8 @@ Public Class Recordset
         Dim bo As XmlElement = DIObject.NewBO(doc, "oRecordset")
         Dim sect As XmlElement = doc.CreateElement("Recordset")
         bo.AppendChild(sect)
-        For Each r As Object() In Res.Rows
+        ' An empty recordset shows its columns in one empty row: its caller reads the columns of a WHERE 1=2 query there.
+        For Each r As Object() In If(Res.Rows.Count > 0, Res.Rows, New List(Of Object()) From {New Object(Res.Names.Count - 1) {}})
             Dim row As XmlElement = doc.CreateElement("row")
             For i As Integer = 0 To Res.Names.Count - 1
                 row.AppendChild(doc.CreateElement(XmlConvert.EncodeName(Res.Names(i)))).InnerText = DIObject.ToXmlText(r(i))
