@@ -109,6 +109,9 @@ Public Class ConnectionTests
         SBOTools.ADO.ADOcnSBO = Nothing
         For Each root As Microsoft.Win32.RegistryKey In {Microsoft.Win32.Registry.CurrentUser, Microsoft.Win32.Registry.LocalMachine}
             root.DeleteSubKeyTree("Software\LorriNo\AuthSQL", False)
+            Using k As Microsoft.Win32.RegistryKey = root.OpenSubKey("Software\LorriNo")
+                If k IsNot Nothing AndAlso k.SubKeyCount + k.ValueCount = 0 Then root.DeleteSubKey("Software\LorriNo")
+            End Using
         Next
     End Sub
 End Class
