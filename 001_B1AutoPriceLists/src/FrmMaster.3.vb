@@ -95,7 +95,7 @@ Partial Public Class FrmMaster
         End If
     End Sub
 
-    Private Sub chUpdateBasePriceNom_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chUpdateBasePriceNom.CheckedChanged
+    Private Sub chUpdateBasePriceNom_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chUpdateBasePriceNom.CheckedChanged, chUpdateBasePriceNomVte.CheckedChanged
         If CType(sender, CheckBox).Name = chUpdateBasePriceNom.Name Then
             cBasePriceListNom.Enabled = chUpdateBasePriceNom.Checked
             cPriceListNom.Enabled = chUpdateBasePriceNom.Checked
@@ -125,7 +125,7 @@ Partial Public Class FrmMaster
         chPrecalcZU_CheckedChanged(Nothing, Nothing)
     End Sub
 
-    Private Sub chPrecalcZU_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chPrecalcZU_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chPrecalcZU.CheckedChanged
         tPrecalcZU.Enabled = chPrecalcZU.Enabled And chPrecalcZU.Checked
     End Sub
     Private Sub chUpdateSQL_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chUpdateSQL.CheckedChanged
@@ -136,7 +136,7 @@ Partial Public Class FrmMaster
         chPrecalcSQL_CheckedChanged(Nothing, Nothing)
     End Sub
 
-    Private Sub chPrecalcSQL_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chPrecalcSQL_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chPrecalcSQL.CheckedChanged
         tPrecalcSQL.Enabled = chPrecalcSQL.Enabled And chPrecalcSQL.Checked
     End Sub
 
@@ -289,11 +289,11 @@ Partial Public Class FrmMaster
         End Try
     End Sub
 
-    Private Sub lPriceSQL_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles lPriceZU.DataError
+    Private Sub lPriceSQL_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles lPriceSQL.DataError
         'Rien a faire, juste empecher le pop up d'erreur système!
     End Sub
 
-    Private Sub chUpdateLots_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chUpdateLots_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chUpdateLots.CheckedChanged
         lPriceLots.Enabled = chUpdateLots.Checked
         chPrecalcLots.Enabled = chUpdateLots.Checked
         bImportPackageLots.Enabled = chUpdateLots.Checked
@@ -301,18 +301,18 @@ Partial Public Class FrmMaster
         chPrecalcLots_CheckedChanged(Nothing, Nothing)
     End Sub
 
-    Private Sub chPrecalcLots_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chPrecalcLots_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chPrecalcLots.CheckedChanged
         tPrecalcLots.Enabled = chPrecalcLots.Enabled And chPrecalcLots.Checked
     End Sub
 
-    Private Sub bPlanifZuLots_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub bPlanifZuLots_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bPlanifZuLots.Click
         If cSociete.Text <> "" Then
             Dim cls As New IXVINOR_ClassLib.clsPlanifTools("B1AutoPriceLists", "ConfigPlanifLots", cSociete.Text & IIf(cInstance.SelectedValue <> 0, "-" & cInstance.SelectedValue.ToString, ""), False, False)
             cls.ShowParamsWindows()
         End If
     End Sub
 
-    Private Sub bExecZULots_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub bExecZULots_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bExecZULots.Click
         'Execute l'actualisation des tarifs
         Try
             Dim _B1Param As B1PriceLists = B1PriceLists.LoadFromUDT(cSociete.Text, CInt(cInstance.SelectedValue), Nothing)
@@ -362,31 +362,31 @@ Partial Public Class FrmMaster
             MsgBox("Exception lors de l'import du paramétrage : " & ex.Message)
         End Try
     End Sub
-    Private Sub chUpdateCompPrice_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chUpdateCompPrice_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chUpdateCompPrice.CheckedChanged
         chUpdateCompAss.Enabled = chUpdateCompPrice.Checked
         chUpdateCompProd.Enabled = chUpdateCompPrice.Checked
         chUpdateCompVentes.Enabled = chUpdateCompPrice.Checked
         chUpdateCompModel.Enabled = chUpdateCompPrice.Checked
     End Sub
 
-    Private Sub crListe_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub crListe_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles crListe.CheckedChanged, crRequete.CheckedChanged
         pQuery.Visible = crRequete.Checked
         pListe.Visible = crListe.Checked
     End Sub
 
-    Private Sub chUpdateCompDisassembly_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chUpdateCompDisassembly_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chUpdateCompProd.CheckedChanged
         gbBoM_IngredientsPrices_Production.Enabled = chUpdateCompProd.Checked
     End Sub
 
-    Private Sub cUpdateCompProd_CalculationMethod_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cUpdateCompProd_CalculationMethod_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cUpdateCompProd_CalculationMethod.SelectedIndexChanged
         gbBoM_IngredientsPrices_Disassembly.Visible = (cUpdateCompProd_CalculationMethod.Text = [Enum].GetName(GetType(B1PriceLists.en_UpdateNomenclatureProdComp_CalculationMethod), B1PriceLists.en_UpdateNomenclatureProdComp_CalculationMethod.Disassembly))
     End Sub
 
-    Private Sub crPurDocUnitPriceList_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub crPurDocUnitPriceList_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles crPurDocUnitPriceList.CheckedChanged, crPurDocUnitPriceRequete.CheckedChanged
         pPurDocUnitPriceList.Visible = crPurDocUnitPriceList.Checked
         pPurDocUnitPriceRequete.Visible = crPurDocUnitPriceRequete.Checked
     End Sub
-    Private Sub crSalesDocUnitPriceList_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub crSalesDocUnitPriceList_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles crSalesDocUnitPriceList.CheckedChanged, crSalesDocUnitPriceRequete.CheckedChanged
         pSalesDocUnitPriceList.Visible = crSalesDocUnitPriceList.Checked
         pSalesDocUnitPriceRequete.Visible = crSalesDocUnitPriceRequete.Checked
     End Sub

@@ -55,14 +55,120 @@ Public Class FrmMasterTests
                 Assert.False(f.chUpdateSQL.Checked)
                 Assert.True(B1PriceLists.LoadFromUDT(c.Name, 1, Nothing).UpdatePricesFromSQL)
                 Assert.Equal({"instance 1", "standard"}, {Objets.GlobalGetSetting(B1AutoPriceLists_Tools.AppName, "ConfigPlanifDoc", c.Name), Objets.GlobalGetSetting(B1AutoPriceLists_Tools.AppName, "ConfigPlanifDoc", c.Name & "-1")})
+
+                f.bDelete.PerformClick()
+                Assert.Contains("Impossible de supprimer l'instance standard si des instances supplémentaires existes", boxes.Texts)
+                f.cInstance.SelectedValue = 1
+                f.bDelete.PerformClick()
+                Assert.Equal({0}, f.cInstance.Items.Cast(Of DataRowView).Select(Function(r) r("Code")))
             End Using
             Objets.GlobalDropSetting(B1AutoPriceLists_Tools.AppName, "ConfigPlanifDoc", c.Name)
             Objets.GlobalDropSetting(B1AutoPriceLists_Tools.AppName, "ConfigPlanifDoc", c.Name & "-1")
         End Using
     End Sub
 
+    ''' <summary>Clicks a button, showing first the tabs that hold it.</summary>
+    Private Shared Sub Click(pButton As Button)
+        Dim c As Control = pButton
+        While c IsNot Nothing
+            If TypeOf c Is TabPage Then CType(c.Parent, TabControl).SelectedTab = CType(c, TabPage)
+            c = c.Parent
+        End While
+        pButton.PerformClick()
+    End Sub
+
     ''' <summary>Opens the drop-down list of a combo, as a click on its arrow does.</summary>
     Private Shared Sub OpenList(pCombo As ComboBox)
         GetType(ComboBox).GetMethod("OnDropDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pCombo, {EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub TheServiceIsNotInstalledSoStartingItReportsTheError()
+        Using boxes As New ModalAnswers()
+            Using f As New FrmMaster
+                f.Show()
+                f.bDemarrer.PerformClick()
+                Assert.StartsWith("ERREUR :", boxes.Texts.Last)
+                Assert.True(f.bDemarrer.Enabled)
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GeneralSettingsAreEditedSavedAndListedAsCompanies()
+        Using c As New TestCompany(), boxes As New ModalAnswers()
+            boxes.Fill = Sub(dialog) CType(dialog.Controls.OfType(Of DataGridView).First.DataSource, DataTable).Rows.Add("AUTRE", c.Folder, "AUTRE")
+            Using f As New FrmMaster
+                f.Show()
+                f.ParamètresGénérauxToolStripMenuItem.PerformClick()
+                OpenList(f.cSociete)
+                Assert.Equal({c.Name, "AUTRE"}, f.cSociete.Items.Cast(Of String))
+                Assert.Equal("AUTRE", IXVINOR_GeneralServiceSettings.clsGeneralSetting.FromXML(Objets.GlobalGetSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings")).DBItem(1).CompanyDB)
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EachRunButtonRunsTheSavedSettingsOrReportsACompanyWithNone()
+        Using c As New TestCompany("INSERT INTO OPLN VALUES (1, 'Base'); INSERT INTO OITM (""ItemCode"") VALUES ('A'); INSERT INTO ITM1 VALUES ('A', 1, 1, 'EUR');"), boxes As New ModalAnswers()
+            LorriNo.LicenseLib.Options = "UPDATELIST UPDATEDOCS UPDATENOM UPDATEUNITPRICE UPDATESNLOTS"
+            Using f As New FrmMaster
+                f.Show()
+                OpenList(f.cSociete)
+                f.cSociete.SelectedItem = c.Name
+                For Each b As Button In {f.bExecDocs, f.bExecNom, f.bExecUnitPrice, f.bExecZULots}
+                    Click(b)
+                Next
+                Assert.Equal(4, boxes.Texts.Where(Function(t) t = "La société " & c.Name & " n'est pas paramétrée").Count)
+
+                c.Exec("UPDATE OITM SET ""U_IXVINOR_B1APL_TOUPD"" = 'Y'")
+                f.chUpdateSQL.Checked = True
+                f.lPriceSQL.Rows.Add("Base", "SELECT 4 AS prix, 'EUR' AS devise")
+                f.bSaveSoc.PerformClick()
+                f.cSociete.SelectedItem = Nothing
+                f.cSociete.SelectedItem = c.Name
+                Click(f.bExecListe)
+                Assert.Equal(4.0, c.Scalar("SELECT ""Price"" FROM ITM1"))
+                Assert.DoesNotContain(boxes.Texts, Function(t) t.StartsWith("Erreur(s)"))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EachScheduleButtonEditsTheScheduleOfItsSectionAndKey()
+        Using c As New TestCompany(), boxes As New ModalAnswers()
+            Using f As New FrmMaster
+                f.Show()
+                OpenList(f.cSociete)
+                f.cSociete.SelectedItem = c.Name
+                f.bSaveSoc.PerformClick()
+                f.cSociete.SelectedItem = Nothing
+                f.cSociete.SelectedItem = c.Name
+                For Each b As Button In {f.bPlanifPriceList, f.bPlanifDocs, f.bPlanifNom, f.bPlanifUnitPrice, f.bPlanifZuLots}
+                    Click(b)
+                Next
+                For Each section As String In {"ConfigPlanifList", "ConfigPlanifDoc", "ConfigPlanifNom", "ConfigPlanifUnitPrice", "ConfigPlanifLots"}
+                    Assert.Contains("Planification : " & c.Name & " (" & section & ")", boxes.Texts)
+                    Assert.StartsWith("Active=0;", Objets.GlobalGetSetting(B1AutoPriceLists_Tools.AppName, section, c.Name))
+                    Objets.GlobalDropSetting(B1AutoPriceLists_Tools.AppName, section, c.Name)
+                Next
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheLicenceWindowRefusesAndTheAboutBoxShowsTheAssembly()
+        Using boxes As New ModalAnswers()
+            Dim about As String = ""
+            boxes.Fill = Sub(dialog) If TypeOf dialog Is frmAPropos Then about = String.Join("|", {dialog.Text, CType(dialog, frmAPropos).LabelVersion.Text, CType(dialog, frmAPropos).LabelCompanyName.Text})
+            Using f As New FrmMaster
+                f.Show()
+                boxes.Texts.Clear()
+                f.LicenceToolStripMenuItem.PerformClick()
+                Assert.Equal({"Licence B1AutoPriceLists", "Veuillez vérifier votre licence B1AutoPriceLists"}, boxes.Texts)
+                f.AProposToolStripMenuItem1.PerformClick()
+                Assert.Equal("À propos de B1-AutoPriceLists|Version 1.0.0.0|Zalteren", about)
+            End Using
+        End Using
     End Sub
 End Class

@@ -71,7 +71,7 @@ Public Class clsGeneralSetting
 
 #Region "Fenêtre de paramétrage"
     ''' <summary>Editor of the connections (one row each) and of the log settings; gives the
-    ''' edited settings, Nothing when cancelled.</summary>
+    ''' edited settings, these ones unchanged when cancelled.</summary>
     ''' <param name="pReadOnly">the settings are shown only</param>
     ''' <param name="pShowSecondaryServer">the secondary server columns are shown</param>
     ''' <param name="pShowLogSettings">the log settings are shown</param>
@@ -119,7 +119,7 @@ Public Class clsGeneralSetting
             bottom.Controls.AddRange(New Control() {bOk, bCancel})
             frm.Controls.AddRange(New Control() {grid, bottom})
             frm.AcceptButton = bOk : frm.CancelButton = bCancel
-            If frm.ShowDialog() <> DialogResult.OK Then Return Nothing
+            If frm.ShowDialog() <> DialogResult.OK Then Return Me
             grid.EndEdit()
             Dim res As New clsGeneralSetting With {.LogFile = tLogFile.Text, .LogInFileLevel = (cLevel.SelectedIndex + 1).ToString}
             For Each r As DataRow In dt.Rows
