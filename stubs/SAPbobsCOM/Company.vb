@@ -282,7 +282,8 @@ Public Class Recordset
         Dim bo As XmlElement = DIObject.NewBO(doc, "oRecordset")
         Dim sect As XmlElement = doc.CreateElement("Recordset")
         bo.AppendChild(sect)
-        For Each r As Object() In Res.Rows
+        ' Without rows, one row of empty elements still names the columns.
+        For Each r As Object() In If(Res.Rows.Count = 0, New List(Of Object()) From {New Object(Res.Names.Count - 1) {}}, Res.Rows)
             Dim row As XmlElement = doc.CreateElement("row")
             For i As Integer = 0 To Res.Names.Count - 1
                 row.AppendChild(doc.CreateElement(XmlConvert.EncodeName(Res.Names(i)))).InnerText = DIObject.ToXmlText(r(i))
