@@ -126,7 +126,7 @@ Partial Public Class SBOTools
     Public Shared Function GetUnitCode(ByVal pStrUnite As String, Optional ByVal pLike As Boolean = False) As Integer
         Dim oRset As SAPbobsCOM.Recordset
         oRset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        If pLike Then
+        If Not pLike Then
             oRset.DoQuery("SELECT ""UnitCode"" FROM ""OWGT"" WHERE ""UnitDisply""='" & pStrUnite.Replace("'", "''") & "'")
         Else
             oRset.DoQuery("SELECT ""UnitCode"" FROM ""OWGT"" WHERE ""UnitDisply"" LIKE '" & pStrUnite.Replace("'", "''") & "'")
