@@ -343,7 +343,7 @@ Partial Public Class SBOTools
 
             ''' <summary>Renvoie le TableName associé à un ObjectID  (Ex : 15 => ODLN)</summary>
             Public Function GetTableNameFromObjectID(ByVal pObjectID As Integer) As String
-                Return Me.htDIObject_TableName([Enum].GetName(GetType(SAPbobsCOM.BoObjectTypes), pObjectID).Substring(1))
+                Return Me.htDIObject_TableName([Enum].GetName(GetType(SAPbobsCOM.BoObjectTypes), pObjectID))
             End Function
 
             ''' <summary>Renvoie le nom du DIObject à partir de la table (Ex : SALETHDL => oDeliveryNotes)</summary>
