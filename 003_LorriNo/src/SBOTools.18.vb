@@ -386,7 +386,8 @@ Partial Public Class SBOTools
                     ' Passing True makes a refusal exit the add-on.
                     If Not pAskUserConfirmation OrElse GetUserConfirmation(True) Then
                         DoWhatToDo(pUseB1ProgressBar, pUseB1StatusBar, pWinFormProgressBar, pWinFormLabel)
-                        If pWaitForB1Notif Then WaitForB1Notif()
+                        ' Without a client (DI only) there is no metadata reload to wait for.
+                        If pWaitForB1Notif AndAlso SBOapp IsNot Nothing Then WaitForB1Notif()
                         Return True
                     End If
                 End If

@@ -16,6 +16,7 @@ Public Class LoggingTests
                 ' The archive procedure is checked in the server's catalog (SYS.OBJECTS), which a
                 ' SQLite company lacks: that last step fails here, after the tables.
                 Record.Exception(Function() SBOTools.InitLogTable())
+                Assert.True(SBOTools.UDTExists("IXVINOR_SBOTLogArc"))
                 c.Exec("INSERT INTO ""@IXVINOR_SBOTLOGP"" (""Code"", ""Name"", ""U_LogInFile"", ""U_LogInDB"", ""U_LogLevel"", ""U_LogFile"") VALUES ('1', '1', 'Y', 'Y', 1, '" & logFile & "');")
                 Record.Exception(Function() SBOTools.InitLogTable())
 
