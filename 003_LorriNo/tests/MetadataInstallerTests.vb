@@ -47,9 +47,9 @@ Public Class MetadataInstallerTests
             Assert.True(SBOTools.UDFExists("OITM", "Fret"))
             Assert.True(SBOTools.IndexExists("IXVINOR_INST", "ixEtat"))
             Assert.False(SBOTools.CheckInstall(f, False, False, False, False))
-            c.Exec("DELETE FROM OUKD; DELETE FROM UKD1; DROP INDEX ""@IXVINOR_INST_ixEtat"";")
+            Assert.Equal(0, SBOTools.RemoveUDF("OITM", "Fret"))
             Assert.True(SBOTools.CheckInstall(f, False, False, False, False))
-            Assert.True(SBOTools.IndexExists("IXVINOR_INST", "ixEtat"))
+            Assert.True(SBOTools.UDFExists("OITM", "Fret"))
         End Using
     End Sub
 
