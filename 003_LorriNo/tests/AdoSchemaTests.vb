@@ -30,8 +30,6 @@ Public Class AdoSchemaTests
                                          "INSERT INTO ""@IXVINOR_DVTC_PARAMS"" VALUES ('A', 'A', 'SELECT x FROM V_OLD v');")
             c.Company.UseTrusted = True
             SBOTools.GetADOcnx()
-            ' The scope file that the program ships is read beside the library as it was loaded.
-            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RenameSQLObjectScope.xml"), Path.Combine(Path.GetDirectoryName(GetType(SBOTools).Assembly.Location), "RenameSQLObjectScope.xml"), True)
             Dim replay As String = Path.Combine(c.Folder, "replay.sql"), used As String = Path.Combine(c.Folder, "used.sql")
             SBOTools.ADO.RenameSQLObject("V_OLD", "V_NEW", pFichierCopieScriptDestinationAutres:=replay)
             Assert.True(SBOTools.ADO.ViewExists("TESTCO", "V_NEW"))
