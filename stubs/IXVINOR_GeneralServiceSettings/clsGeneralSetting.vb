@@ -121,6 +121,8 @@ Public Class clsGeneralSetting
             frm.AcceptButton = bOk : frm.CancelButton = bCancel
             If frm.ShowDialog() <> DialogResult.OK Then Return Me
             grid.EndEdit()
+            ' A row still being typed is added to the table only when its edit ends.
+            grid.BindingContext(dt).EndCurrentEdit()
             Dim res As New clsGeneralSetting With {.LogFile = tLogFile.Text, .LogInFileLevel = (cLevel.SelectedIndex + 1).ToString}
             For Each r As DataRow In dt.Rows
                 If r.RowState = DataRowState.Deleted OrElse (Objets.GetStr(r("name")) = "" AndAlso Objets.GetStr(r("CompanyDB")) = "") Then Continue For
