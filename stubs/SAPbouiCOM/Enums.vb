@@ -109,6 +109,7 @@ End Enum
 Public Enum BoModifiersEnum
     mt_None = 0
     mt_SHIFT = 1
+    mt_CTRL = 2
 End Enum
 
 Public Enum BoOrderType
