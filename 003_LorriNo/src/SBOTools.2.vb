@@ -58,6 +58,8 @@ Partial Public Class SBOTools
                 If (pDebugLog) Then IXVINOR_ClassLib.Objets.AddEventLog("Connect : SboGuiApi.GetApplication", EventLogEntryType.Information)
 
                 SBOapp = fSBOGui.GetApplication(-1)
+                ' UI keeps its own copy of the client (UI.SBOApp), whose events it handles: it follows the client joined here.
+                UI.SBOApp = SBOapp
                 If (pDebugLog) Then IXVINOR_ClassLib.Objets.AddEventLog("Connect : New Company", EventLogEntryType.Information)
 
                 Dim fDiCompany As New SAPbobsCOM.CompanyClass
@@ -124,6 +126,7 @@ Partial Public Class SBOTools
                 If (pDebugLog) Then IXVINOR_ClassLib.Objets.AddEventLog("Connect : SboGuiApi.GetApplication()", EventLogEntryType.Information)
 
                 SBOapp = SboGui.GetApplication(-1)
+                UI.SBOApp = SBOapp
                 SBOforms = SBOapp.Forms()
                 If (pDebugLog) Then IXVINOR_ClassLib.Objets.AddEventLog("Connect : SboGuiApi.GetDICompany", EventLogEntryType.Information)
 
@@ -157,6 +160,7 @@ Partial Public Class SBOTools
             Dim SboGui As New SAPbouiCOM.SboGuiApi
             SboGui.Connect(pConnectionString)
             SBOapp = SboGui.GetApplication(-1)
+            UI.SBOApp = SBOapp
             SBOforms = SBOapp.Forms()
             ' SBOcomp is cleared, so every member that uses SBOcomp will fail after a UI-only
             ' connection.

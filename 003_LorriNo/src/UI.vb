@@ -4,7 +4,7 @@ Partial Public Class SBOTools
 
     Partial Class UI
         ''' <summary>
-        ''' Set from SBOTools.SBOapp when this class is first used. WithEvents lets FormDataEvent be
+        ''' Set from SBOTools.SBOapp when this class is first used, and by each Connect. WithEvents lets FormDataEvent be
         ''' handled below.
         ''' </summary>
         Public Shared WithEvents SBOApp As SAPbouiCOM.Application = SBOTools.SBOapp
