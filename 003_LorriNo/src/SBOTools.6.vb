@@ -78,8 +78,8 @@ Partial Public Class SBOTools
         With oXmlSRF.SelectSingleNode("/Application/forms/action/form").Attributes
             .RemoveNamedItem("color")
             'Si la fenetre est parametrée pour s'adapter en taille, on supprime les balises de taille
-            If .Item("client_height") IsNot Nothing AndAlso .Item("client_height").Value <> "" _
-            AndAlso .Item("client_width") IsNot Nothing AndAlso .Item("client_width").Value <> "" Then
+            If .ItemOf("client_height") IsNot Nothing AndAlso .ItemOf("client_height").Value <> "" _
+            AndAlso .ItemOf("client_width") IsNot Nothing AndAlso .ItemOf("client_width").Value <> "" Then
                 ' Fixed height and width are removed only when both client sizes are present and
                 ' non-empty.
                 .RemoveNamedItem("height")

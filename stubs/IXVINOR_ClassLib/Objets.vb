@@ -276,6 +276,8 @@ Public Module Objets
     Private Function GetSetting(ByVal pLocal As Boolean, ByVal pApp As String, ByVal pSection As String, ByVal pKey As String, ByVal pDefault As Object) As String
         Using k As RegistryKey = SettingKey(pLocal, pApp, pSection, False)
             Dim v As Object = If(k Is Nothing, Nothing, k.GetValue(pKey))
+            ' A default given as an enumeration reads as its number, as Visual Basic's CStr gives it.
+            If TypeOf pDefault Is [Enum] Then pDefault = Convert.ToInt64(pDefault)
             Return If(v Is Nothing, GetStr(pDefault), v.ToString)
         End Using
     End Function
