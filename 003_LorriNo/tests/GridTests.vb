@@ -39,7 +39,11 @@ Public Class GridTests
             ui.App.LoadBatchActions(GridXml)
             Dim grid As Grid = ui.App.Forms.Item("G1").Items.Item("gr").Specific
             grid.DataTable.ExecuteQuery(Sql)
-            Dim click = Sub(pRow As Integer, pKeys As BoModifiersEnum) SBOTools.SelectGridRow(grid, New ItemEvent With {.Row = pRow, .Modifiers = pKeys})
+            ' The add-on selects the rows on the grid's clicks, as the client sends them.
+            AddHandler ui.App.ItemEvent, Sub(uid As String, ByRef e As ItemEvent, ByRef bubble As Boolean)
+                                             If e.ItemUID = "gr" AndAlso e.EventType = BoEventTypes.et_CLICK AndAlso Not e.BeforeAction Then SBOTools.SelectGridRow(grid, e)
+                                         End Sub
+            Dim click = Sub(pRow As Integer, pKeys As BoModifiersEnum) ui.App.RaiseItemEvent("G1", New ItemEvent With {.ItemUID = "gr", .EventType = BoEventTypes.et_CLICK, .Row = pRow, .Modifiers = pKeys})
             click(1, BoModifiersEnum.mt_None)
             click(2, BoModifiersEnum.mt_CTRL)
             click(0, BoModifiersEnum.mt_CTRL)
