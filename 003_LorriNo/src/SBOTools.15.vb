@@ -16,7 +16,7 @@ Partial Public Class SBOTools
         ''' <param name="pVal"></param>
         ''' <param name="BubbleEvent"></param>
         ''' <remarks></remarks>
-        Private Shared Sub SBOapp_ItemEvent(ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean)
+        Private Shared Sub SBOapp_ItemEvent(ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean) Handles SBOApp.ItemEvent
 #Disable Warning BC42105, BC42106
             Try
                 ' Shared by every registered form and never set back to True. Once the client
@@ -217,7 +217,7 @@ Partial Public Class SBOTools
         ''' <param name="pVal"></param>
         ''' <param name="BubbleEvent"></param>
         ''' <remarks></remarks>
-        Private Shared Sub SBOApp_MenuEvent(ByRef pVal As SAPbouiCOM.MenuEvent, ByRef BubbleEvent As Boolean)
+        Private Shared Sub SBOApp_MenuEvent(ByRef pVal As SAPbouiCOM.MenuEvent, ByRef BubbleEvent As Boolean) Handles SBOApp.MenuEvent
 #Disable Warning BC42105, BC42106
 
             Try
@@ -298,7 +298,7 @@ Partial Public Class SBOTools
         ''' <param name="eventInfo"></param>
         ''' <param name="BubbleEvent"></param>
         ''' <remarks></remarks>
-        Private Shared Sub SBOApp_RightClickEvent(ByRef eventInfo As SAPbouiCOM.ContextMenuInfo, ByRef BubbleEvent As Boolean)
+        Private Shared Sub SBOApp_RightClickEvent(ByRef eventInfo As SAPbouiCOM.ContextMenuInfo, ByRef BubbleEvent As Boolean) Handles SBOApp.RightClickEvent
 
             Try
                 Try
@@ -350,6 +350,7 @@ Partial Public Class SBOTools
                 ' Load("") returns the UID of the form it opened, which is then looked up in the
                 ' client.
                 Dim FormUID = pForm.Load("")
+                pForm.FormUID = FormUID
                 pForm.SBOForm = SBOTools.UI.SBOApp.Forms.Item(FormUID)
                 pForm.CFLAutoManaged = pCFLAutoManaged
 

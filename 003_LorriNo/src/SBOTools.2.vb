@@ -92,6 +92,7 @@ Partial Public Class SBOTools
                 End If
 
                 SBOforms = SBOapp.Forms()
+            UI.SBOApp = SBOapp
                 If (pDebugLog) Then IXVINOR_ClassLib.Objets.AddEventLog("Connect : Connect", EventLogEntryType.Information)
 
                 ' Connect returns 0 on success. Any other value is an error code that GetLastError
@@ -125,6 +126,7 @@ Partial Public Class SBOTools
 
                 SBOapp = SboGui.GetApplication(-1)
                 SBOforms = SBOapp.Forms()
+            UI.SBOApp = SBOapp
                 If (pDebugLog) Then IXVINOR_ClassLib.Objets.AddEventLog("Connect : SboGuiApi.GetDICompany", EventLogEntryType.Information)
 
                 SBOcomp = CType(SBOapp.Company.GetDICompany, SAPbobsCOM.Company)
@@ -158,6 +160,7 @@ Partial Public Class SBOTools
             SboGui.Connect(pConnectionString)
             SBOapp = SboGui.GetApplication(-1)
             SBOforms = SBOapp.Forms()
+            UI.SBOApp = SBOapp
             ' SBOcomp is cleared, so every member that uses SBOcomp will fail after a UI-only
             ' connection.
             SBOcomp = Nothing

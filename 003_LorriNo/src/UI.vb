@@ -4,8 +4,9 @@ Partial Public Class SBOTools
 
     Partial Class UI
         ''' <summary>
-        ''' Set from SBOTools.SBOapp when this class is first used. WithEvents lets FormDataEvent be
-        ''' handled below.
+        ''' Set from SBOTools.SBOapp when this class is first used, and again by Connect and ConnectOnlyUI.
+        ''' WithEvents lets FormDataEvent be handled below, and the item, menu and right-click events
+        ''' in SBOTools.15.vb.
         ''' </summary>
         Public Shared WithEvents SBOApp As SAPbouiCOM.Application = SBOTools.SBOapp
 
