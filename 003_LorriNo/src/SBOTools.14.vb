@@ -359,7 +359,7 @@ Partial Public Class SBOTools
         End Sub
     End Class
 
-    Private Shared Sub SBOapp_ItemEvent(ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean)
+    Private Shared Sub SBOapp_ItemEvent(ByVal FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean) Handles SBOapp.ItemEvent
         Try
             'Traitements interne SBOTOOLS
             If pVal.FormTypeEx = "IXVINOR_Licence" Then

@@ -19,7 +19,7 @@ Partial Public Class SBOTools
     Public Shared LogAutoType As EnumLogType                                                                                                                      ' Filtre sur statusbarmessage en fonction de son type, directement dans le log
 
     'COMMON INFOS
-    Public Shared Property SBOapp As SAPbouiCOM.Application
+    Public Shared WithEvents SBOapp As SAPbouiCOM.Application
     ''' <summary>
     ''' The client's active form, or Nothing when there is none or no client.
     ''' </summary>

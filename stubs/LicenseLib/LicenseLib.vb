@@ -1,6 +1,6 @@
 ' Stand-in for the licence check library. The licence keys are not here, so this stand-in always refuses:
 ' CheckLicense returns a non-zero code and grants no option, Options stays "" unless a test's own call sets it,
-' the licence window only states the refusal and takes no key, and the licence form's item event grants nothing.
+' the licence window only states the refusal and takes no key, and the licence form's item event refuses the key given there.
 
 Public Class LicenseLib
     Public Enum en_StorageType
@@ -36,7 +36,9 @@ Public Class LicenseLib
         End Using
     End Sub
 
-    ''' <summary>Item events of the client's licence form: nothing is granted.</summary>
+    ''' <summary>Item events of the client's licence form: its "1" button, which would validate the key entered, is
+    ''' refused before it acts (BubbleEvent False), so the form stays open; nothing is granted.</summary>
     Public Shared Sub FrmLicense_ItemEvent(FormUID As String, ByRef pVal As SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean)
+        If pVal.BeforeAction AndAlso pVal.ItemUID = "1" AndAlso pVal.EventType = SAPbouiCOM.BoEventTypes.et_ITEM_PRESSED Then BubbleEvent = False
     End Sub
 End Class
