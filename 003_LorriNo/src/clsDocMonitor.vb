@@ -530,7 +530,7 @@ Public Class clsDocMonitor
             ' report and falls back to a message box.
             Try
 
-                If BusinessObjectInfo.FormTypeEx = "149" AndAlso BusinessObjectInfo.EventType = SAPbouiCOM.BoEventTypes.et_FORM_DATA_ADD Then
+                If BusinessObjectInfo.FormTypeEx = "149" AndAlso BusinessObjectInfo.EventType = SAPbouiCOM.BoEventTypes.et_FORM_DATA_LOAD Then
                     Dim f As SAPbouiCOM.Form = SBOapp.Forms.Item(BusinessObjectInfo.FormUID)
                     Dim Series As Integer = IXVINOR_ClassLib.Objets.xVal(CType(f.Items.Item("88").Specific, SAPbouiCOM.ComboBox).Value)
                     Dim DocNum As Long = IXVINOR_ClassLib.Objets.xVal(CType(f.Items.Item("8").Specific, SAPbouiCOM.EditText).Value)

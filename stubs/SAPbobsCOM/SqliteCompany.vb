@@ -1,6 +1,6 @@
 ' Shared by the stand-ins for the SAP Business One DI API and for Microsoft ADO (compiled into both):
 ' opens a company file <folder>/<database>.sqlite, adapts the project's SQL where SQLite lacks what it
-' uses, and reads a statement's rows into memory.
+' uses (T-SQL's STUFF and LEN are added to SQLite as functions), and reads a statement's rows into memory.
 Imports System.IO
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
@@ -28,6 +28,11 @@ Friend Module SqliteCompany
     Public Function OpenCompany(pFolder As String, pDatabase As String) As SqliteConnection
         Dim f As String = FilePath(pFolder, pDatabase)
         If String.IsNullOrEmpty(pDatabase) OrElse Not File.Exists(f) Then Throw New FileNotFoundException("Base de la société introuvable : " & f, f)
+        If Not TsqlFunctionsRegistered Then
+            SqliteFunction.RegisterFunction(GetType(TsqlStuff))
+            SqliteFunction.RegisterFunction(GetType(TsqlLen))
+            TsqlFunctionsRegistered = True
+        End If
         Dim cn As New SqliteConnection("Data Source=" & f & ";FailIfMissing=True;Default Timeout=30")
         cn.Open()
         For Each v As String In CatalogViews
@@ -100,6 +105,7 @@ Friend Module SqliteCompany
 
     ' Runs pSql (adapted) with the values @p0, @p1... and reads its rows.
     Public Function Run(pCn As SqliteConnection, pSql As String, pTrans As SqliteTransaction, ParamArray pValues As Object()) As SqlResult
+        If Regex.IsMatch(pSql, "^\s*(?:begin\s+tran\w*\s+)?declare\s+@", RegexOptions.IgnoreCase) Then Return RunBatch(pCn, pSql, pTrans)
         Dim res As New SqlResult
         Dim sql As String = AdaptToCompany(Adapt(pSql), pCn.DataSource)
         If sql = "" Then Return res
@@ -127,4 +133,68 @@ Friend Module SqliteCompany
         End Using
         Return res
     End Function
+
+    ' A T-SQL batch with local variables, as the project numbers the rows of its user tables: begin tran, declare @v,
+    ' select @v = <expr> [from ...], statements that use @v, commit; one statement a line or ended by ";". Each
+    ' statement runs on its own, the variables handed on as values; begin tran/commit are a savepoint. The rows of
+    ' the last statement are returned.
+    Private Function RunBatch(pCn As SqliteConnection, pSql As String, pTrans As SqliteTransaction) As SqlResult
+        Dim stmts As New List(Of String) From {""}
+        For Each p As String In Regex.Split(pSql, "('(?:[^']|'')*')")
+            Dim bits As String() = If(p.StartsWith("'"), {p}, Regex.Split(p, "[;\r\n]"))
+            stmts(stmts.Count - 1) &= bits(0)
+            stmts.AddRange(bits.Skip(1))
+        Next
+        Dim vars As New List(Of String), vals As New List(Of Object), res As New SqlResult, saved As Boolean = False
+        Try
+            For Each s As String In stmts.Select(Function(x) x.Trim()).Where(Function(x) x <> "")
+                Dim m As Match = Regex.Match(s, "^declare\s+(@\w+)", RegexOptions.IgnoreCase)
+                If m.Success Then
+                    vars.Add(m.Groups(1).Value.ToLowerInvariant())
+                    vals.Add(Nothing)
+                    Continue For
+                End If
+                If Regex.IsMatch(s, "^(?:begin|commit)(?:\s+tran\w*)?$", RegexOptions.IgnoreCase) Then
+                    saved = s.StartsWith("b", StringComparison.OrdinalIgnoreCase)
+                    Run(pCn, If(saved, "SAVEPOINT tsql", "RELEASE tsql"), pTrans)
+                    Continue For
+                End If
+                Dim sv As Match = Regex.Match(s, "^select\s+(@\w+)\s*=\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                Dim parts As String() = Regex.Split(If(sv.Success, "SELECT " & sv.Groups(2).Value, s), "('(?:[^']|'')*')")
+                For i As Integer = 0 To parts.Length - 1 Step 2
+                    parts(i) = Regex.Replace(parts(i), "@\w+", Function(v) If(vars.Contains(v.Value.ToLowerInvariant()), "@p" & vars.IndexOf(v.Value.ToLowerInvariant()), v.Value))
+                Next
+                res = Run(pCn, String.Join("", parts), pTrans, vals.ToArray())
+                If sv.Success Then vals(vars.IndexOf(sv.Groups(1).Value.ToLowerInvariant())) = If(res.Rows.Count = 0, Nothing, res.Rows(0)(0))
+            Next
+        Catch
+            If saved Then Run(pCn, "ROLLBACK TO tsql", pTrans) : Run(pCn, "RELEASE tsql", pTrans)
+            Throw
+        End Try
+        Return res
+    End Function
+
+    Private TsqlFunctionsRegistered As Boolean = False
 End Module
+
+' T-SQL's STUFF(text, start, length, replacement): the text with length characters from start (from 1) replaced.
+<SqliteFunction(Name:="stuff", Arguments:=4, FuncType:=FunctionType.Scalar)>
+Friend Class TsqlStuff
+    Inherits SqliteFunction
+    Public Overrides Function Invoke(args As Object()) As Object
+        If args.Any(Function(a) a Is Nothing OrElse IsDBNull(a)) Then Return DBNull.Value
+        Dim t As String = CStr(args(0)), st As Integer = CInt(args(1)) - 1
+        If st < 0 OrElse st > t.Length Then Return DBNull.Value
+        Return t.Substring(0, st) & CStr(args(3)) & t.Substring(Math.Min(t.Length, st + Math.Max(0, CInt(args(2)))))
+    End Function
+End Class
+
+' T-SQL's LEN(text): its length without trailing spaces.
+<SqliteFunction(Name:="len", Arguments:=1, FuncType:=FunctionType.Scalar)>
+Friend Class TsqlLen
+    Inherits SqliteFunction
+    Public Overrides Function Invoke(args As Object()) As Object
+        If args(0) Is Nothing OrElse IsDBNull(args(0)) Then Return DBNull.Value
+        Return Convert.ToString(args(0), Globalization.CultureInfo.InvariantCulture).TrimEnd(" "c).Length
+    End Function
+End Class

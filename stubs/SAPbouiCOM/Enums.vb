@@ -12,6 +12,7 @@ Public Enum BoEventTypes
     et_RIGHT_CLICK = 28
     et_MENU_CLICK = 32
     et_FORM_DATA_ADD = 33
+    et_FORM_DATA_LOAD = 34
     et_PICKER_CLICKED = 37
 End Enum
 
