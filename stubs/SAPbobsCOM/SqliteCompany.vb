@@ -183,9 +183,9 @@ Friend Class TsqlStuff
     Inherits SqliteFunction
     Public Overrides Function Invoke(args As Object()) As Object
         If args.Any(Function(a) a Is Nothing OrElse IsDBNull(a)) Then Return DBNull.Value
-        Dim t As String = CStr(args(0)), st As Integer = CInt(args(1)) - 1
-        If st < 0 OrElse st > t.Length Then Return DBNull.Value
-        Return t.Substring(0, st) & CStr(args(3)) & t.Substring(Math.Min(t.Length, st + Math.Max(0, CInt(args(2)))))
+        Dim t As String = CStr(args(0)), st As Integer = CInt(args(1)) - 1, n As Integer = CInt(args(2))
+        If st < 0 OrElse st >= t.Length OrElse n < 0 Then Return DBNull.Value
+        Return t.Substring(0, st) & CStr(args(3)) & t.Substring(Math.Min(t.Length, st + n))
     End Function
 End Class
 
