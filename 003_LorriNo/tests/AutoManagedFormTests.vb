@@ -26,6 +26,7 @@ Public Class SampleForm
     End Sub
 
     Public Overrides Sub FormDataEvent(ByRef BusinessObjectInfo As Object, ByRef BubbleEvent As Boolean)
+        Seen.Add("data " & BusinessObjectInfo.FormUID)
     End Sub
 
     Public Overrides Sub PickerEvent(pItemUID As String, pColUID As String, pRowUID As String)
@@ -67,7 +68,8 @@ Public Class AutoManagedFormTests
             Assert.Equal("Un", Value("tName").Value)
 
             ui.App.RaiseRightClickEvent(New ContextMenuInfo With {.FormUID = f.FormUID, .ItemUID = "tRef", .BeforeAction = True})
-            Assert.Equal({"menu 1282", "et_CLICK 1", "et_ITEM_PRESSED 1", "menu 1290", "menu 1288", "menu 1281", "et_CLICK 1", "et_ITEM_PRESSED 1", "et_PICKER_CLICKED tCode", "right click tRef"}, f.Seen)
+            ui.App.RaiseFormDataEvent(New BusinessObjectInfo With {.FormUID = f.FormUID, .EventType = BoEventTypes.et_FORM_DATA_ADD})
+            Assert.Equal({"menu 1282", "et_CLICK 1", "et_ITEM_PRESSED 1", "menu 1290", "menu 1288", "menu 1281", "et_CLICK 1", "et_ITEM_PRESSED 1", "et_PICKER_CLICKED tCode", "right click tRef", "data IXVTST1"}, f.Seen)
             Assert.Empty(ui.App.StatusBar.Messages)
         End Using
     End Sub
