@@ -41,9 +41,9 @@ Partial Public Class SBOTools
                 SBOTools.ReleaseComObject(contract)
                 Return False
             End If
-            ' Restoring only proceeds while the contract is still serial-number based. Otherwise
-            ' the call returns True and the backup entry is kept.
-            If contract.ContractType <> SAPbobsCOM.BoContractTypes.ct_SerialNumber Then
+            ' Restoring only proceeds while the contract is still of the item-group type that
+            ' unlinking left. Otherwise the call returns True and the backup entry is kept.
+            If contract.ContractType <> SAPbobsCOM.BoContractTypes.ct_ItemGroup Then
                 Return True 'C'est pas vraiment une erreur, souvent le contrat est en service by contract, donc on ne peut pas relinké
             End If
             Dim s As structBackupLinkServiceContract = colBackupLinkServiceContract.Item(pContractID.ToString)
