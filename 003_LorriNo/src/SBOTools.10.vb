@@ -391,7 +391,7 @@ Partial Public Class SBOTools
             SBOTools.ReleaseComObject(lRs)
             Return ""
         End If
-        lResult = QuotationSuperUpdate_ByDocEntry(lRs.Fields.Item("DocEntry").Value.ToString, pNewCardCode, True, True, pShipTo, pUDFname, pUDFvalue, pNewSouche, pInitDate, pForceNouveauDevis, pUDF2name, pUDF2value)
+        lResult = QuotationSuperUpdate_ByDocEntry(lRs.Fields.Item("DocEntry").Value.ToString, pNewCardCode, pKeepSalesPerson, pKeepPaymentMethod, pShipTo, pUDFname, pUDFvalue, pNewSouche, pInitDate, pForceNouveauDevis, pUDF2name, pUDF2value)
         If lResult = "" Then
             SBOTools.ReleaseComObject(lRs)
             Return ""

@@ -216,3 +216,11 @@ End Enum
 Public Enum GeneralServiceDataInterfaces
     gsGeneralData = 0
 End Enum
+
+Public Enum BoDocumentSubType
+    <Db("--")> bod_None = 0
+End Enum
+
+Public Enum BoDocWhsUpdateTypes
+    dwh_No = 0
+End Enum

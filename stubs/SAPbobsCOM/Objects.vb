@@ -506,6 +506,11 @@ End Class
 Public Interface IDocuments
     ReadOnly Property DocEntry As Integer
     Property DocNum As Integer
+    Property HandWritten As BoYesNoEnum
+    Property DocumentSubType As BoDocumentSubType
+    Property WareHouseUpdateType As BoDocWhsUpdateTypes
+    Property NumberOfInstallments As Integer
+    Property SalesPersonCode As Integer
     Property CardCode As String
     Property Series As Integer
     Property DocDate As Date
@@ -528,6 +533,11 @@ Public Class Documents
     Implements IDocuments
     Public ReadOnly Property DocEntry As Integer Implements IDocuments.DocEntry
     Public Property DocNum As Integer Implements IDocuments.DocNum
+    <Col("Handwrtten")> Public Property HandWritten As BoYesNoEnum Implements IDocuments.HandWritten
+    <Col("DocSubType")> Public Property DocumentSubType As BoDocumentSubType Implements IDocuments.DocumentSubType
+    Public Property WareHouseUpdateType As BoDocWhsUpdateTypes Implements IDocuments.WareHouseUpdateType
+    <Col("Installmnt")> Public Property NumberOfInstallments As Integer Implements IDocuments.NumberOfInstallments
+    <Col("SlpCode")> Public Property SalesPersonCode As Integer Implements IDocuments.SalesPersonCode
     Public Property CardCode As String Implements IDocuments.CardCode
     Public Property Series As Integer Implements IDocuments.Series
     Public Property DocDate As Date Implements IDocuments.DocDate
