@@ -77,7 +77,7 @@ Public Class XMLHelper2_TEST
         ' ------------------------------------------------------------------------------------------------------------------------------
         'DATE
         Public Overridable Sub SetPropDATE(pProperty As String, pVal As Date)
-            SetProp(pProperty, Date2Str(pVal))
+            SetProp(pProperty, Date2Str(pVal), pReformatDate:=False)
         End Sub
         Public Function GetPropDATE(pProperty As String) As Date
             Return DStr2Date(GetProp(pProperty, True))

@@ -22,6 +22,12 @@ Partial Public Class Documents
         MyBase.AddRow()
     End Sub
 
+    ' A document read from XML carries no object type; its lines are kept under it.
+    Friend Overrides Sub UpdateRow()
+        Row("ObjType") = CInt(ObjectType).ToString()
+        MyBase.UpdateRow()
+    End Sub
+
     Public Function UpdateFromXML(ByVal FileName As String) As Integer
         Browser.ReadXml(FileName, 0)
         Return Update()

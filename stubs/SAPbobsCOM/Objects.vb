@@ -819,6 +819,7 @@ Public Class AddressExtension
 End Class
 
 Public Interface IBatchNumbers
+    Property BaseLineNumber As Integer
     Property BatchNumber As String
     Property Quantity As Double
     ReadOnly Property Count As Integer
@@ -829,6 +830,17 @@ End Interface
 Public Class BatchNumbers
     Inherits DILines
     Implements IBatchNumbers
+    ' The document line the row belongs to (its own column, set from the line when saved).
+    Public Property BaseLineNumber As Integer Implements IBatchNumbers.BaseLineNumber
+        Get
+            Dim v As Object = Nothing
+            Row.TryGetValue("BaseLinNum", v)
+            Return If(v Is Nothing, 0, CInt(v))
+        End Get
+        Set(value As Integer)
+            Row("BaseLinNum") = value
+        End Set
+    End Property
     <Col("BatchNum")> Public Property BatchNumber As String Implements IBatchNumbers.BatchNumber
     Public Property Quantity As Double Implements IBatchNumbers.Quantity
 
@@ -850,6 +862,7 @@ Public Class BatchNumbers
 End Class
 
 Public Interface ISerialNumbers
+    Property BaseLineNumber As Integer
     Property SystemSerialNumber As Integer
     Property InternalSerialNumber As String
     Property ManufacturerSerialNumber As String
@@ -861,6 +874,17 @@ End Interface
 Public Class SerialNumbers
     Inherits DILines
     Implements ISerialNumbers
+    ' The document line the row belongs to (its own column, set from the line when saved).
+    Public Property BaseLineNumber As Integer Implements ISerialNumbers.BaseLineNumber
+        Get
+            Dim v As Object = Nothing
+            Row.TryGetValue("BaseLinNum", v)
+            Return If(v Is Nothing, 0, CInt(v))
+        End Get
+        Set(value As Integer)
+            Row("BaseLinNum") = value
+        End Set
+    End Property
     <Col("SysSerial")> Public Property SystemSerialNumber As Integer Implements ISerialNumbers.SystemSerialNumber
     <Col("IntrSerial")> Public Property InternalSerialNumber As String Implements ISerialNumbers.InternalSerialNumber
     <Col("SuppSerial")> Public Property ManufacturerSerialNumber As String Implements ISerialNumbers.ManufacturerSerialNumber
