@@ -77,4 +77,27 @@ Public Class DIObjectCopyTests
             Assert.Equal("Lyon", dst.Scalar("SELECT City FROM CRD1 WHERE CardCode = 'C1'"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub UpdateCopiesAContractAndAnEquipmentCardThatCompareThenFindsEqual()
+        Using c As New TestCompany(pSql:="ALTER TABLE CTR1 ADD COLUMN U_Note NVARCHAR(20);" &
+                                         "INSERT INTO OCTR (ContractID, CstmrCode, Descriptio, CntrcType, Status, EndDate) VALUES (1, 'C1', 'Maintenance', 'S', 'A', '2030-12-31'), (2, 'C2', '', 'C', 'D', NULL);" &
+                                         "INSERT INTO CTR1 (ContractID, Line, ItemCode, InternalSN, U_Note) VALUES (1, 1, 'PUMP', 'SN1', 'a'), (1, 2, 'PUMP', 'SN2', 'b'), (2, 1, 'X', '', '');" &
+                                         "INSERT INTO OINS (insID, customer, itemCode, internalSN, instLction) VALUES (1, 'C1', 'PUMP', 'SN1', 'Atelier'), (2, 'C2', 'X', 'SN9', '');")
+            Dim excl As New ArrayList
+            For Each t As Object() In {New Object() {SAPbobsCOM.BoObjectTypes.oServiceContracts, "ServiceContracts"}, New Object() {SAPbobsCOM.BoObjectTypes.oCustomerEquipmentCards, "CustomerEquipmentCards"}}
+                Dim src As Object = SBOTools.SBOcomp.GetBusinessObject(t(0)), dst As Object = SBOTools.SBOcomp.GetBusinessObject(t(0))
+                Assert.True(src.GetByKey(1) AndAlso dst.GetByKey(2))
+                SBOTools.LastErrorNum = 0
+                SBOTools.UpdateSboObjectFromAnother(src, dst, t(1), excl)
+                Assert.Equal(0, SBOTools.LastErrorNum)
+                Assert.Equal(0, dst.Update())
+                Assert.True(dst.GetByKey(2))
+                Assert.True(SBOTools.CompareSboObjectFromAnother(src, dst, t(1), excl), SBOTools.LastErrorString)
+            Next
+            Assert.Equal("C1 Maintenance S 2030-12-31", c.Scalar("SELECT CstmrCode || ' ' || Descriptio || ' ' || CntrcType || ' ' || EndDate FROM OCTR WHERE ContractID = 2"))
+            Assert.Equal("SN1 a,SN2 b", c.Scalar("SELECT GROUP_CONCAT(InternalSN || ' ' || U_Note) FROM (SELECT * FROM CTR1 WHERE ContractID = 2 ORDER BY Line)"))
+            Assert.Equal("C1 PUMP SN1 Atelier", c.Scalar("SELECT customer || ' ' || itemCode || ' ' || internalSN || ' ' || instLction FROM OINS WHERE insID = 2"))
+        End Using
+    End Sub
 End Class
