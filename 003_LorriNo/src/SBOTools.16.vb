@@ -98,7 +98,7 @@ Partial Public Class SBOTools
                             For j As Integer = 0 To System.Enum.GetNames(t).Length - 1
                                 If System.Enum.GetNames(t)(j).ToUpper = pFieldValue.ToUpper Then
                                     Dim i As Integer = System.Enum.Parse(t, pFieldValue, ignorecase:=True)
-                                    pFieldValue = sboob.ConvertEnumValueToValidValue(t.ToString, i)
+                                    pFieldValue = sboob.ConvertEnumValueToValidValue(t.ToString.Replace("SAPbobsCOM.", ""), i)
                                     Exit For
                                 End If
                             Next

@@ -100,4 +100,23 @@ Public Class DIObjectCopyTests
             Assert.Equal("C1 PUMP SN1 Atelier", c.Scalar("SELECT customer || ' ' || itemCode || ' ' || internalSN || ' ' || instLction FROM OINS WHERE insID = 2"))
         End Using
     End Sub
+
+    <Theory>
+    <InlineData("tYES")>
+    <InlineData("Y")>
+    Public Sub ReflectorSetsAnEnumByNameOrValueAndUserFieldsAreCopied(pBlock As String)
+        Using c As New TestCompany(pSql:="ALTER TABLE OCRD ADD COLUMN U_Grade NVARCHAR(5) DEFAULT 'A';" &
+                                         "INSERT INTO CUFD (TableID, FieldID, AliasID, TypeID, Dflt) VALUES ('OCRD', 0, 'Grade', 'A', 'A');" &
+                                         "INSERT INTO OCRD (CardCode, CardName, CardType, PaymBlock) VALUES ('C1', 'Un', 'C', 'N'), ('C2', 'Deux', 'C', 'N');")
+            Dim bp As SAPbobsCOM.BusinessPartners = Partner("C1")
+            Assert.True(SBOTools.DI.SetValueThroughReflector(bp, "PaymentBlock", pBlock, "BusinessPartners"))
+            Assert.True(SBOTools.DI.SetValueThroughReflector(bp, "U_Grade", "B", "BusinessPartners"))
+            Assert.False(SBOTools.DI.SetValueThroughReflector(bp, "U_Grade", "B", "BusinessPartners"))
+            Assert.Equal(SAPbobsCOM.BoYesNoEnum.tYES, bp.PaymentBlock)
+            Dim bp2 As SAPbobsCOM.BusinessPartners = Partner("C2")
+            SBOTools.DI.UserFieldsCopy(bp, bp2)
+            Assert.Equal(0, bp2.Update())
+            Assert.Equal("B", c.Scalar("SELECT U_Grade FROM OCRD WHERE CardCode = 'C2'"))
+        End Using
+    End Sub
 End Class
