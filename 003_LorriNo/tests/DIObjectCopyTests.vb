@@ -119,4 +119,19 @@ Public Class DIObjectCopyTests
             Assert.Equal("B", c.Scalar("SELECT U_Grade FROM OCRD WHERE CardCode = 'C2'"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub SequentialUpdateCopiesAPartnerStageByStageAndDropsDiscountsOfMissingGroups()
+        Using c As New TestCompany(pSql:=Partners & "INSERT INTO OITB (ItmsGrpCod, ItmsGrpNam) VALUES (5, 'Pompes');" &
+                                         "INSERT INTO OSPG (CardCode, ObjType, ObjKey, Discount) VALUES ('C1', '4', '5', 10), ('C1', '4', '9', 20), ('C2', '4', '5', 15);")
+            Dim bp2 As SAPbobsCOM.BusinessPartners = Partner("C2")
+            SBOTools.LastErrorNum = 0
+            SBOTools.UpdateBusinessPartner_Sequential(Partner("C1"), bp2, New ArrayList From {"CardCode", "BPCode"})
+            Assert.True(SBOTools.LastErrorNum = 0, SBOTools.LastErrorString & " / " & c.Company.GetLastErrorDescription())
+            Assert.Equal("Un C Paul LIV VIR BNP", c.Scalar("SELECT CardName || ' ' || CardType || ' ' || CntctPrsn || ' ' || ShipToDef || ' ' || PymCode || ' ' || BankCode FROM OCRD WHERE CardCode = 'C2'"))
+            Assert.Equal("Lyon", c.Scalar("SELECT City FROM CRD1 WHERE CardCode = 'C2'"))
+            Assert.Equal(2L, c.Scalar("SELECT COUNT(*) FROM OCPR WHERE CardCode = 'C2'"))
+            Assert.Equal("5 10", c.Scalar("SELECT GROUP_CONCAT(ObjKey || ' ' || Discount) FROM OSPG WHERE CardCode = 'C2'"))
+        End Using
+    End Sub
 End Class
