@@ -6,7 +6,8 @@ Public Class ContractLinkTests
         Using c As New TestCompany(pSql:="ALTER TABLE CTR1 ADD COLUMN U_Note NVARCHAR(20);" &
                                          "INSERT INTO OCTR (ContractID, CstmrCode, CntrcType, Status, EndDate) VALUES (1, 'C1', 'S', 'A', '2030-12-31');" &
                                          "INSERT INTO CTR1 (ContractID, Line, ItemCode, InternalSN, InsID, EndDate, U_Note) VALUES (1, 1, 'PUMP', 'SN1', 1, '2030-12-31', 'a'), (1, 2, 'PUMP', 'SN2', 2, '2030-12-31', 'b');" &
-                                         "INSERT INTO OINS (insID, customer, itemCode, internalSN) VALUES (1, 'C1', 'PUMP', 'SN1'), (2, 'C1', 'PUMP', 'SN2');")
+                                         "INSERT INTO OINS (insID, customer, itemCode, internalSN) VALUES (1, 'C1', 'PUMP', 'SN1'), (2, 'C1', 'PUMP', 'SN2');" &
+                                         "INSERT INTO ONNM (ObjectCode, AutoKey) VALUES ('190', 1);")
             Try
                 SBOTools.oItemGroupsDeLink = 7
                 Assert.True(SBOTools.UnLinkCustomerEquipmentCard(1), SBOTools.LastErrorString)
@@ -18,6 +19,8 @@ Public Class ContractLinkTests
                 Assert.Equal("S", c.Scalar("SELECT CntrcType FROM OCTR"))
                 Assert.Equal("SN1 a 0,SN2 b 0", c.Scalar("SELECT GROUP_CONCAT(InternalSN || ' ' || U_Note || ' ' || ItemGroup) FROM (SELECT * FROM CTR1 ORDER BY Line)"))
                 Assert.Equal(0, SBOTools.colBackupLinkServiceContract.Count)
+                Assert.True(SBOTools.CorrectServiceContractNextKey())
+                Assert.Equal(2L, c.Scalar("SELECT AutoKey FROM ONNM"))
             Finally
                 SBOTools.colBackupLinkServiceContract.Clear()
                 SBOTools.colBackupLinkCustomerEquipmentCard.Clear()
