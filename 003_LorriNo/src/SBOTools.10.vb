@@ -245,15 +245,14 @@ Partial Public Class SBOTools
                     If pInitDate Then
                         lDocument.DocDate = Now() : lDocument.DocDueDate = Now() : lDocument.TaxDate = Now()
                     End If
-                    If pShipTo <> "<N/A>" Then
-                        lDocument.ShipToCode = pShipTo
-                        If pUDFname <> "" Then lDocument.UserFields.Fields.Item(pUDFname).Value = pUDFvalue
-                        If lDocument.Update() <> 0 Then
-                            SBOcomp.GetLastError(LastErrorNum, LastErrorString)
-                            SBOTools.ReleaseComObject(lDocument)
-                            SBOTools.ReleaseComObject(lNewDocument)
-                            Return ""
-                        End If
+                    If pShipTo <> "<N/A>" Then lDocument.ShipToCode = pShipTo
+                    If pUDFname <> "" Then lDocument.UserFields.Fields.Item(pUDFname).Value = pUDFvalue
+                    If pUDF2name <> "" Then lDocument.UserFields.Fields.Item(pUDF2name).Value = pUDF2value
+                    If lDocument.Update() <> 0 Then
+                        SBOcomp.GetLastError(LastErrorNum, LastErrorString)
+                        SBOTools.ReleaseComObject(lDocument)
+                        SBOTools.ReleaseComObject(lNewDocument)
+                        Return ""
                     End If
                     SBOTools.ReleaseComObject(lDocument)
                     SBOTools.ReleaseComObject(lNewDocument)

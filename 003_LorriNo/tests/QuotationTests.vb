@@ -15,4 +15,14 @@ Public Class QuotationTests
             Assert.Equal(2L, c.Scalar("SELECT COUNT(*) FROM QUT1 WHERE DocEntry = " & dup))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub QuotationOfTheSameCustomerIsUpdatedInPlace()
+        Using c As New TestCompany(pSql:="ALTER TABLE OQUT ADD COLUMN U_Ref NVARCHAR(20); ALTER TABLE OQUT ADD COLUMN U_Ref2 NVARCHAR(20);" &
+                                         "INSERT INTO OQUT (DocEntry, DocNum, CardCode, DocDate) VALUES (1, 10, 'C1', '2020-01-01');")
+            Assert.Equal("1", SBOTools.QuotationSuperUpdate_ByDocEntry("1", "C1", True, True, pUDFname:="U_Ref", pUDFvalue:="a", pInitDate:=True, pUDF2name:="U_Ref2", pUDF2value:="b"))
+            Assert.Equal(Today.ToString("yyyy-MM-dd") & " a b", c.Scalar("SELECT substr(DocDate, 1, 10) || ' ' || U_Ref || ' ' || U_Ref2 FROM OQUT"))
+            Assert.Equal(1L, c.Scalar("SELECT COUNT(*) FROM OQUT"))
+        End Using
+    End Sub
 End Class
