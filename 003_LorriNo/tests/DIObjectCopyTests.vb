@@ -134,4 +134,14 @@ Public Class DIObjectCopyTests
             Assert.Equal("5 10", c.Scalar("SELECT GROUP_CONCAT(ObjKey || ' ' || Discount) FROM OSPG WHERE CardCode = 'C2'"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub QueryIsWrittenToACsvFileAndAppended()
+        Using c As New TestCompany(pSql:="INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('C1', 'Un; et deux', 'C');")
+            Dim f As String = Path.Combine(c.Folder, "bp.csv")
+            SBOTools.DI.ReqToCSVfile("SELECT CardCode, CardName FROM OCRD", f, pIncludeFieldName:=True)
+            SBOTools.DI.ReqToCSVfile("SELECT CardCode, CardType FROM OCRD", f, True, "|")
+            Assert.Equal({"CardCode;CardName", "C1;""Un; et deux""", "C1|C"}, File.ReadAllLines(f))
+        End Using
+    End Sub
 End Class
