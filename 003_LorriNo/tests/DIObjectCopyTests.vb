@@ -144,4 +144,16 @@ Public Class DIObjectCopyTests
             Assert.Equal({"CardCode;CardName", "C1;""Un; et deux""", "C1|C"}, File.ReadAllLines(f))
         End Using
     End Sub
+
+    <Theory>
+    <InlineData("A", 2, 1)>
+    <InlineData("A", 3, -1)>
+    Public Sub CheckAllLinesFindsTheFirstDestinationLineEqualToTheSourceLine(pItem As String, pQty As Double, pExpected As Integer)
+        Using c As New TestCompany(pSql:="INSERT INTO ORDR (DocEntry, DocNum, CardCode) VALUES (1, 1, 'C1'), (2, 2, 'C1');" &
+                                         "INSERT INTO RDR1 (DocEntry, LineNum, ItemCode, Quantity) VALUES (1, 0, '" & pItem & "', " & pQty & "), (2, 0, 'B', 2), (2, 1, 'A', 2);")
+            Dim src As SAPbobsCOM.Documents = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oOrders), dst As SAPbobsCOM.Documents = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oOrders)
+            Assert.True(src.GetByKey(1) AndAlso dst.GetByKey(2))
+            Assert.Equal(pExpected, SBOTools.checkAllLines(src.Lines, dst.Lines, "Document_Lines", New ArrayList))
+        End Using
+    End Sub
 End Class
