@@ -66,9 +66,10 @@ Partial Public Class SBOTools
                         AddLog(My.Application.Info.ProductName & " : AddOrUpdate : Update : ret=" & iRetCode.ToString, 5)
                     End If
 
-                    ' A nonzero DI error code from Add or Update is returned as is, and no
-                    ' check runs.
+                    ' A nonzero DI error code from Add or Update is returned as is, after the
+                    ' transaction started here is rolled back, and no check runs.
                     If iRetCode <> 0 Then
+                        If bStartedTransaction Then SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
                         Return iRetCode
                     End If
 
@@ -145,6 +146,7 @@ Partial Public Class SBOTools
                         iRetCode = oDocOriginal.Update()
                         If (iRetCode <> 0) Then
                             oDocOriginal.SaveXML(My.Computer.FileSystem.SpecialDirectories.Temp & "\errdoc.xml")
+                            If bStartedTransaction Then SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
                             Return iRetCode
                         End If
                     End If

@@ -39,4 +39,15 @@ Public Class DocumentTests
             Assert.Equal("A 2,B 3", c.Scalar("SELECT GROUP_CONCAT(ItemCode || ' ' || Quantity) FROM RDR1"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub FailedSaveLeavesNoTransactionOpenSoTheNextSaveIsKept()
+        Using c As New TestCompany()
+            Assert.NotEqual(0, SBOTools.DI.Documents.Update(Order("A", 1)))
+            Assert.False(c.Company.InTransaction)
+            Assert.Equal(0, SBOTools.DI.Documents.Add(Order("B", 1)))
+            c.Company.Disconnect()
+            Assert.Equal("B", c.Scalar("SELECT ItemCode FROM RDR1"))
+        End Using
+    End Sub
 End Class
