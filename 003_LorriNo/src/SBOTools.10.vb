@@ -41,9 +41,9 @@ Partial Public Class SBOTools
                 SBOTools.ReleaseComObject(contract)
                 Return False
             End If
-            ' Restoring only proceeds while the contract is still serial-number based. Otherwise
-            ' the call returns True and the backup entry is kept.
-            If contract.ContractType <> SAPbobsCOM.BoContractTypes.ct_SerialNumber Then
+            ' Restoring only proceeds while the contract is still of the item-group type that
+            ' unlinking left. Otherwise the call returns True and the backup entry is kept.
+            If contract.ContractType <> SAPbobsCOM.BoContractTypes.ct_ItemGroup Then
                 Return True 'C'est pas vraiment une erreur, souvent le contrat est en service by contract, donc on ne peut pas relinké
             End If
             Dim s As structBackupLinkServiceContract = colBackupLinkServiceContract.Item(pContractID.ToString)
@@ -245,15 +245,14 @@ Partial Public Class SBOTools
                     If pInitDate Then
                         lDocument.DocDate = Now() : lDocument.DocDueDate = Now() : lDocument.TaxDate = Now()
                     End If
-                    If pShipTo <> "<N/A>" Then
-                        lDocument.ShipToCode = pShipTo
-                        If pUDFname <> "" Then lDocument.UserFields.Fields.Item(pUDFname).Value = pUDFvalue
-                        If lDocument.Update() <> 0 Then
-                            SBOcomp.GetLastError(LastErrorNum, LastErrorString)
-                            SBOTools.ReleaseComObject(lDocument)
-                            SBOTools.ReleaseComObject(lNewDocument)
-                            Return ""
-                        End If
+                    If pShipTo <> "<N/A>" Then lDocument.ShipToCode = pShipTo
+                    If pUDFname <> "" Then lDocument.UserFields.Fields.Item(pUDFname).Value = pUDFvalue
+                    If pUDF2name <> "" Then lDocument.UserFields.Fields.Item(pUDF2name).Value = pUDF2value
+                    If lDocument.Update() <> 0 Then
+                        SBOcomp.GetLastError(LastErrorNum, LastErrorString)
+                        SBOTools.ReleaseComObject(lDocument)
+                        SBOTools.ReleaseComObject(lNewDocument)
+                        Return ""
                     End If
                     SBOTools.ReleaseComObject(lDocument)
                     SBOTools.ReleaseComObject(lNewDocument)
@@ -391,7 +390,7 @@ Partial Public Class SBOTools
             SBOTools.ReleaseComObject(lRs)
             Return ""
         End If
-        lResult = QuotationSuperUpdate_ByDocEntry(lRs.Fields.Item("DocEntry").Value.ToString, pNewCardCode, True, True, pShipTo, pUDFname, pUDFvalue, pNewSouche, pInitDate, pForceNouveauDevis, pUDF2name, pUDF2value)
+        lResult = QuotationSuperUpdate_ByDocEntry(lRs.Fields.Item("DocEntry").Value.ToString, pNewCardCode, pKeepSalesPerson, pKeepPaymentMethod, pShipTo, pUDFname, pUDFvalue, pNewSouche, pInitDate, pForceNouveauDevis, pUDF2name, pUDF2value)
         If lResult = "" Then
             SBOTools.ReleaseComObject(lRs)
             Return ""

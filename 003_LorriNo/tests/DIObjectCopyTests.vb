@@ -77,4 +77,83 @@ Public Class DIObjectCopyTests
             Assert.Equal("Lyon", dst.Scalar("SELECT City FROM CRD1 WHERE CardCode = 'C1'"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub UpdateCopiesAContractAndAnEquipmentCardThatCompareThenFindsEqual()
+        Using c As New TestCompany(pSql:="ALTER TABLE CTR1 ADD COLUMN U_Note NVARCHAR(20);" &
+                                         "INSERT INTO OCTR (ContractID, CstmrCode, Descriptio, CntrcType, Status, EndDate) VALUES (1, 'C1', 'Maintenance', 'S', 'A', '2030-12-31'), (2, 'C2', '', 'C', 'D', NULL);" &
+                                         "INSERT INTO CTR1 (ContractID, Line, ItemCode, InternalSN, U_Note) VALUES (1, 1, 'PUMP', 'SN1', 'a'), (1, 2, 'PUMP', 'SN2', 'b'), (2, 1, 'X', '', '');" &
+                                         "INSERT INTO OINS (insID, customer, itemCode, internalSN, instLction) VALUES (1, 'C1', 'PUMP', 'SN1', 'Atelier'), (2, 'C2', 'X', 'SN9', '');")
+            Dim excl As New ArrayList
+            For Each t As Object() In {New Object() {SAPbobsCOM.BoObjectTypes.oServiceContracts, "ServiceContracts"}, New Object() {SAPbobsCOM.BoObjectTypes.oCustomerEquipmentCards, "CustomerEquipmentCards"}}
+                Dim src As Object = SBOTools.SBOcomp.GetBusinessObject(t(0)), dst As Object = SBOTools.SBOcomp.GetBusinessObject(t(0))
+                Assert.True(src.GetByKey(1) AndAlso dst.GetByKey(2))
+                SBOTools.LastErrorNum = 0
+                SBOTools.UpdateSboObjectFromAnother(src, dst, t(1), excl)
+                Assert.Equal(0, SBOTools.LastErrorNum)
+                Assert.Equal(0, dst.Update())
+                Assert.True(dst.GetByKey(2))
+                Assert.True(SBOTools.CompareSboObjectFromAnother(src, dst, t(1), excl), SBOTools.LastErrorString)
+            Next
+            Assert.Equal("C1 Maintenance S 2030-12-31", c.Scalar("SELECT CstmrCode || ' ' || Descriptio || ' ' || CntrcType || ' ' || EndDate FROM OCTR WHERE ContractID = 2"))
+            Assert.Equal("SN1 a,SN2 b", c.Scalar("SELECT GROUP_CONCAT(InternalSN || ' ' || U_Note) FROM (SELECT * FROM CTR1 WHERE ContractID = 2 ORDER BY Line)"))
+            Assert.Equal("C1 PUMP SN1 Atelier", c.Scalar("SELECT customer || ' ' || itemCode || ' ' || internalSN || ' ' || instLction FROM OINS WHERE insID = 2"))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("tYES")>
+    <InlineData("Y")>
+    Public Sub ReflectorSetsAnEnumByNameOrValueAndUserFieldsAreCopied(pBlock As String)
+        Using c As New TestCompany(pSql:="ALTER TABLE OCRD ADD COLUMN U_Grade NVARCHAR(5) DEFAULT 'A';" &
+                                         "INSERT INTO CUFD (TableID, FieldID, AliasID, TypeID, Dflt) VALUES ('OCRD', 0, 'Grade', 'A', 'A');" &
+                                         "INSERT INTO OCRD (CardCode, CardName, CardType, PaymBlock) VALUES ('C1', 'Un', 'C', 'N'), ('C2', 'Deux', 'C', 'N');")
+            Dim bp As SAPbobsCOM.BusinessPartners = Partner("C1")
+            Assert.True(SBOTools.DI.SetValueThroughReflector(bp, "PaymentBlock", pBlock, "BusinessPartners"))
+            Assert.True(SBOTools.DI.SetValueThroughReflector(bp, "U_Grade", "B", "BusinessPartners"))
+            Assert.False(SBOTools.DI.SetValueThroughReflector(bp, "U_Grade", "B", "BusinessPartners"))
+            Assert.Equal(SAPbobsCOM.BoYesNoEnum.tYES, bp.PaymentBlock)
+            Dim bp2 As SAPbobsCOM.BusinessPartners = Partner("C2")
+            SBOTools.DI.UserFieldsCopy(bp, bp2)
+            Assert.Equal(0, bp2.Update())
+            Assert.Equal("B", c.Scalar("SELECT U_Grade FROM OCRD WHERE CardCode = 'C2'"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SequentialUpdateCopiesAPartnerStageByStageAndDropsDiscountsOfMissingGroups()
+        Using c As New TestCompany(pSql:=Partners & "INSERT INTO OITB (ItmsGrpCod, ItmsGrpNam) VALUES (5, 'Pompes');" &
+                                         "INSERT INTO OSPG (CardCode, ObjType, ObjKey, Discount) VALUES ('C1', '4', '5', 10), ('C1', '4', '9', 20), ('C2', '4', '5', 15);")
+            Dim bp2 As SAPbobsCOM.BusinessPartners = Partner("C2")
+            SBOTools.LastErrorNum = 0
+            SBOTools.UpdateBusinessPartner_Sequential(Partner("C1"), bp2, New ArrayList From {"CardCode", "BPCode"})
+            Assert.True(SBOTools.LastErrorNum = 0, SBOTools.LastErrorString & " / " & c.Company.GetLastErrorDescription())
+            Assert.Equal("Un C Paul LIV VIR BNP", c.Scalar("SELECT CardName || ' ' || CardType || ' ' || CntctPrsn || ' ' || ShipToDef || ' ' || PymCode || ' ' || BankCode FROM OCRD WHERE CardCode = 'C2'"))
+            Assert.Equal("Lyon", c.Scalar("SELECT City FROM CRD1 WHERE CardCode = 'C2'"))
+            Assert.Equal(2L, c.Scalar("SELECT COUNT(*) FROM OCPR WHERE CardCode = 'C2'"))
+            Assert.Equal("5 10", c.Scalar("SELECT GROUP_CONCAT(ObjKey || ' ' || Discount) FROM OSPG WHERE CardCode = 'C2'"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub QueryIsWrittenToACsvFileAndAppended()
+        Using c As New TestCompany(pSql:="INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('C1', 'Un; et deux', 'C');")
+            Dim f As String = Path.Combine(c.Folder, "bp.csv")
+            SBOTools.DI.ReqToCSVfile("SELECT CardCode, CardName FROM OCRD", f, pIncludeFieldName:=True)
+            SBOTools.DI.ReqToCSVfile("SELECT CardCode, CardType FROM OCRD", f, True, "|")
+            Assert.Equal({"CardCode;CardName", "C1;""Un; et deux""", "C1|C"}, File.ReadAllLines(f))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("A", 2, 1)>
+    <InlineData("A", 3, -1)>
+    Public Sub CheckAllLinesFindsTheFirstDestinationLineEqualToTheSourceLine(pItem As String, pQty As Double, pExpected As Integer)
+        Using c As New TestCompany(pSql:="INSERT INTO ORDR (DocEntry, DocNum, CardCode) VALUES (1, 1, 'C1'), (2, 2, 'C1');" &
+                                         "INSERT INTO RDR1 (DocEntry, LineNum, ItemCode, Quantity) VALUES (1, 0, '" & pItem & "', " & pQty & "), (2, 0, 'B', 2), (2, 1, 'A', 2);")
+            Dim src As SAPbobsCOM.Documents = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oOrders), dst As SAPbobsCOM.Documents = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oOrders)
+            Assert.True(src.GetByKey(1) AndAlso dst.GetByKey(2))
+            Assert.Equal(pExpected, SBOTools.checkAllLines(src.Lines, dst.Lines, "Document_Lines", New ArrayList))
+        End Using
+    End Sub
 End Class

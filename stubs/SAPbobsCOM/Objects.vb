@@ -506,6 +506,11 @@ End Class
 Public Interface IDocuments
     ReadOnly Property DocEntry As Integer
     Property DocNum As Integer
+    Property HandWritten As BoYesNoEnum
+    Property DocumentSubType As BoDocumentSubType
+    Property WareHouseUpdateType As BoDocWhsUpdateTypes
+    Property NumberOfInstallments As Integer
+    Property SalesPersonCode As Integer
     Property CardCode As String
     Property Series As Integer
     Property DocDate As Date
@@ -528,6 +533,11 @@ Public Class Documents
     Implements IDocuments
     Public ReadOnly Property DocEntry As Integer Implements IDocuments.DocEntry
     Public Property DocNum As Integer Implements IDocuments.DocNum
+    <Col("Handwrtten")> Public Property HandWritten As BoYesNoEnum Implements IDocuments.HandWritten
+    <Col("DocSubType")> Public Property DocumentSubType As BoDocumentSubType Implements IDocuments.DocumentSubType
+    Public Property WareHouseUpdateType As BoDocWhsUpdateTypes Implements IDocuments.WareHouseUpdateType
+    <Col("Installmnt")> Public Property NumberOfInstallments As Integer Implements IDocuments.NumberOfInstallments
+    <Col("SlpCode")> Public Property SalesPersonCode As Integer Implements IDocuments.SalesPersonCode
     Public Property CardCode As String Implements IDocuments.CardCode
     Public Property Series As Integer Implements IDocuments.Series
     Public Property DocDate As Date Implements IDocuments.DocDate
@@ -809,6 +819,7 @@ Public Class AddressExtension
 End Class
 
 Public Interface IBatchNumbers
+    Property BaseLineNumber As Integer
     Property BatchNumber As String
     Property Quantity As Double
     ReadOnly Property Count As Integer
@@ -819,6 +830,17 @@ End Interface
 Public Class BatchNumbers
     Inherits DILines
     Implements IBatchNumbers
+    ' The document line the row belongs to (its own column, set from the line when saved).
+    Public Property BaseLineNumber As Integer Implements IBatchNumbers.BaseLineNumber
+        Get
+            Dim v As Object = Nothing
+            Row.TryGetValue("BaseLinNum", v)
+            Return If(v Is Nothing, 0, CInt(v))
+        End Get
+        Set(value As Integer)
+            Row("BaseLinNum") = value
+        End Set
+    End Property
     <Col("BatchNum")> Public Property BatchNumber As String Implements IBatchNumbers.BatchNumber
     Public Property Quantity As Double Implements IBatchNumbers.Quantity
 
@@ -840,6 +862,7 @@ Public Class BatchNumbers
 End Class
 
 Public Interface ISerialNumbers
+    Property BaseLineNumber As Integer
     Property SystemSerialNumber As Integer
     Property InternalSerialNumber As String
     Property ManufacturerSerialNumber As String
@@ -851,6 +874,17 @@ End Interface
 Public Class SerialNumbers
     Inherits DILines
     Implements ISerialNumbers
+    ' The document line the row belongs to (its own column, set from the line when saved).
+    Public Property BaseLineNumber As Integer Implements ISerialNumbers.BaseLineNumber
+        Get
+            Dim v As Object = Nothing
+            Row.TryGetValue("BaseLinNum", v)
+            Return If(v Is Nothing, 0, CInt(v))
+        End Get
+        Set(value As Integer)
+            Row("BaseLinNum") = value
+        End Set
+    End Property
     <Col("SysSerial")> Public Property SystemSerialNumber As Integer Implements ISerialNumbers.SystemSerialNumber
     <Col("IntrSerial")> Public Property InternalSerialNumber As String Implements ISerialNumbers.InternalSerialNumber
     <Col("SuppSerial")> Public Property ManufacturerSerialNumber As String Implements ISerialNumbers.ManufacturerSerialNumber
