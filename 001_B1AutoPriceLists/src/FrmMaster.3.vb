@@ -266,14 +266,14 @@ Partial Public Class FrmMaster
         End Try
     End Sub
 
-    Private Sub cPackageList_DropDown(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cPackageList_DropDown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cPackageList.DropDown
         cPackageList.Items.Clear()
         For Each val As String In [Enum].GetNames(GetType(clsInstallPackage.PackageSQL))
             cPackageList.Items.Add(val)
         Next
     End Sub
 
-    Private Sub bImportPackageSQL_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub bImportPackageSQL_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bImportPackageSQL.Click
         Try
             If cPackageList.SelectedIndex <> -1 Then
                 Dim sCie As B1PriceLists = CreateSociete()
@@ -340,14 +340,14 @@ Partial Public Class FrmMaster
         End Try
     End Sub
 
-    Private Sub cPackageList_Lot_DropDown(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cPackageList_Lot_DropDown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cPackageList_Lot.DropDown
         cPackageList_Lot.Items.Clear()
         For Each val As String In [Enum].GetNames(GetType(clsInstallPackage.PackageLots))
             cPackageList_Lot.Items.Add(val)
         Next
     End Sub
 
-    Private Sub bImportPackageLots_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub bImportPackageLots_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bImportPackageLots.Click
         Try
             If cPackageList_Lot.SelectedIndex <> -1 Then
                 Dim sCie As B1PriceLists = CreateSociete()
