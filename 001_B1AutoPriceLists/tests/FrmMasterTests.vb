@@ -68,7 +68,7 @@ Public Class FrmMasterTests
     End Sub
 
     ''' <summary>Clicks a button, showing first the tabs that hold it.</summary>
-    Private Shared Sub Click(pButton As Button)
+    Friend Shared Sub Click(pButton As Button)
         Dim c As Control = pButton
         While c IsNot Nothing
             If TypeOf c Is TabPage Then CType(c.Parent, TabControl).SelectedTab = CType(c, TabPage)
@@ -78,7 +78,7 @@ Public Class FrmMasterTests
     End Sub
 
     ''' <summary>Opens the drop-down list of a combo, as a click on its arrow does.</summary>
-    Private Shared Sub OpenList(pCombo As ComboBox)
+    Friend Shared Sub OpenList(pCombo As ComboBox)
         GetType(ComboBox).GetMethod("OnDropDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pCombo, {EventArgs.Empty})
     End Sub
 

@@ -2,7 +2,8 @@
 ' helpers that the project calls, written from their callers, over the ADODB stand-in.
 ' The company databases are SQLite files (see stubs/ADODB): the schema lookups read the SQLite
 ' catalogue, which is the same whatever server type the caller names (SQL Server or HANA). SQLite
-' keeps no SQL functions or procedures, so none is ever found. A database other than the
+' keeps no SQL functions or procedures: those found are the definitions that the ADO stand-in keeps
+' in INFORMATION_SCHEMA.ROUTINES. A database other than the
 ' connection's is reached in the same folder as the connection's.
 Imports System.Data
 Imports System.Data.Common
@@ -132,6 +133,13 @@ Public NotInheritable Class ADOTools
             rs.MoveNext()
         End While
         rs.Close()
+        If res.Exists(Function(o) o.Name = "INFORMATION_SCHEMA.ROUTINES") Then
+            rs = pCn.Execute("SELECT lower(ROUTINE_TYPE), ROUTINE_NAME, ROUTINE_DEFINITION FROM ""INFORMATION_SCHEMA.ROUTINES""")
+            While Not rs.EOF
+                res.Add(New CatalogueEntry With {.Type = CStr(rs.Fields(0).Value), .Name = CStr(rs.Fields(1).Value), .Sql = CStr(rs.Fields(2).Value)})
+                rs.MoveNext()
+            End While
+        End If
         Return res
     End Function
 
