@@ -1,5 +1,10 @@
 Imports B1_AutoPriceLists
+Imports B1_AutoPriceLists_Tools
+Imports IXVINOR_ClassLib
 Imports B1_AutoPriceLists.Tests.FrmMasterTests
+
+' The windows, the connection settings and the registry are shared: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' The CMUP SQL packages installed from the SQL tab and the lots tab of FrmMaster, through
@@ -15,6 +20,7 @@ Public Class CmupPackageTests
     ''' <summary>Opens the company in the main window, chooses the package and clicks its "Ok".</summary>
     Private Shared Sub Install(f As FrmMaster, pCompany As String, pPackage As String)
         f.Show()
+        ModalAnswers.WaitFor(Function() f.tStatusText.Text.StartsWith("Sociétés") OrElse f.tStatusText.Text.StartsWith("Aucunes"))
         OpenList(f.cSociete)
         f.cSociete.SelectedItem = pCompany
         Dim lots As Boolean = pPackage.StartsWith("CMUP_LOTS")
@@ -111,6 +117,19 @@ Public Class CmupPackageTests
             Assert.Contains("SELECT ""DocEntry"", ""U_TC"" AS ""TauxCharge""", CStr(c.Scalar("SELECT sql FROM sqlite_master WHERE name = 'SYMETIX_vwTauxCharge'")))
             Assert.Equal(pQueries, c.Scalar("SELECT group_concat(""QName"", '|') FROM OUQR"))
             Assert.Contains("'WHS:ALL//BySysDate//Not_InFret//Not_InCtsAdd//InTauxCharge//Not_InExchDiff", CStr(c.Scalar("SELECT ""QString"" FROM OUQR WHERE ""QName"" LIKE '%alorisation%' ORDER BY ""IntrnalKey"" LIMIT 1")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheB1aPackageCreatesItsObjectsOnTheHanaServerAndTheDetectionOnTheCompany()
+        Using hana As New TestCompany("", "B1H"), c As New TestCompany(Rows), boxes As New ModalAnswers(), f As New FrmMaster
+            Dim xml As String = Objets.GlobalGetSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings")
+            Objets.GlobalSaveSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings", xml.Replace(" /></GeneralSetting>", " S_SERVEUR_Activated=""true"" S_SERVEUR_Type=""HANA"" S_SERVEUR_Server=""" & hana.Folder & """ S_SERVEUR_DB=""B1H"" S_SERVEUR_User=""sa"" /></GeneralSetting>"))
+            B1AutoPriceLists_Tools.Settings(True)
+            Install(f, c.Name, "CMUP_FOR_B1A")
+            Assert.StartsWith("Installation effectuée.", boxes.Texts.Last)
+            Assert.Equal({1L, 28L}, {Objects(c), Objects(hana)})
+            Assert.Equal({"S:CALL ""SYMETIX_spPrepareItemCMUPDate_BySN"" ('' ,'', 'N', 'N', 'N', 'N', 'N', 'N', 'N',-1)", "S:CALL ""SYMETIX_spCalcAndGetItemCMUPDate_BySN""('$[ItemCode]' , now(), '', 'N', 'N', 'N', 'N', 'N', 'N',-1)"}, {f.tPrecalcSQL.Text, f.lPriceSQL.Rows(0).Cells(1).Value})
         End Using
     End Sub
 End Class
