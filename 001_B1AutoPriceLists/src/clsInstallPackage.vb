@@ -407,7 +407,7 @@ Public Class clsInstallPackage
                 pInferior &= IIf(pForm.tMagasin.Text = "", "WHS:ALL", "WHS:" & pForm.tMagasin.Text) & "//"
                 pItemMeth = "Mag = " & IIf(pForm.tMagasin.Text = "", "Tous", pForm.tMagasin.Text)
                 pInferior &= IIf(pForm.rbOrderBySysDate.Checked = True, "BySysDate", IIf(pForm.rbOrderByDocOrder.Checked = True, "ByDocOrder", "ByDocDate")) & "//"
-                pItemMeth &= IIf(pForm.rbOrderBySysDate.Checked = True, "/Date système", IIf(pForm.rbOrderByDocOrder.Checked = True, "/Ordre document", "/Date système"))
+                pItemMeth &= IIf(pForm.rbOrderBySysDate.Checked = True, "/Date système", IIf(pForm.rbOrderByDocOrder.Checked = True, "/Ordre document", "/Date comptable"))
                 pInferior &= IIf(pForm.chInclFrets.Checked = True, "InFret", "Not_InFret") & "//"
                 pItemMeth &= IIf(pForm.chInclFrets.Checked = True, "/Fret", "")
                 pInferior &= IIf(pForm.chInclCtsAdd.Checked = True, "InCtsAdd", "Not_InCtsAdd") & "//"

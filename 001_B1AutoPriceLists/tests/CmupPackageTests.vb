@@ -132,4 +132,15 @@ Public Class CmupPackageTests
             Assert.Equal({"S:CALL ""SYMETIX_spPrepareItemCMUPDate_BySN"" ('' ,'', 'N', 'N', 'N', 'N', 'N', 'N', 'N',-1)", "S:CALL ""SYMETIX_spCalcAndGetItemCMUPDate_BySN""('$[ItemCode]' , now(), '', 'N', 'N', 'N', 'N', 'N', 'N',-1)"}, {f.tPrecalcSQL.Text, f.lPriceSQL.Rows(0).Cells(1).Value})
         End Using
     End Sub
+
+    <Fact>
+    Public Sub EachOrderingOfTheHanaPackageHasItsOwnUserQueries()
+        Using c As New TestCompany(Rows, pServerType:="HANA"), boxes As New ModalAnswers(), f As New FrmMaster
+            boxes.Fill = Sub(d) CType(d, FrmParamsCMUP).rbOrderBySysDate.Checked = True
+            Install(f, c.Name, "CMUP_FOR_B1H")
+            boxes.Fill = Nothing
+            Click(f.bImportPackageSQL)
+            Assert.Equal(4L, CLng(c.Scalar("SELECT COUNT(*) FROM OUQR")))
+        End Using
+    End Sub
 End Class
