@@ -182,7 +182,7 @@ Public Class clsEcotaxe
                 ' The migration runs only while the UDO table is empty. Once any rule exists,
                 ' later installs leave the rules untouched.
                 If dt.Rows(0)(0) = 0 Then
-                    'Mode de gestion SYMETIX_DEEE & SYMETIX_SORECOP
+                    'Mode de gestion OPT1_DEEE & OPT1_SORECOP
                     Dim FretCodeDEEE As Integer = 0
                     Dim FretCodeSORECOP As Integer = 0
                     Dim LocalErr As Exception
@@ -196,7 +196,7 @@ Public Class clsEcotaxe
                         End Try
 
                         'Ici, le chargement du param standard (5 lignes pour la DEEE)
-                        sReq = "SELECT * FROM ""@SYMETIX_DEEE"""
+                        sReq = "SELECT * FROM ""@OPT1_DEEE"""
                         Try
                             dt = ADOTools.QueryToDataTable(sReq, ADOcomp, "DEEE")
                         Catch ex As Exception
@@ -253,7 +253,7 @@ Public Class clsEcotaxe
                         End Try
 
                         'Ici, le chargement du param standard (7 lignes pour la SORECOP)
-                        sReq = "SELECT * FROM ""@SYMETIX_SORECOP"""
+                        sReq = "SELECT * FROM ""@OPT1_SORECOP"""
                         Try
                             dt = ADOTools.QueryToDataTable(sReq, ADOcomp, "SORECOP")
                         Catch ex As Exception
@@ -308,10 +308,10 @@ Public Class clsEcotaxe
             End Try
         Else
             Try
-                If SBOTools.UDFExists("OITM", "SYMETIX_DEEE") AndAlso SBOTools.UDFExists("OITM", "SYMETIX_SORECOP") Then
+                If SBOTools.UDFExists("OITM", "OPT1_DEEE") AndAlso SBOTools.UDFExists("OITM", "OPT1_SORECOP") Then
                     ' Only items whose three rule fields are all empty are filled, so re-running
                     ' never overwrites rules set since. DEEE goes to rule 1 and SORECOP to rule 2.
-                    Dim sReq As String = "UPDATE ""OITM"" SET ""U_SYMETIX_Ecotaxe1"" = ""U_SYMETIX_DEEE"", ""U_SYMETIX_Ecotaxe2"" = ""U_SYMETIX_SORECOP"" WHERE ""U_SYMETIX_Ecotaxe1"" IS NULL AND ""U_SYMETIX_Ecotaxe2"" IS NULL AND ""U_SYMETIX_Ecotaxe3"" IS NULL"
+                    Dim sReq As String = "UPDATE ""OITM"" SET ""U_SYMETIX_Ecotaxe1"" = ""U_OPT1_DEEE"", ""U_SYMETIX_Ecotaxe2"" = ""U_OPT1_SORECOP"" WHERE ""U_SYMETIX_Ecotaxe1"" IS NULL AND ""U_SYMETIX_Ecotaxe2"" IS NULL AND ""U_SYMETIX_Ecotaxe3"" IS NULL"
                     ADOcomp.Execute(sReq)
                 End If
             Catch ex As Exception
@@ -617,7 +617,7 @@ Public Class clsEcotaxe
             Dim c1 As Integer = 0
 
             Try
-                c1 = SBOTools.GetSelect("SELECT COUNT(""Code"") FROM ""@SYMETIX_DEEE""")
+                c1 = SBOTools.GetSelect("SELECT COUNT(""Code"") FROM ""@OPT1_DEEE""")
             Catch ex As Exception
             End Try
 
@@ -696,7 +696,7 @@ Public Class clsEcotaxe
             Dim c1 As Integer = 0
 
             Try
-                c1 = SBOTools.GetSelect("SELECT COUNT(""Code"") FROM ""@SYMETIX_SORECOP""")
+                c1 = SBOTools.GetSelect("SELECT COUNT(""Code"") FROM ""@OPT1_SORECOP""")
             Catch ex As Exception
             End Try
 
@@ -866,14 +866,14 @@ Public Class clsEcotaxe
         ' The UDO means the new system. Without it, the DEEE table means the old one, and
         ' otherwise None. The COM object is released on both branches.
         If Not UDO.GetByKey("SYMETIX_ECOTAXE") Then
-            SBOTools.AddLog("L'UDO ""SYMETIX_ECOTAXE"" n'existe pas => vérification par présence de l'UDT ""SYMETIX_DEEE""", en_CategoryLog.InfoLogs_Low)
+            SBOTools.AddLog("L'UDO ""SYMETIX_ECOTAXE"" n'existe pas => vérification par présence de l'UDT ""OPT1_DEEE""", en_CategoryLog.InfoLogs_Low)
             SBOTools.ReleaseComObject(UDO)
 
-            If SBOTools.UDTExists("SYMETIX_DEEE") Then
-                SBOTools.AddLog("L'UDT ""SYMETIX_DEEE"" existe => mode de gestion = " & en_EcotaxeManagement.DEEE_SORECOP_UDT.ToString, en_CategoryLog.InfoLogs_Low)
+            If SBOTools.UDTExists("OPT1_DEEE") Then
+                SBOTools.AddLog("L'UDT ""OPT1_DEEE"" existe => mode de gestion = " & en_EcotaxeManagement.DEEE_SORECOP_UDT.ToString, en_CategoryLog.InfoLogs_Low)
                 GetEcotaxeManagementInCompany = en_EcotaxeManagement.DEEE_SORECOP_UDT
             Else
-                SBOTools.AddLog("L'UDT ""SYMETIX_DEEE"" n'existe pas => nothing", en_CategoryLog.InfoLogs_Low)
+                SBOTools.AddLog("L'UDT ""OPT1_DEEE"" n'existe pas => nothing", en_CategoryLog.InfoLogs_Low)
                 GetEcotaxeManagementInCompany = en_EcotaxeManagement.None
             End If
         Else

@@ -1,0 +1,60 @@
+Imports LorriNo
+Imports LorriNo.clsEcotaxe.en_EcotaxeManagement
+
+Public Class EcotaxeTests
+    Implements IDisposable
+
+    Private Const Company As String = "INSERT INTO OEXD VALUES (1, 'DEEE', 'D20', 'C20'), (2, 'SORECOP', 'D55', 'C55');" &
+        "INSERT INTO OITM (ItemCode, BWeight1) VALUES ('USB', 0.1); INSERT INTO OCRD (CardCode, ECVatGroup) VALUES ('C1', 'EX0');"
+
+    <Fact>
+    Public Sub OldDeeeSorecopSettingsMoveToTheEcotaxeObject()
+        Using c As New TestCompany(pSql:=Company)
+            c.Company.UseTrusted = True
+            Assert.True(Answering(Function() SBOTools.ParamsStdO1.CheckInstall_DEEESORECOP_OR_ECOTAXEV2(False, DEEE_SORECOP_UDT)))
+            c.Exec("UPDATE OEXD SET U_OPT1_TAX = CASE ExpnsCode WHEN 1 THEN 'DEEE' ELSE 'SORECOP' END;" &
+                   "UPDATE OITM SET U_OPT1_DEEE = 'DEEE-PAM2', U_OPT1_SORECOP = 'SOR-USB', U_OPT1_CAP_STOCKAGE = 32 WHERE ItemCode = 'USB'")
+            Assert.Equal(DEEE_SORECOP_UDT, clsEcotaxe.GetEcotaxeManagementInCompany(c.Company))
+            Assert.Equal(0.02, SBOTools.ParamsStdO1.GetDEEEPriceForItm("USB"))
+            Assert.Equal(1.28, SBOTools.ParamsStdO1.GetSORECOPAmountForItm("USB", 4))
+
+            ' Everything up to the SQL functions, which only SQL Server and HANA run.
+            Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() Answering(Function() SBOTools.ParamsStdO1.CheckInstall_DEEESORECOP_OR_ECOTAXEV2(False, Ecotaxe_UDO)))
+            Assert.Contains("SYMETIX_Ecotaxe_fnGetUnitPrice_Weight", ex.Message)
+            Assert.Equal(Ecotaxe_UDO, clsEcotaxe.GetEcotaxeManagementInCompany(c.Company))
+            Assert.Equal("5|1|SORECOP|2", c.Scalar("SELECT COUNT(*) || '|' || MIN(U_ExpnsCode) || '|' || (SELECT U_Flux || '|' || U_ExpnsCode FROM ""@SYMETIX_ECOTAXE"" WHERE Code = 'SOR-USB') FROM ""@SYMETIX_ECOTAXE"" WHERE Code LIKE 'DEEE%'"))
+            Assert.Equal(0.01, c.Scalar("SELECT U_MontantS FROM ""@SYMETIX_ECOTAXEL"" WHERE Code = 'SOR-USB'"))
+            Assert.Equal("DEEE-PAM2|SOR-USB", c.Scalar("SELECT U_SYMETIX_Ecotaxe1 || '|' || U_SYMETIX_Ecotaxe2 FROM OITM WHERE ItemCode = 'USB'"))
+            Assert.Equal(2, clsEcotaxe.GetFretLineNum("USB", 2))
+            Assert.Equal("C55", clsEcotaxe.GetVatCodeOFromOEXD("2"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WithoutOldSettingsTheStandardRulesTakeTheChosenFreight()
+        Using c As New TestCompany(pSql:=Company)
+            c.Company.UseTrusted = True
+            ' No old tables: the freight asked for each (the first by name is taken) goes with the standard rules.
+            Assert.ThrowsAny(Of Exception)(Function() Answering(Function() clsEcotaxe.CheckInstall()))
+            Assert.Equal("9|1", c.Scalar("SELECT COUNT(*) || '|' || MIN(U_ExpnsCode) FROM ""@SYMETIX_ECOTAXE"""))
+            clsEcotaxe.CheckInstallFMS()
+            ' 9 document forms: per freight its code, unit price and VAT code, then the exclusion; the country
+            ' settings' two searches; the object form's two.
+            Assert.Equal(94, c.Scalar("SELECT COUNT(*) FROM CSHS"))
+            Assert.Contains("($[$38.1.0], 2, $[RDR12.CountryS]", CStr(c.Scalar("SELECT QString FROM OUQR JOIN CSHS ON QueryId = IntrnalKey WHERE FormID = '139' AND ColID = '115'")))
+            c.Exec("UPDATE OCRD SET U_SYMETIX_EcoExclu = 'Y'")
+            Assert.True(clsEcotaxe.CardCodeIsExclude("C1"))
+            Assert.Equal("EX0", clsEcotaxe.GetVatCode("C1"))
+            Assert.Equal("D20", clsEcotaxe.GetVatCodeFromOEXD("1"))
+        End Using
+    End Sub
+
+    ' Presses the default button of each window the call opens (metadata confirmation, freight choice).
+    Private Shared Function Answering(Of T)(pCall As Func(Of T)) As T
+        Return MetadataInstallerTests.Answering(pCall, New List(Of String))
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SBOTools.ADO.ADOcnSBO = Nothing
+    End Sub
+End Class
