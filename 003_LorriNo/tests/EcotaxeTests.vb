@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports LorriNo
 Imports LorriNo.clsEcotaxe.en_EcotaxeManagement
 
@@ -34,9 +35,9 @@ Public Class EcotaxeTests
     Public Sub WithoutOldSettingsTheStandardRulesTakeTheChosenFreight()
         Using c As New TestCompany(pSql:=Company)
             c.Company.UseTrusted = True
-            ' No old tables: the freight asked for each (the first by name is taken) goes with the standard rules.
-            Assert.ThrowsAny(Of Exception)(Function() Answering(Function() clsEcotaxe.CheckInstall()))
-            Assert.Equal("9|1", c.Scalar("SELECT COUNT(*) || '|' || MIN(U_ExpnsCode) FROM ""@SYMETIX_ECOTAXE"""))
+            ' No old tables: the freight asked for each goes with the standard rules.
+            Assert.Contains("SYMETIX_Ecotaxe_fnGetUnitPrice_Weight", Assert.ThrowsAny(Of Exception)(Function() Answering(Function() clsEcotaxe.CheckInstall(), 2)).Message)
+            Assert.Equal("9|2", c.Scalar("SELECT COUNT(*) || '|' || MIN(U_ExpnsCode) FROM ""@SYMETIX_ECOTAXE"""))
             clsEcotaxe.CheckInstallFMS()
             ' 9 document forms: per freight its code, unit price and VAT code, then the exclusion; the country
             ' settings' two searches; the object form's two.
@@ -49,10 +50,32 @@ Public Class EcotaxeTests
         End Using
     End Sub
 
-    ' Presses the default button of each window the call opens (metadata confirmation, freight choice).
-    Private Shared Function Answering(Of T)(pCall As Func(Of T)) As T
-        Return MetadataInstallerTests.Answering(pCall, New List(Of String))
+    ' Presses the default button of each window the call opens (metadata confirmation); the freight
+    ' choice is answered with pFret.
+    Private Shared Function Answering(Of T)(pCall As Func(Of T), Optional pFret As Integer = 0) As T
+        Dim tm As New Timer With {.Interval = 300}
+        AddHandler tm.Tick, Sub()
+                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                    If TypeOf f Is frmEcotaxe_FretChoice Then
+                                        CType(f, frmEcotaxe_FretChoice).ExpnsCode = pFret
+                                        f.DialogResult = DialogResult.OK
+                                    ElseIf f.AcceptButton IsNot Nothing Then
+                                        f.AcceptButton.PerformClick()
+                                    End If
+                                Next
+                            End Sub
+        tm.Start()
+        Try
+            Return pCall()
+        Finally
+            tm.Dispose()
+        End Try
     End Function
+
+    ' The install opens the shared ADO connection only when none is left from another company.
+    Public Sub New()
+        SBOTools.ADO.ADOcnSBO = Nothing
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         SBOTools.ADO.ADOcnSBO = Nothing
