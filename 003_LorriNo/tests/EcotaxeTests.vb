@@ -31,9 +31,11 @@ Public Class EcotaxeTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub WithoutOldSettingsTheStandardRulesTakeTheChosenFreight()
-        Using c As New TestCompany(pSql:=Company)
+    <Theory>
+    <InlineData(SAPbobsCOM.BoDataServerTypes.dst_MSSQL2016, "ISNULL(c.")>
+    <InlineData(SAPbobsCOM.BoDataServerTypes.dst_HANADB, "IFNULL(c.")>
+    Public Sub WithoutOldSettingsTheStandardRulesTakeTheChosenFreight(pServerType As SAPbobsCOM.BoDataServerTypes, pVatSearch As String)
+        Using c As New TestCompany(pServerType:=pServerType, pSql:=Company)
             c.Company.UseTrusted = True
             ' No old tables: the freight asked for each goes with the standard rules.
             Assert.Contains("SYMETIX_Ecotaxe_fnGetUnitPrice_Weight", Assert.ThrowsAny(Of Exception)(Function() Answering(Function() clsEcotaxe.CheckInstall(), 2)).Message)
@@ -43,6 +45,7 @@ Public Class EcotaxeTests
             ' settings' two searches; the object form's two.
             Assert.Equal(94, c.Scalar("SELECT COUNT(*) FROM CSHS"))
             Assert.Contains("($[$38.1.0], 2, $[RDR12.CountryS]", CStr(c.Scalar("SELECT QString FROM OUQR JOIN CSHS ON QueryId = IntrnalKey WHERE FormID = '139' AND ColID = '115'")))
+            Assert.Contains(pVatSearch, CStr(c.Scalar("SELECT QString FROM OUQR JOIN CSHS ON QueryId = IntrnalKey WHERE FormID = '139' AND ColID = '133'")))
             c.Exec("UPDATE OCRD SET U_SYMETIX_EcoExclu = 'Y'")
             Assert.True(clsEcotaxe.CardCodeIsExclude("C1"))
             Assert.Equal("EX0", clsEcotaxe.GetVatCode("C1"))
