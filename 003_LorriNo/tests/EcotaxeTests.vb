@@ -19,9 +19,9 @@ Public Class EcotaxeTests
             Assert.Equal(0.02, SBOTools.ParamsStdO1.GetDEEEPriceForItm("USB"))
             Assert.Equal(1.28, SBOTools.ParamsStdO1.GetSORECOPAmountForItm("USB", 4))
 
-            ' Everything up to the SQL functions, which only SQL Server and HANA run.
-            Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() Answering(Function() SBOTools.ParamsStdO1.CheckInstall_DEEESORECOP_OR_ECOTAXEV2(False, Ecotaxe_UDO)))
-            Assert.Contains("SYMETIX_Ecotaxe_fnGetUnitPrice_Weight", ex.Message)
+            ' The SQL functions are kept by the company (only SQL Server and HANA run them).
+            Answering(Function() SBOTools.ParamsStdO1.CheckInstall_DEEESORECOP_OR_ECOTAXEV2(False, Ecotaxe_UDO))
+            Assert.Equal("FUNCTION", c.Scalar("SELECT ROUTINE_TYPE FROM ""INFORMATION_SCHEMA.ROUTINES"" WHERE ROUTINE_NAME = 'SYMETIX_Ecotaxe_fnGetUnitPrice_Weight'"))
             Assert.Equal(Ecotaxe_UDO, clsEcotaxe.GetEcotaxeManagementInCompany(c.Company))
             Assert.Equal("5|1|SORECOP|2", c.Scalar("SELECT COUNT(*) || '|' || MIN(U_ExpnsCode) || '|' || (SELECT U_Flux || '|' || U_ExpnsCode FROM ""@SYMETIX_ECOTAXE"" WHERE Code = 'SOR-USB') FROM ""@SYMETIX_ECOTAXE"" WHERE Code LIKE 'DEEE%'"))
             Assert.Equal(0.01, c.Scalar("SELECT U_MontantS FROM ""@SYMETIX_ECOTAXEL"" WHERE Code = 'SOR-USB'"))
@@ -38,9 +38,8 @@ Public Class EcotaxeTests
         Using c As New TestCompany(pServerType:=pServerType, pSql:=Company)
             c.Company.UseTrusted = True
             ' No old tables: the freight asked for each goes with the standard rules.
-            Assert.Contains("SYMETIX_Ecotaxe_fnGetUnitPrice_Weight", Assert.ThrowsAny(Of Exception)(Function() Answering(Function() clsEcotaxe.CheckInstall(), 2)).Message)
+            Assert.True(Answering(Function() clsEcotaxe.CheckInstall(), 2))
             Assert.Equal("9|2", c.Scalar("SELECT COUNT(*) || '|' || MIN(U_ExpnsCode) FROM ""@SYMETIX_ECOTAXE"""))
-            clsEcotaxe.CheckInstallFMS()
             ' 9 document forms: per freight its code, unit price and VAT code, then the exclusion; the country
             ' settings' two searches; the object form's two.
             Assert.Equal(94, c.Scalar("SELECT COUNT(*) FROM CSHS"))
