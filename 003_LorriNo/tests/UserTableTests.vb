@@ -1,10 +1,11 @@
 Imports LorriNo
 
 Public Class UserTableTests
-    <Fact>
-    Public Sub InsertManagerInsertsItsRowsAfterTheHighestCode()
-        ' The SQL Server branch sends one T-SQL batch (variables), which only SQL Server runs.
-        Using c As New TestCompany(pServerType:=SAPbobsCOM.BoDataServerTypes.dst_HANADB)
+    <Theory>
+    <InlineData(SAPbobsCOM.BoDataServerTypes.dst_MSSQL2016)>
+    <InlineData(SAPbobsCOM.BoDataServerTypes.dst_HANADB)>
+    Public Sub InsertManagerInsertsItsRowsAfterTheHighestCode(pServerType As SAPbobsCOM.BoDataServerTypes)
+        Using c As New TestCompany(pServerType:=pServerType)
             UserMetadataTests.AddTableAndField(c)
             c.Exec("INSERT INTO ""@IXVINOR_TST"" VALUES ('7', '7', 'A');")
             Dim m As New SBOTools.DI.UserTables.InsertManager("[@IXVINOR_TST]")
