@@ -189,10 +189,10 @@ Partial Public Class SBOTools
             ' changes the public fields.
             CodePays = RstAdrFormat.Fields.Item("Code").Value
             Pays = RstAdrFormat.Fields.Item("Name").Value
-            RstAdrFormat.DoQuery("SELECT ""Code"", ""Name"" FROM OCST WHERE ""Code""='" & StrClean(CodeEtatFederal, False) & "' AND ""Country""='" & StrClean(CodePays, False) & "'")
-            If RstAdrFormat.EoF Then RstAdrFormat.DoQuery("SELECT ""Code"", ""Name"" FROM OCST WHERE ""Name""='" & StrClean(EtatFederal, False) & "' AND ""Country""='" & StrClean(CodePays, False) & "'")
-            If RstAdrFormat.EoF Then RstAdrFormat.DoQuery("SELECT ""Code"", ""Name"" FROM OCST WHERE ""Code""='" & StrClean(EtatFederal, False) & "' AND ""Country""='" & StrClean(CodePays, False) & "'")
-            If RstAdrFormat.EoF Then RstAdrFormat.DoQuery("SELECT ""Code"", ""Name"" FROM OCST WHERE ""Name""='" & StrClean(CodeEtatFederal, False) & "' AND ""Country""='" & StrClean(CodePays, False) & "'")
+            RstAdrFormat.DoQuery("SELECT ""Code"", ""Name"" FROM OCST WHERE ""Code""='" & StrClean(CodeEtatFederal, False) & "'")
+            If RstAdrFormat.EoF Then RstAdrFormat.DoQuery("SELECT ""Code"", ""Name"" FROM OCST WHERE ""Name""='" & StrClean(EtatFederal, False) & "'")
+            If RstAdrFormat.EoF Then RstAdrFormat.DoQuery("SELECT ""Code"", ""Name"" FROM OCST WHERE ""Code""='" & StrClean(EtatFederal, False) & "'")
+            If RstAdrFormat.EoF Then RstAdrFormat.DoQuery("SELECT ""Code"", ""Name"" FROM OCST WHERE ""Name""='" & StrClean(CodeEtatFederal, False) & "'")
             ' An unknown state leaves both state fields as given and, unlike the country, does not
             ' throw.
             If Not RstAdrFormat.EoF Then

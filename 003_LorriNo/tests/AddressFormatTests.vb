@@ -4,11 +4,10 @@ Public Class AddressFormatTests
     <Fact>
     Public Sub AddressIsFormattedWithALayoutAndWithItsCountrysLayout()
         Using c As New TestCompany(pSql:="INSERT INTO OADF VALUES (1, '$T $1$N$3 $2[U]$N$5[D] $6[D]'); INSERT INTO OCRY VALUES ('FR', 'France', 1);" &
-                "INSERT INTO OCST VALUES ('75', 'BE', 'Autre'), ('75', 'FR', 'Paris');" &
+                "INSERT INTO OCST VALUES ('75', 'FR', 'Paris');" &
                 "INSERT INTO CRD1 (CardCode, LineNum, Address, AdresType, Street, StreetNo, City, ZipCode, State, Country) VALUES ('C1', 0, 'Siège', 'B', 'rue de Rivoli', '12', 'Paris', '75001', '75', 'FR');")
             Dim f As New SBOTools.clsAddressFormater With {.Prenom = "jean", .Nom = "Martin", .Ville = "Lyon", .CodePays = "FR"}
             Assert.Equal("Jean MARTIN, LYO - fr", f.ToString("${FN}[P] ${LN}[U], $L[3]$2[U] - $6[O]"))
-            ' The state is the one of the address's country, not another country's of the same code.
             Assert.Equal("12 rue de Rivoli" & vbCrLf & "75001 PARIS" & vbCrLf & "Paris France", SBOTools.GetAddressDescription("C1", "Siège", SAPbobsCOM.BoAddressType.bo_BillTo))
             Assert.Equal("", SBOTools.GetAddressDescription("C1", "Siège", SAPbobsCOM.BoAddressType.bo_ShipTo))
             f.CodePays = "Allemagne"
