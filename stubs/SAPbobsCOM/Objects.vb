@@ -831,16 +831,7 @@ Public Class BatchNumbers
     Inherits DILines
     Implements IBatchNumbers
     ' The document line the row belongs to (its own column, set from the line when saved).
-    Public Property BaseLineNumber As Integer Implements IBatchNumbers.BaseLineNumber
-        Get
-            Dim v As Object = Nothing
-            Row.TryGetValue("BaseLinNum", v)
-            Return If(v Is Nothing, 0, CInt(v))
-        End Get
-        Set(value As Integer)
-            Row("BaseLinNum") = value
-        End Set
-    End Property
+    <Col("BaseLinNum")> Public Property BaseLineNumber As Integer Implements IBatchNumbers.BaseLineNumber
     <Col("BatchNum")> Public Property BatchNumber As String Implements IBatchNumbers.BatchNumber
     Public Property Quantity As Double Implements IBatchNumbers.Quantity
 
@@ -875,16 +866,7 @@ Public Class SerialNumbers
     Inherits DILines
     Implements ISerialNumbers
     ' The document line the row belongs to (its own column, set from the line when saved).
-    Public Property BaseLineNumber As Integer Implements ISerialNumbers.BaseLineNumber
-        Get
-            Dim v As Object = Nothing
-            Row.TryGetValue("BaseLinNum", v)
-            Return If(v Is Nothing, 0, CInt(v))
-        End Get
-        Set(value As Integer)
-            Row("BaseLinNum") = value
-        End Set
-    End Property
+    <Col("BaseLinNum")> Public Property BaseLineNumber As Integer Implements ISerialNumbers.BaseLineNumber
     <Col("SysSerial")> Public Property SystemSerialNumber As Integer Implements ISerialNumbers.SystemSerialNumber
     <Col("IntrSerial")> Public Property InternalSerialNumber As String Implements ISerialNumbers.InternalSerialNumber
     <Col("SuppSerial")> Public Property ManufacturerSerialNumber As String Implements ISerialNumbers.ManufacturerSerialNumber
