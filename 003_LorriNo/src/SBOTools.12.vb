@@ -148,23 +148,30 @@ Partial Public Class SBOTools
     ''' Crée la table IXVINOR_SBOTSQL (U_SQLLogin, U_SQLPass) si elle n'existe pas. False si la création échoue.
     ''' </summary>
     Public Shared Function InitIXVINOR_SBOTSQL() As Boolean
+        Return InitLoginTable("IXVINOR_SBOTSQL", "Connexion SQL", "SQLLogin", "SQLPass")
+    End Function
+
+    ''' <summary>
+    ''' Crée la table utilisateur pTable et ses champs alphanumériques de 250 caractères pFields si elle n'existe pas.
+    ''' False si la création échoue.
+    ''' </summary>
+    Friend Shared Function InitLoginTable(ByVal pTable As String, ByVal pDescription As String, ByVal ParamArray pFields As String()) As Boolean
         Dim lRet As Integer
         Dim UDTMD As SAPbobsCOM.UserTablesMD
         Dim UDFMD As SAPbobsCOM.UserFieldsMD
-        Dim tmp As String = "IXVINOR_SBOTSQL"
 
-        If UDTExists(tmp) Then Return True
+        If UDTExists(pTable) Then Return True
         UDTMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
-        UDTMD.TableName = tmp
-        UDTMD.TableDescription = "Connexion SQL"
+        UDTMD.TableName = pTable
+        UDTMD.TableDescription = pDescription
         UDTMD.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject
         lRet = UDTMD.Add
         SBOTools.ReleaseComObject(UDTMD)
         If lRet <> 0 Then Return False
 
-        For Each li_Field As String In {"SQLLogin", "SQLPass"}
+        For Each li_Field As String In pFields
             UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            UDFMD.TableName = tmp
+            UDFMD.TableName = pTable
             UDFMD.Name = li_Field
             UDFMD.Description = li_Field
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha

@@ -199,7 +199,7 @@ Partial Public Class SBOTools
         ' the product name makes existing stored passwords unreadable.
         Dim fIV As Object = IXVINOR_ClassLib.Objets.MD5(fTableID & "K¨.", False)
 
-        If Not InitIXVINOR_SBOTALTCNXPRM() Then Throw New Exception("Echec de la création de la table IXVINOR_SBOTALTCNXPRM : " & SBOcomp.GetLastErrorDescription)
+        If Not InitLoginTable("IXVINOR_SBOTALTCNXPRM", "Connexion alternative", "UserSAP", "PassSAP") Then Throw New Exception("Echec de la création de la table IXVINOR_SBOTALTCNXPRM : " & SBOcomp.GetLastErrorDescription)
         fRSet.DoQuery("Select * from ""@IXVINOR_SBOTALTCNXPRM"" where ""Code""='" & IXVINOR_ClassLib.Objets.StrClean(fTableID, False) & "'")
 
         If fRSet.EoF Then
@@ -274,36 +274,6 @@ Partial Public Class SBOTools
             End With
         End If
     End Sub
-
-    ''' <summary>
-    ''' Crée la table IXVINOR_SBOTALTCNXPRM (U_UserSAP, U_PassSAP) lue par ConnectSboAlt si elle n'existe pas. False si la création échoue.
-    ''' </summary>
-    Private Shared Function InitIXVINOR_SBOTALTCNXPRM() As Boolean
-        Dim lRet As Integer
-        Dim tmp As String = "IXVINOR_SBOTALTCNXPRM"
-
-        If UDTExists(tmp) Then Return True
-        Dim UDTMD As SAPbobsCOM.UserTablesMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
-        UDTMD.TableName = tmp
-        UDTMD.TableDescription = "Connexion alternative"
-        UDTMD.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject
-        lRet = UDTMD.Add
-        SBOTools.ReleaseComObject(UDTMD)
-        If lRet <> 0 Then Return False
-
-        For Each li_Field As String In {"UserSAP", "PassSAP"}
-            Dim UDFMD As SAPbobsCOM.UserFieldsMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            UDFMD.TableName = tmp
-            UDFMD.Name = li_Field
-            UDFMD.Description = li_Field
-            UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
-            UDFMD.EditSize = 250
-            lRet = UDFMD.Add
-            SBOTools.ReleaseComObject(UDFMD)
-            If lRet <> 0 Then Return False
-        Next
-        Return True
-    End Function
 
     ''' <summary>
     ''' Vérifie l'existence d'une table définie par l'utilisateur
