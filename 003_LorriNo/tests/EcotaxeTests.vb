@@ -55,23 +55,14 @@ Public Class EcotaxeTests
     ' Presses the default button of each window the call opens (metadata confirmation); the freight
     ' choice is answered with pFret.
     Private Shared Function Answering(Of T)(pCall As Func(Of T), Optional pFret As Integer = 0) As T
-        Dim tm As New Timer With {.Interval = 300}
-        AddHandler tm.Tick, Sub()
-                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                    If TypeOf f Is frmEcotaxe_FretChoice Then
-                                        CType(f, frmEcotaxe_FretChoice).ExpnsCode = pFret
-                                        f.DialogResult = DialogResult.OK
-                                    ElseIf f.AcceptButton IsNot Nothing Then
-                                        f.AcceptButton.PerformClick()
-                                    End If
-                                Next
-                            End Sub
-        tm.Start()
-        Try
-            Return pCall()
-        Finally
-            tm.Dispose()
-        End Try
+        Return MetadataInstallerTests.Answering(pCall, Sub(f)
+                                                           If TypeOf f Is frmEcotaxe_FretChoice Then
+                                                               CType(f, frmEcotaxe_FretChoice).ExpnsCode = pFret
+                                                               f.DialogResult = DialogResult.OK
+                                                           ElseIf f.AcceptButton IsNot Nothing Then
+                                                               f.AcceptButton.PerformClick()
+                                                           End If
+                                                       End Sub)
     End Function
 
     ' The install opens the shared ADO connection only when none is left from another company.

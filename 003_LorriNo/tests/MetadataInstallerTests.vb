@@ -18,13 +18,20 @@ Public Class MetadataInstallerTests
     ''' <summary>Runs pCall while pressing the default button of each window it opens; the lines of their
     ''' lists go to Shown.</summary>
     Friend Shared Function Answering(Of T)(pCall As Func(Of T), Shown As List(Of String)) As T
-        Dim tm As New Timer With {.Interval = 300}
-        AddHandler tm.Tick, Sub()
-                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+        Return Answering(pCall, Sub(f)
                                     For Each lv As ListView In f.Controls.OfType(Of ListView)()
                                         Shown.AddRange(From li As ListViewItem In lv.Items Select li.Text & " " & li.SubItems(1).Text)
                                     Next
                                     If f.AcceptButton IsNot Nothing Then f.AcceptButton.PerformClick() Else f.Close()
+                                End Sub)
+    End Function
+
+    ''' <summary>Runs the call while each window it opens is handed to pAnswer.</summary>
+    Friend Shared Function Answering(Of T)(pCall As Func(Of T), pAnswer As Action(Of Form)) As T
+        Dim tm As New Timer With {.Interval = 300}
+        AddHandler tm.Tick, Sub()
+                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                    pAnswer(f)
                                 Next
                             End Sub
         tm.Start()
