@@ -76,17 +76,6 @@ Public Class Connection
     Public Function Execute(ByVal CommandText As String) As Recordset
         If Cn Is Nothing Then Throw New InvalidOperationException("La connexion est fermée.")
         Dim rs As New Recordset
-        ' SQLite has no SQL functions or procedures: CREATE keeps the definition (without running
-        ' it) in the server's catalogue view INFORMATION_SCHEMA.ROUTINES, DROP removes it.
-        Dim m As Match = Regex.Match(CommandText, "^\s*(CREATE|DROP)\s+(FUNCTION|PROCEDURE)\s+[\[""]?([\w#@$]+)", RegexOptions.IgnoreCase)
-        If m.Success Then
-            SqliteCompany.Run(Cn, "CREATE TABLE IF NOT EXISTS ""INFORMATION_SCHEMA.ROUTINES"" (ROUTINE_TYPE TEXT, ROUTINE_NAME TEXT, ROUTINE_DEFINITION TEXT)", Nothing)
-            Dim found As Boolean = SqliteCompany.Run(Cn, "SELECT 1 FROM ""INFORMATION_SCHEMA.ROUTINES"" WHERE ROUTINE_NAME = @p0 COLLATE NOCASE", Nothing, m.Groups(3).Value).Rows.Count > 0
-            If found = m.Groups(1).Value.ToUpperInvariant.Equals("CREATE") Then Throw New InvalidOperationException(If(found, "Un objet nommé '" & m.Groups(3).Value & "' existe déjà.", "Objet introuvable : " & m.Groups(3).Value))
-            SqliteCompany.Run(Cn, If(found, "DELETE FROM ""INFORMATION_SCHEMA.ROUTINES"" WHERE ROUTINE_NAME = @p0 COLLATE NOCASE", "INSERT INTO ""INFORMATION_SCHEMA.ROUTINES"" VALUES (@p1, @p0, @p2)"), Nothing, m.Groups(3).Value, m.Groups(2).Value.ToUpperInvariant, CommandText)
-            rs.Load(New SqlResult, CommandText)
-            Return rs
-        End If
         rs.Load(SqliteCompany.Run(Cn, CommandText, Nothing), CommandText)
         Return rs
     End Function

@@ -1,6 +1,7 @@
 ' Shared by the stand-ins for the SAP Business One DI API and for Microsoft ADO (compiled into both):
 ' opens a company file <folder>/<database>.sqlite, adapts the project's SQL where SQLite lacks what it
-' uses (T-SQL's STUFF and LEN are added to SQLite as functions), and reads a statement's rows into memory.
+' uses (T-SQL's STUFF and LEN are added to SQLite as functions; SQL functions and procedures are only
+' catalogued), and reads a statement's rows into memory.
 Imports System.IO
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
@@ -106,6 +107,8 @@ Friend Module SqliteCompany
     ' Runs pSql (adapted) with the values @p0, @p1... and reads its rows.
     Public Function Run(pCn As SqliteConnection, pSql As String, pTrans As SqliteTransaction, ParamArray pValues As Object()) As SqlResult
         If Regex.IsMatch(pSql, "^\s*(?:begin\s+tran\w*\s+)?declare\s+@", RegexOptions.IgnoreCase) Then Return RunBatch(pCn, pSql, pTrans)
+        Dim routine As Match = Regex.Match(pSql, "^\s*(CREATE|DROP)\s+(FUNCTION|PROCEDURE)\s+[\[""]?([\w#@$]+)", RegexOptions.IgnoreCase)
+        If routine.Success Then Return RunRoutine(pCn, routine, pSql, pTrans)
         Dim res As New SqlResult
         Dim sql As String = AdaptToCompany(Adapt(pSql), pCn.DataSource)
         If sql = "" Then Return res
@@ -132,6 +135,17 @@ Friend Module SqliteCompany
             End Using
         End Using
         Return res
+    End Function
+
+    ' SQLite has no SQL functions or procedures: CREATE keeps the definition (without running it) in the
+    ' server's catalogue view INFORMATION_SCHEMA.ROUTINES, DROP removes it.
+    Private Function RunRoutine(pCn As SqliteConnection, pRoutine As Match, pSql As String, pTrans As SqliteTransaction) As SqlResult
+        Dim name As String = pRoutine.Groups(3).Value
+        Run(pCn, "CREATE TABLE IF NOT EXISTS ""INFORMATION_SCHEMA.ROUTINES"" (ROUTINE_TYPE TEXT, ROUTINE_NAME TEXT, ROUTINE_DEFINITION TEXT)", pTrans)
+        Dim found As Boolean = Run(pCn, "SELECT 1 FROM ""INFORMATION_SCHEMA.ROUTINES"" WHERE ROUTINE_NAME = @p0 COLLATE NOCASE", pTrans, name).Rows.Count > 0
+        If found = pRoutine.Groups(1).Value.ToUpperInvariant.Equals("CREATE") Then Throw New InvalidOperationException(If(found, "Un objet nommé '" & name & "' existe déjà.", "Objet introuvable : " & name))
+        Run(pCn, If(found, "DELETE FROM ""INFORMATION_SCHEMA.ROUTINES"" WHERE ROUTINE_NAME = @p0 COLLATE NOCASE", "INSERT INTO ""INFORMATION_SCHEMA.ROUTINES"" VALUES (@p1, @p0, @p2)"), pTrans, name, pRoutine.Groups(2).Value.ToUpperInvariant, pSql)
+        Return New SqlResult
     End Function
 
     ' A T-SQL batch with local variables, as the project numbers the rows of its user tables: begin tran, declare @v,
