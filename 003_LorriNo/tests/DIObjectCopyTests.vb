@@ -136,6 +136,17 @@ Public Class DIObjectCopyTests
     End Sub
 
     <Fact>
+    Public Sub SequentialUpdateFromAPartnerWithoutDiscountGroupsCompletes()
+        Using c As New TestCompany(pSql:=Partners)
+            SBOTools.LastErrorNum = 0
+            SBOTools.UpdateBusinessPartner_Sequential(Partner("C1"), Partner("C2"), New ArrayList From {"CardCode", "BPCode"})
+            Assert.True(SBOTools.LastErrorNum = 0, SBOTools.LastErrorString)
+            Assert.Equal("Un C Paul LIV", c.Scalar("SELECT CardName || ' ' || CardType || ' ' || CntctPrsn || ' ' || ShipToDef FROM OCRD WHERE CardCode = 'C2'"))
+            Assert.Equal(0L, c.Scalar("SELECT COUNT(*) FROM OSPG"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub QueryIsWrittenToACsvFileAndAppended()
         Using c As New TestCompany(pSql:="INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('C1', 'Un; et deux', 'C');")
             Dim f As String = Path.Combine(c.Folder, "bp.csv")

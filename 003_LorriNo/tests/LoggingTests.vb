@@ -8,17 +8,19 @@ Public Class LoggingTests
         SBOTools.logs.Clear()
     End Sub
 
-    <Fact>
-    Public Sub InitLogTableAndAddLogWriteFileAndTableByLevel()
-        Using c As New TestCompany(pServerType:=SAPbobsCOM.BoDataServerTypes.dst_HANADB)
+    <Theory>
+    <InlineData(SAPbobsCOM.BoDataServerTypes.dst_HANADB)>
+    <InlineData(SAPbobsCOM.BoDataServerTypes.dst_MSSQL2016)>
+    Public Sub InitLogTableAndAddLogWriteFileAndTableByLevel(pServerType As SAPbobsCOM.BoDataServerTypes)
+        Using c As New TestCompany(pServerType:=pServerType)
             Dim logFile As String = Path.Combine(c.Folder, "log.txt")
             Try
-                ' The archive procedure is checked in the server's catalog (SYS.OBJECTS), which a
-                ' SQLite company lacks: that last step fails here, after the tables.
-                Record.Exception(Function() SBOTools.InitLogTable())
+                Assert.True(SBOTools.InitLogTable())
                 Assert.True(SBOTools.UDTExists("IXVINOR_SBOTLogArc"))
                 c.Exec("INSERT INTO ""@IXVINOR_SBOTLOGP"" (""Code"", ""Name"", ""U_LogInFile"", ""U_LogInDB"", ""U_LogLevel"", ""U_LogFile"") VALUES ('1', '1', 'Y', 'Y', 1, '" & logFile & "');")
-                Record.Exception(Function() SBOTools.InitLogTable())
+                ' The second call finds the archive procedure in the server's catalog and keeps it.
+                Assert.True(SBOTools.InitLogTable())
+                Assert.Equal("PROCEDURE", c.Scalar("SELECT group_concat(ROUTINE_TYPE) FROM ""INFORMATION_SCHEMA.ROUTINES"" WHERE ROUTINE_NAME = 'IXVINOR_ArchiveLog'"))
 
                 SBOTools.AddLog("Erreur", 0, BoStatusBarMessageType.smt_Error)
                 SBOTools.AddLog("Attention", 1)

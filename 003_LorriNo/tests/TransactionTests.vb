@@ -53,7 +53,7 @@ Public Class TransactionTests
     <Fact>
     Public Sub EntriesLoggedInARolledBackTransactionAreWrittenAfterIt()
         Using c As New TestCompany(pServerType:=BoDataServerTypes.dst_HANADB)
-            Record.Exception(Function() SBOTools.InitLogTable())
+            SBOTools.InitLogTable()
             SBOTools.LogInDB = True : SBOTools.LogLevel = 5
             Try
                 SBOTools.StartTransaction("journal")

@@ -120,12 +120,6 @@ Public Class Recordset
         End Get
     End Property
 
-    Public ReadOnly Property BOF As Boolean
-        Get
-            Return Pos < 0 OrElse Opened().Rows.Count = 0
-        End Get
-    End Property
-
     Public ReadOnly Property RecordCount As Integer
         Get
             Return Opened().Rows.Count

@@ -257,12 +257,6 @@ Public Class Recordset
         End Get
     End Property
 
-    Public ReadOnly Property BoF As Boolean
-        Get
-            Return Pos <= 0
-        End Get
-    End Property
-
     Public ReadOnly Property RecordCount As Integer
         Get
             Return Res.Rows.Count

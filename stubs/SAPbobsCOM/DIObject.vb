@@ -129,7 +129,9 @@ Public MustInherit Class DIRows
             Return SqliteCompany.DateText(d)
         End If
         If v.GetType().IsEnum Then
-            Dim a As DbAttribute = CType(Attribute.GetCustomAttribute(v.GetType().GetField(v.ToString()), GetType(DbAttribute)), DbAttribute)
+            ' A value that names no member (a blank line's) is kept as its number.
+            Dim f As FieldInfo = v.GetType().GetField(v.ToString())
+            Dim a As DbAttribute = If(f Is Nothing, Nothing, CType(Attribute.GetCustomAttribute(f, GetType(DbAttribute)), DbAttribute))
             Return If(a Is Nothing, CObj(Convert.ToInt32(v)), a.Code)
         End If
         Return v

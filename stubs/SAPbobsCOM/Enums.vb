@@ -193,10 +193,11 @@ Public Enum BoFormattedSearchActionEnum
     <Db("V")> bofsaValidValues = 2
 End Enum
 
+' No member is 0: the blank line of a partner without discount groups has no base type.
 Public Enum DiscountGroupBaseObjectEnum
-    <Db("4")> dgboItemGroups = 0
-    <Db("8")> dgboItemProperties = 1
-    <Db("43")> dgboManufacturer = 2
+    <Db("4")> dgboItemGroups = 4
+    <Db("8")> dgboItemProperties = 8
+    <Db("43")> dgboManufacturer = 43
 End Enum
 
 Public Enum ServiceTypes

@@ -472,7 +472,6 @@ Public Class ServiceContract_Lines
 End Class
 
 Public Interface ICustomerEquipmentCards
-    ReadOnly Property EquipmentCardNum As Integer
     Property CustomerCode As String
     Property ItemCode As String
     Property InternalSerialNum As String
@@ -484,7 +483,6 @@ End Interface
 Public Class CustomerEquipmentCards
     Inherits DIObject
     Implements ICustomerEquipmentCards
-    <Col("insID")> Public ReadOnly Property EquipmentCardNum As Integer Implements ICustomerEquipmentCards.EquipmentCardNum
     <Col("customer")> Public Property CustomerCode As String Implements ICustomerEquipmentCards.CustomerCode
     <Col("itemCode")> Public Property ItemCode As String Implements ICustomerEquipmentCards.ItemCode
     <Col("internalSN")> Public Property InternalSerialNum As String Implements ICustomerEquipmentCards.InternalSerialNum
@@ -944,7 +942,6 @@ Public Class UserPermissionForms
 End Class
 
 Public Interface IUserQueries
-    ReadOnly Property InternalKey As Integer
     Property QueryCategory As Integer
     Property QueryDescription As String
     Property Query As String
@@ -953,7 +950,6 @@ End Interface
 Public Class UserQueries
     Inherits DIObject
     Implements IUserQueries
-    <Col("IntrnalKey")> Public ReadOnly Property InternalKey As Integer Implements IUserQueries.InternalKey
     <Col("QCategory")> Public Property QueryCategory As Integer Implements IUserQueries.QueryCategory
     <Col("QName")> Public Property QueryDescription As String Implements IUserQueries.QueryDescription
     <Col("QString")> Public Property Query As String Implements IUserQueries.Query
@@ -1123,7 +1119,6 @@ End Class
 
 Public Interface IUserKeysMD
     Property TableName As String
-    ReadOnly Property KeyIndex As Integer
     Property KeyName As String
     Property Unique As BoYesNoEnum
     ReadOnly Property Elements As UserKeysMD_Elements
@@ -1133,7 +1128,6 @@ Public Class UserKeysMD
     Inherits DIObject
     Implements IUserKeysMD
     Public Property TableName As String Implements IUserKeysMD.TableName
-    <Col("KeyId")> Public ReadOnly Property KeyIndex As Integer Implements IUserKeysMD.KeyIndex
     Public Property KeyName As String Implements IUserKeysMD.KeyName
     <Col("UniqueKey")> Public Property Unique As BoYesNoEnum Implements IUserKeysMD.Unique
     Public ReadOnly Property Elements As New UserKeysMD_Elements Implements IUserKeysMD.Elements
@@ -1180,7 +1174,6 @@ Public Interface IUserObjectsMD
     Property Code As String
     Property Name As String
     Property TableName As String
-    ReadOnly Property ChildTables As UserObjectMD_ChildTables
 End Interface
 
 Public Class UserObjectsMD
@@ -1189,7 +1182,6 @@ Public Class UserObjectsMD
     Public Property Code As String Implements IUserObjectsMD.Code
     Public Property Name As String Implements IUserObjectsMD.Name
     Public Property TableName As String Implements IUserObjectsMD.TableName
-    Public ReadOnly Property ChildTables As New UserObjectMD_ChildTables Implements IUserObjectsMD.ChildTables
 
     Friend Sub New()
         MyBase.New("OUDO", "Code")
@@ -1198,35 +1190,6 @@ Public Class UserObjectsMD
     Friend Overrides Function TypeCode() As BoObjectTypes
         Return BoObjectTypes.oUserObjectsMD
     End Function
-End Class
-
-Public Interface IUserObjectMD_ChildTables
-    Property TableName As String
-    ReadOnly Property Count As Integer
-    Sub SetCurrentLine(ByVal LineNum As Integer)
-    Sub Add()
-End Interface
-
-Public Class UserObjectMD_ChildTables
-    Inherits DILines
-    Implements IUserObjectMD_ChildTables
-    Public Property TableName As String Implements IUserObjectMD_ChildTables.TableName
-
-    Friend Sub New()
-        MyBase.New("UDO1", "SonNum", "Code", "Code")
-    End Sub
-
-    Private ReadOnly Property ICount As Integer Implements IUserObjectMD_ChildTables.Count
-        Get
-            Return Count
-        End Get
-    End Property
-    Private Sub ISetCurrentLine(ByVal LineNum As Integer) Implements IUserObjectMD_ChildTables.SetCurrentLine
-        SetCurrentLine(LineNum)
-    End Sub
-    Private Sub IAdd() Implements IUserObjectMD_ChildTables.Add
-        Add()
-    End Sub
 End Class
 
 Public Interface IUserTable

@@ -1,5 +1,6 @@
 ' Shared by the stand-ins for the SAP Business One DI API and for Microsoft ADO (compiled into both):
-' opens a company file <folder>/<database>.sqlite, adapts the project's SQL where SQLite lacks what it
+' opens a company file <folder>/<database>.sqlite (another database of the server is the file of its name
+' in the same folder), adapts the project's SQL where SQLite lacks what it
 ' uses (T-SQL's STUFF and LEN are added to SQLite as functions; SQL functions and procedures are only
 ' catalogued), and reads a statement's rows into memory.
 Imports System.IO
@@ -45,32 +46,61 @@ Friend Module SqliteCompany
     End Function
 
     ' The catalog views of SQL Server and HANA that the project's schema probes read, as temporary
-    ' views over sqlite_master ({0}: the company, which is its HANA schema).
+    ' views over sqlite_master and the catalogue of routines ({0}: the company, which is its HANA schema).
     Private ReadOnly CatalogViews As String() = {
-        "CREATE TEMP VIEW ""sys.objects"" AS SELECT name, CASE type WHEN 'table' THEN 'U' WHEN 'view' THEN 'V' ELSE 'TR' END AS type FROM main.sqlite_master WHERE type IN ('table','view','trigger')",
+        "CREATE TEMP VIEW ""sys.objects"" AS SELECT name, CASE type WHEN 'table' THEN 'U' WHEN 'view' THEN 'V' ELSE 'TR' END AS type FROM main.sqlite_master WHERE type IN ('table','view','trigger') " &
+            "UNION ALL SELECT ROUTINE_NAME, CASE ROUTINE_TYPE WHEN 'PROCEDURE' THEN 'P' ELSE 'FN' END FROM main.""INFORMATION_SCHEMA.ROUTINES""",
+        "CREATE TEMP VIEW sysobjects AS SELECT name, type AS xtype FROM ""sys.objects""",
         "CREATE TEMP VIEW ""INFORMATION_SCHEMA.TABLES"" AS SELECT name AS TABLE_NAME, CASE type WHEN 'table' THEN 'BASE TABLE' ELSE 'VIEW' END AS TABLE_TYPE FROM main.sqlite_master WHERE type IN ('table','view')",
         "CREATE TEMP VIEW table_columns AS SELECT m.name AS TABLE_NAME, c.name AS COLUMN_NAME, rtrim(substr(c.type, 1, instr(c.type || '(', '(') - 1)) AS TYPE_NAME, " &
             "CASE WHEN instr(c.type, '(') > 0 THEN CAST(substr(c.type, instr(c.type, '(') + 1) AS INTEGER) END AS LENGTH, " &
             "CASE WHEN instr(c.type, ',') > 0 THEN CAST(substr(c.type, instr(c.type, ',') + 1) AS INTEGER) END AS SCALE FROM main.sqlite_master m JOIN pragma_table_info(m.name) c WHERE m.type IN ('table','view')",
         "CREATE TEMP VIEW ""INFORMATION_SCHEMA.COLUMNS"" AS SELECT TABLE_NAME, COLUMN_NAME, lower(TYPE_NAME) AS DATA_TYPE, CASE WHEN SCALE IS NULL THEN LENGTH END AS CHARACTER_MAXIMUM_LENGTH, " &
             "CASE WHEN SCALE IS NOT NULL THEN LENGTH END AS NUMERIC_PRECISION, SCALE AS NUMERIC_SCALE FROM table_columns",
-        "CREATE TEMP VIEW ""PUBLIC.OBJECTS"" AS SELECT {0} AS SCHEMA_NAME, name AS OBJECT_NAME, upper(type) AS OBJECT_TYPE FROM main.sqlite_master WHERE type IN ('table','view','trigger')",
+        "CREATE TEMP VIEW ""PUBLIC.OBJECTS"" AS SELECT {0} AS SCHEMA_NAME, name AS OBJECT_NAME, upper(type) AS OBJECT_TYPE FROM main.sqlite_master WHERE type IN ('table','view','trigger') " &
+            "UNION ALL SELECT {0}, ROUTINE_NAME, ROUTINE_TYPE FROM main.""INFORMATION_SCHEMA.ROUTINES""",
         "CREATE TEMP VIEW ""PUBLIC.TABLES"" AS SELECT {0} AS SCHEMA_NAME, name AS TABLE_NAME FROM main.sqlite_master WHERE type = 'table'",
         "CREATE TEMP VIEW ""PUBLIC.TABLE_COLUMNS"" AS SELECT {0} AS SCHEMA_NAME, TABLE_NAME, COLUMN_NAME, upper(TYPE_NAME) AS DATA_TYPE_NAME, LENGTH, SCALE FROM table_columns"}
 
     ' The company file is its one database and schema: a qualifier naming it ("<db>". or "<db>"..,
     ' as HANA and SQL Server write it) is dropped, and USE or SET SCHEMA naming it leaves nothing to
-    ' run. The catalog names read the views above; HANA's ALTER TABLE ... ADD (<column>) loses its
-    ' parentheses.
-    Public Function AdaptToCompany(pSql As String, pDatabase As String) As String
+    ' run. A qualifier naming another database of the server reads that database's file beside the
+    ' company's (see OtherDatabase). The catalog names read the views above (HANA's SYS.OBJECTS is
+    ' PUBLIC.OBJECTS); HANA's ALTER TABLE ... ADD (<column>) loses its parentheses.
+    Public Function AdaptToCompany(pSql As String, pCn As SqliteConnection, pTrans As SqliteTransaction) As String
+        Dim pDatabase As String = pCn.DataSource
         Dim own As String = "(?:""" & Regex.Escape(pDatabase) & """|\[" & Regex.Escape(pDatabase) & "\])"
         If Regex.IsMatch(pSql, "^\s*(?:USE|SET\s+SCHEMA)\s+(?:" & own & "|" & Regex.Escape(pDatabase) & ")\s*;?\s*$", RegexOptions.IgnoreCase) Then Return ""
         Dim parts As String() = Regex.Split(pSql, "('(?:[^']|'')*')")
         For i As Integer = 0 To parts.Length - 1 Step 2
             parts(i) = Regex.Replace(parts(i), own & "\s*\.\.?", "", RegexOptions.IgnoreCase)
+            parts(i) = Regex.Replace(parts(i), """SYS""\.""OBJECTS""", "PUBLIC.OBJECTS", RegexOptions.IgnoreCase)
+            parts(i) = Regex.Replace(parts(i), "(?:\[([^\].]+)\]|""([^"".]+)"")\s*\.\.?", Function(m) OtherDatabase(pCn, pTrans, m))
             parts(i) = Regex.Replace(parts(i), "\b(sys\.objects|INFORMATION_SCHEMA\.(?:TABLES|COLUMNS)|PUBLIC\.(?:OBJECTS|TABLES|TABLE_COLUMNS))\b", """$1""", RegexOptions.IgnoreCase)
         Next
         Return Regex.Replace(String.Join("", parts), "^(\s*ALTER\s+TABLE\s+.+?\s+ADD)\s*\(\s*(.*)\)\s*$", "$1 $2", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+    End Function
+
+    ' A qualifier ([<db>].. or "<db>".) naming another database of the server, whose file is beside the
+    ' company's, reads that file, attached under the database's name. The server's SBO-COMMON, made
+    ' when it is missing, holds the tables that the code reads of it; other qualifiers are left as they are.
+    Private Function OtherDatabase(pCn As SqliteConnection, pTrans As SqliteTransaction, pQualifier As Match) As String
+        Dim name As String = pQualifier.Groups(1).Value & pQualifier.Groups(2).Value
+        Dim dbs As SqlResult = Run(pCn, "SELECT name, file FROM pragma_database_list", pTrans)
+        If Not dbs.Rows.Exists(Function(r) String.Equals(CStr(r(0)), name, StringComparison.OrdinalIgnoreCase)) Then
+            Dim f As String = FilePath(Path.GetDirectoryName(CStr(dbs.Rows.Find(Function(r) CStr(r(0)) = "main")(1))), name)
+            Dim common As Boolean = name.Equals("SBO-COMMON", StringComparison.OrdinalIgnoreCase)
+            If Not File.Exists(f) Then
+                If Not common Then Return pQualifier.Value
+                SqliteConnection.CreateFile(f)
+            End If
+            Run(pCn, "ATTACH DATABASE @p0 AS """ & name & """", pTrans, f)
+            If common Then
+                Run(pCn, "CREATE TABLE IF NOT EXISTS """ & name & """.SLSP (CompID INTEGER, CompType NVARCHAR(20))", pTrans)
+                Run(pCn, "CREATE TABLE IF NOT EXISTS """ & name & """.SLSPP (CompID INTEGER, ParamKey NVARCHAR(50), ParamValue NVARCHAR(254))", pTrans)
+            End If
+        End If
+        Return """" & name & """."
     End Function
 
     ' The one place where the project's SQL (T-SQL / HANA) is adapted to SQLite, outside string literals:
@@ -107,10 +137,10 @@ Friend Module SqliteCompany
     ' Runs pSql (adapted) with the values @p0, @p1... and reads its rows.
     Public Function Run(pCn As SqliteConnection, pSql As String, pTrans As SqliteTransaction, ParamArray pValues As Object()) As SqlResult
         If Regex.IsMatch(pSql, "^\s*(?:begin\s+tran\w*\s+)?declare\s+@", RegexOptions.IgnoreCase) Then Return RunBatch(pCn, pSql, pTrans)
-        Dim routine As Match = Regex.Match(pSql, "^\s*(CREATE|DROP)\s+(FUNCTION|PROCEDURE)\s+[\[""]?([\w#@$]+)", RegexOptions.IgnoreCase)
+        Dim routine As Match = Regex.Match(pSql, "^\s*(CREATE|DROP)\s+(FUNCTION|PROCEDURE|PROC)\s+[\[""]?([\w#@$]+)", RegexOptions.IgnoreCase)
         If routine.Success Then Return RunRoutine(pCn, routine, pSql, pTrans)
         Dim res As New SqlResult
-        Dim sql As String = AdaptToCompany(Adapt(pSql), pCn.DataSource)
+        Dim sql As String = AdaptToCompany(Adapt(pSql), pCn, pTrans)
         If sql = "" Then Return res
         Using cmd As New SqliteCommand(sql, pCn, pTrans)
             For i As Integer = 0 To pValues.Length - 1
@@ -137,14 +167,15 @@ Friend Module SqliteCompany
         Return res
     End Function
 
-    ' SQLite has no SQL functions or procedures: CREATE keeps the definition (without running it) in the
-    ' server's catalogue view INFORMATION_SCHEMA.ROUTINES, DROP removes it.
+    ' SQLite has no SQL functions or procedures: CREATE (PROCEDURE or PROC) keeps the definition (without
+    ' running it) in the server's catalogue INFORMATION_SCHEMA.ROUTINES (see company.sql), DROP removes it.
     Private Function RunRoutine(pCn As SqliteConnection, pRoutine As Match, pSql As String, pTrans As SqliteTransaction) As SqlResult
         Dim name As String = pRoutine.Groups(3).Value
-        Run(pCn, "CREATE TABLE IF NOT EXISTS ""INFORMATION_SCHEMA.ROUTINES"" (ROUTINE_TYPE TEXT, ROUTINE_NAME TEXT, ROUTINE_DEFINITION TEXT)", pTrans)
+        Dim kind As String = pRoutine.Groups(2).Value.ToUpperInvariant()
+        If kind = "PROC" Then kind = "PROCEDURE"
         Dim found As Boolean = Run(pCn, "SELECT 1 FROM ""INFORMATION_SCHEMA.ROUTINES"" WHERE ROUTINE_NAME = @p0 COLLATE NOCASE", pTrans, name).Rows.Count > 0
         If found = pRoutine.Groups(1).Value.ToUpperInvariant.Equals("CREATE") Then Throw New InvalidOperationException(If(found, "Un objet nommé '" & name & "' existe déjà.", "Objet introuvable : " & name))
-        Run(pCn, If(found, "DELETE FROM ""INFORMATION_SCHEMA.ROUTINES"" WHERE ROUTINE_NAME = @p0 COLLATE NOCASE", "INSERT INTO ""INFORMATION_SCHEMA.ROUTINES"" VALUES (@p1, @p0, @p2)"), pTrans, name, pRoutine.Groups(2).Value.ToUpperInvariant, pSql)
+        Run(pCn, If(found, "DELETE FROM ""INFORMATION_SCHEMA.ROUTINES"" WHERE ROUTINE_NAME = @p0 COLLATE NOCASE", "INSERT INTO ""INFORMATION_SCHEMA.ROUTINES"" VALUES (@p1, @p0, @p2)"), pTrans, name, kind, pSql)
         Return New SqlResult
     End Function
 

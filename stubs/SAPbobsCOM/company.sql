@@ -2,6 +2,9 @@
 -- project's code and the DI/ADO stand-ins read or write. A company is <folder>/<CompanyDB>.sqlite:
 --   sqlite3 <folder>/<CompanyDB>.sqlite < company.sql
 
+-- The server's catalogue of the SQL functions and procedures created in the company (kept, not run)
+CREATE TABLE "INFORMATION_SCHEMA.ROUTINES" (ROUTINE_TYPE TEXT, ROUTINE_NAME TEXT, ROUTINE_DEFINITION TEXT);
+
 -- Company, users, numbering
 CREATE TABLE OADM ("CompnyName" NVARCHAR(100), "MainCurncy" NVARCHAR(3), "DecSep" NVARCHAR(1), "ThousSep" NVARCHAR(1), "SumDec" INTEGER, "PriceDec" INTEGER, "RateDec" INTEGER, "QtyDec" INTEGER, "PercentDec" INTEGER, "MeasureDec" INTEGER, "TreePricOn" NVARCHAR(1), "SysCurrncy" NVARCHAR(3));
 CREATE TABLE OUSR ("USERID" INTEGER PRIMARY KEY, "USER_CODE" NVARCHAR(25) UNIQUE, "U_NAME" NVARCHAR(155), "SUPERUSER" NVARCHAR(1));
@@ -24,7 +27,6 @@ CREATE TABLE UFD1 ("TableID" NVARCHAR(20), "FieldID" INTEGER, "IndexID" INTEGER,
 CREATE TABLE OUKD ("TableName" NVARCHAR(20), "KeyId" INTEGER, "KeyName" NVARCHAR(20), "UniqueKey" NVARCHAR(1), PRIMARY KEY ("TableName", "KeyId"));
 CREATE TABLE UKD1 ("TableName" NVARCHAR(20), "KeyId" INTEGER, "SubKeyId" INTEGER, "ColAlias" NVARCHAR(50), PRIMARY KEY ("TableName", "KeyId", "SubKeyId"));
 CREATE TABLE OUDO ("Code" NVARCHAR(20) PRIMARY KEY, "Name" NVARCHAR(100), "TableName" NVARCHAR(20));
-CREATE TABLE UDO1 ("Code" NVARCHAR(20), "SonNum" INTEGER, "TableName" NVARCHAR(20), PRIMARY KEY ("Code", "SonNum"));
 
 -- User queries, formatted searches, permissions
 CREATE TABLE OQCN ("CategoryId" INTEGER PRIMARY KEY, "CatName" NVARCHAR(100));
