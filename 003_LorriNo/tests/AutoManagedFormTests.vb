@@ -39,9 +39,6 @@ Public Class AutoManagedFormTests
         Using c As New TestCompany(), ui As New TestClient(c)
             UserMetadataTests.AddTableAndField(c)
             c.Exec("INSERT INTO ""@IXVINOR_TST"" VALUES ('00000001', 'Un', 'A'), ('00000002', 'Deux', 'B');")
-            For Each m In {"1281", "1282", "1288", "1290"}
-                ui.App.Menus.Add(m, m, BoMenuType.mt_STRING, -1)
-            Next
             Dim f As New SampleForm
             SBOTools.UI.Forms.Add(f, pAutoManageUserTable:="[@IXVINOR_TST]")
             Assert.Same(f, SBOTools.UI.Forms.htForms(f.FormUID))

@@ -3,7 +3,7 @@ Public Class SampleExtension
     Inherits clsExtensionBase
 
     Public Overrides Sub init(pSBOapp As SAPbouiCOM.Application, pSBOcomp As SAPbobsCOM.Company)
-        pSBOapp.MessageBox(AppDomain.CurrentDomain.FriendlyName & ":" & AppName & ":" & pSBOcomp.CompanyDB)
+        pSBOapp.StatusBar.SetText(AppDomain.CurrentDomain.FriendlyName & ":" & AppName & ":" & pSBOcomp.CompanyDB)
     End Sub
 End Class
 
@@ -24,7 +24,7 @@ Public Class ExtensionTests
                                   String.Concat({"LorriNo.dll", "Interop.SAPbobsCOM.dll", "Interop.SAPbouiCOM.dll"}.Select(Function(f) "<File>" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, f) & "</File>")) &
                                   "</FilesDependencies></Extension>")
                 Dim ext As clsExtensionBase = SBOTools.LoadExtension("LorriNo.Tests", "SampleExtension", "App", dflt)
-                Assert.Equal({"LorriNo.Tests:App:TESTCO"}, app.MessageBoxTexts)
+                Assert.Equal({"LorriNo.Tests:App:TESTCO"}, app.StatusBar.Messages)
                 Assert.Equal(dflt, ext.DefaultDirectory)
                 Dim x64 As String = Path.Combine(c.Folder, "appdata", "ZalteRen", "x64")
                 Assert.Equal("1.2", File.ReadAllText(Path.Combine(x64, "Shared", "LorriNo_Tests", "LorriNo.Tests.ver.xml")))

@@ -59,6 +59,7 @@ Public Class GridTests
             Assert.Equal({0, 1, 4, 1}, {SBOTools.UI.Grid.GetRowCollapseLevel(grid, 0), SBOTools.UI.Grid.GetRowCollapseLevel(grid, 2), SBOTools.UI.Grid.GetLeafOfRow(grid, 3), SBOTools.UI.Grid.GetLeafOfRow(grid, 0)})
             SBOTools.SelectGridRow_Recurs(grid, 0, True)
             Assert.Equal({0, 1, 2}, Selected(grid))
+            Assert.Equal({True, False}, {grid.Rows.IsExpanded(0), grid.Rows.IsExpanded(3)})
             Assert.Equal(0, SBOTools.UI.Grid.GetRowCollapseLevel(grid))
 
             SBOTools.UI.Grid.SetColumnsSize(grid, "50,60,70")

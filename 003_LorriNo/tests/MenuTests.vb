@@ -5,6 +5,7 @@ Public Class MenuTests
     <Fact>
     Public Sub MenusAreAddedReplacedEnabledAndRemoved()
         Using c As New TestCompany(), ui As New TestClient(c)
+            Dim own As Integer = ui.App.Menus.Count
             Dim top As MenuItem = SBOTools.UI.Menus.Add(ui.App.Menus, "APL", "Tarifs", BoMenuType.mt_POPUP)
             SBOTools.UI.Menus.Add(top.SubMenus, "APL1", "Mise à jour", BoMenuType.mt_STRING)
             ' Added again: replaced by default, kept as it is when asked.
@@ -21,7 +22,17 @@ Public Class MenuTests
             SBOTools.UI.Menus.RemoveIfExists(ui.App.Menus, "APL1")
             Assert.False(SBOTools.UI.Menus.Exists(ui.App.Menus, "APL1"))
             SBOTools.UI.Menus.Remove(ui.App.Menus, top)
-            Assert.Equal(0, ui.App.Menus.Count)
+            Assert.Equal(own, ui.App.Menus.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpenDevisOpensAQuotationFormOnTheQuotationsNumber()
+        Using c As New TestCompany(pSql:="INSERT INTO OQUT (DocEntry, DocNum, CardCode) VALUES (7, 12, 'C1');"), ui As New TestClient(c)
+            Dim f As Form = ui.App.Forms.Item(SBOTools.UI.OpenDevis(7))
+            Assert.Equal("149", f.TypeEx)
+            Assert.Equal(BoFormMode.fm_FIND_MODE, f.Mode)
+            Assert.Equal("12", CType(f.Items.Item("8").Specific, EditText).Value)
         End Using
     End Sub
 

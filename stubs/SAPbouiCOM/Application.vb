@@ -1,9 +1,9 @@
 ' Stand-in for the SAP Business One client UI API (SAPbouiCOM): the client application, its connection and events.
 ' No SAP client runs here. A driver (a test, the example) starts a plain in-memory client with
 ' Application.Start(diCompany); SboGuiApi.Connect/GetApplication attach to it. Nothing is rendered; the client
-' starts with its main menu form (type 169) open and no menus.
+' starts with its main menu form (type 169) open and its own menus that add-ons use.
 ' The events reach the handlers when the driver raises them (RaiseItemEvent, RaiseMenuEvent, RaiseFormDataEvent,
-' RaiseRightClickEvent, RaiseAppEvent) or when the client's own actions cause them (Item.Click, Form.Close,
+' RaiseRightClickEvent) or when the client's own actions cause them (Item.Click, Form.Close,
 ' ActivateMenuItem, EditText.ClickPicker). Event filters set with SetFilter are honoured.
 
 Public Class SboGuiApi
@@ -51,29 +51,33 @@ Public Class Application
         Menus = New Menus(Me)
         ' The client's main menu is a form (type 169) that stays open, so Forms.Item(0) always exists.
         Forms.Add(MainMenuType).Visible = True
+        ' The client's own menus that add-ons activate, enable or react to.
+        For Each m As String() In {({"1281", "Rechercher"}), ({"1282", "Créer"}), ({"1288", "Enregistrement suivant"}), ({"1289", "Enregistrement précédent"}),
+                                   ({"1290", "Premier enregistrement"}), ({"1291", "Dernier enregistrement"}), ({QuotationMenu, "Offre"})}
+            Menus.Add(m(0), m(1), BoMenuType.mt_STRING, -1)
+        Next
     End Sub
 
     Friend Const MainMenuType As String = "169"
+    Friend Const QuotationMenu As String = "2049"
 
     Public Event ItemEvent(FormUID As String, ByRef pVal As Global.SAPbouiCOM.ItemEvent, ByRef BubbleEvent As Boolean)
     Public Event MenuEvent(ByRef pVal As Global.SAPbouiCOM.MenuEvent, ByRef BubbleEvent As Boolean)
     Public Event FormDataEvent(ByRef BusinessObjectInfo As BusinessObjectInfo, ByRef BubbleEvent As Boolean)
     Public Event RightClickEvent(ByRef eventInfo As ContextMenuInfo, ByRef BubbleEvent As Boolean)
-    Public Event AppEvent(EventType As BoAppEventTypes)
 
     Public ReadOnly Property Company As Company
     Public ReadOnly Property Forms As Forms
     Public ReadOnly Property Menus As Menus
     Public ReadOnly Property StatusBar As New StatusBar
     Public ReadOnly Property Desktop As New Desktop
-    ''' <summary>The button MessageBox answers with; 0 answers with its default button.</summary>
-    Public Property MessageBoxReply As Integer
     ''' <summary>Every text shown by MessageBox, in order.</summary>
     Public ReadOnly Property MessageBoxTexts As New List(Of String)
 
+    ''' <summary>Answers with the default button.</summary>
     Public Function MessageBox(Text As String, Optional DefaultBtn As Integer = 1, Optional Btn1Caption As String = "Ok", Optional Btn2Caption As String = "", Optional Btn3Caption As String = "") As Integer
         MessageBoxTexts.Add(Text)
-        Return If(MessageBoxReply <> 0, MessageBoxReply, DefaultBtn)
+        Return DefaultBtn
     End Function
 
     ''' <summary>Setting it to True makes the client reload its metadata, which closes the open forms
@@ -121,7 +125,8 @@ Public Class Application
         Return mBatchResult
     End Function
 
-    ''' <summary>Activates a menu: MenuEvent before, the client's own action (1281 find mode, 1282 add mode on the active form), MenuEvent after.</summary>
+    ''' <summary>Activates a menu: MenuEvent before, the client's own action (1281 find mode, 1282 add mode on the active form,
+    ''' 2049 opens a sales quotation form), MenuEvent after.</summary>
     Public Sub ActivateMenuItem(MenuUID As String)
         Dim m As MenuItem = Menus.Item(MenuUID)
         If Not m.Enabled Then Throw New Exception("ActivateMenuItem: menu " & MenuUID & " is disabled")
@@ -129,6 +134,7 @@ Public Class Application
         Dim f As Form = Forms.ActiveForm
         If f IsNot Nothing AndAlso MenuUID = "1281" Then f.Mode = BoFormMode.fm_FIND_MODE
         If f IsNot Nothing AndAlso MenuUID = "1282" Then f.Mode = BoFormMode.fm_ADD_MODE
+        If MenuUID = QuotationMenu Then Forms.OpenQuotation()
         RaiseMenuEvent(New Global.SAPbouiCOM.MenuEvent With {.MenuUID = MenuUID, .BeforeAction = False})
     End Sub
 
@@ -160,10 +166,6 @@ Public Class Application
         If Passes(BoEventTypes.et_RIGHT_CLICK, "") Then RaiseEvent RightClickEvent(eventInfo, bubble)
         Return bubble
     End Function
-
-    Public Sub RaiseAppEvent(EventType As BoAppEventTypes)
-        RaiseEvent AppEvent(EventType)
-    End Sub
 
     ' No filter lets every event pass; otherwise one must name the event type (or all) and the form type (or none).
     Private Function Passes(EventType As BoEventTypes, FormTypeEx As String) As Boolean
@@ -217,6 +219,7 @@ Public Class Desktop
 End Class
 
 Public Class StatusBar
+    Inherits MarshalByRefObject ' reached by reference from extensions, as the Application
     ''' <summary>Every text set, in order.</summary>
     Public ReadOnly Property Messages As New List(Of String)
 
@@ -301,7 +304,6 @@ End Class
 ''' <summary>The item event of a choose-from-list: the rows chosen are in SelectedObjects (Nothing when none).</summary>
 Public Class ChooseFromListEvent
     Inherits ItemEvent
-    Public Property ChooseFromListUID As String = ""
     Public Property SelectedObjects As DataTable
 End Class
 

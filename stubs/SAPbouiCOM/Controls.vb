@@ -354,7 +354,8 @@ Public Class Cell
 End Class
 
 ''' <summary>A grid showing a data table. With CollapseLevel n, rows are grouped on the first n columns: a group row
-''' (level 0 to n-1) heads each run of equal values, data rows are leaves (level n). Groups are always expanded.</summary>
+''' (level 0 to n-1) heads each run of equal values, data rows are leaves (level n). All rows are shown; the grid keeps which
+''' group rows were expanded.</summary>
 Public Class Grid
     Private ReadOnly mItem As Item
 
@@ -443,6 +444,7 @@ Public Class GridRows
     End Sub
 
     Public ReadOnly Property SelectedRows As New SelectedRows
+    Private ReadOnly mExpanded As New HashSet(Of Integer)
 
     Public ReadOnly Property Count As Integer
         Get
@@ -459,10 +461,11 @@ Public Class GridRows
     End Function
 
     Public Function IsExpanded(Row As Integer) As Boolean
-        Return True
+        Return mExpanded.Contains(Row)
     End Function
 
     Public Sub Expand(Row As Integer)
+        mExpanded.Add(Row)
     End Sub
 
     ''' <summary>The group row that heads the row, or -1.</summary>

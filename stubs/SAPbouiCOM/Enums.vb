@@ -16,13 +16,6 @@ Public Enum BoEventTypes
     et_PICKER_CLICKED = 37
 End Enum
 
-Public Enum BoAppEventTypes
-    aet_ShutDown = 1
-    aet_CompanyChanged = 2
-    aet_LanguageChanged = 3
-    aet_ServerTerminition = 4
-End Enum
-
 Public Enum BoMessageTime
     bmt_Short = 0
     bmt_Medium = 1

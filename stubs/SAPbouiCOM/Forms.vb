@@ -4,8 +4,10 @@
 Imports System.Xml
 
 Public Class Forms
+    Inherits MarshalByRefObject ' the forms, a form, its items: reached by reference from extensions, as the Application
     Private ReadOnly mList As New List(Of Form)
     Private mActive As Form
+    Private mOpened As Integer
     Friend ReadOnly App As Application
 
     Friend Sub New(pApp As Application)
@@ -50,6 +52,17 @@ Public Class Forms
             Return mActive
         End Get
     End Property
+
+    ''' <summary>The client's sales quotation form (type 149), shown in add mode, with the items that add-ons use:
+    ''' "8" the document number, "1" the button.</summary>
+    Friend Sub OpenQuotation()
+        mOpened += 1
+        Dim f As Form = Create("F_" & mOpened, "149")
+        f.Items.Add("8", BoFormItemTypes.it_EDIT)
+        f.Items.Add("1", BoFormItemTypes.it_BUTTON)
+        f.Mode = BoFormMode.fm_ADD_MODE
+        f.Visible = True
+    End Sub
 
     Friend Function Find(UID As String) As Form
         Return mList.Find(Function(x) x.UniqueID = UID)
@@ -103,6 +116,7 @@ Public Class Forms
 End Class
 
 Public Class Form
+    Inherits MarshalByRefObject
     Private ReadOnly mForms As Forms
     Private ReadOnly mMenus As New Dictionary(Of String, Boolean)
     Private mVisible As Boolean
@@ -196,11 +210,6 @@ Public Class Form
         mMenus(MenuUID) = EnableFlag
     End Sub
 
-    ''' <summary>Whether EnableMenu last enabled the menu on this form (False if never set).</summary>
-    Public Function IsMenuEnabled(MenuUID As String) As Boolean
-        Return mMenus.ContainsKey(MenuUID) AndAlso mMenus(MenuUID)
-    End Function
-
     ''' <summary>The form and its items as batch XML, in the shape Application.LoadBatchActions reads.</summary>
     Public Function GetAsXML() As String
         Dim doc As New XmlDocument
@@ -266,6 +275,7 @@ Public Class Form
 End Class
 
 Public Class Items
+    Inherits MarshalByRefObject
     Private ReadOnly mForm As Form
     Private ReadOnly mList As New List(Of Item)
 
@@ -309,6 +319,7 @@ End Class
 
 ''' <summary>An item of a form. Its value, caption and valid values are kept here; Specific gives the typed view (EditText, ComboBox...).</summary>
 Public Class Item
+    Inherits MarshalByRefObject
     Private ReadOnly mSpecific As Object
     Private mValue As String = ""
     Friend ReadOnly Form As Form

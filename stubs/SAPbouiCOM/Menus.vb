@@ -1,5 +1,5 @@
 ' Stand-in for the SAP Business One client UI API (SAPbouiCOM): the menu tree of the in-memory client.
-' It starts empty; the add-on's code (or a test) adds the menus. Menu unique IDs are unique in the whole tree.
+' It starts with the client's own menus that add-ons use (see Application); the add-on's code (or a test) adds its menus. Menu unique IDs are unique in the whole tree.
 
 Public Class Menus
     Private ReadOnly mApp As Application
