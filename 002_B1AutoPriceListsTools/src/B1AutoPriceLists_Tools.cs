@@ -105,7 +105,7 @@ namespace B1_AutoPriceLists_Tools
         {
             LorriNo.SBOTools.SBOcomp = GetConnection(pDBName, null);
             LorriNo.SBOTools.CheckInstall(IXVINOR_ClassLib.Objets.AppPath(true) + "B1AutoPriceLists.o1umd", false, false, false, false, null, null);
-            return true;
+            return LorriNo.SBOTools.UDTExists("IXVINOR_B1APL") && LorriNo.SBOTools.UDFExists("OITM", "IXVINOR_B1APL_TOUPD");
         }
 
         /// <summary>

@@ -2,6 +2,7 @@ namespace B1_AutoPriceLists_Tools
 {
     using System;
     using System.Collections.Generic;
+    using System.Linq;
     using System.Runtime.InteropServices;
     using System.Windows.Forms;
     using IXVINOR_GeneralServiceSettings;
@@ -208,6 +209,30 @@ namespace B1_AutoPriceLists_Tools
             public ToolStripProgressBar ProgressBar;
             public object MyApp;
             public int ErrorCount;
+            private readonly Dictionary<string, Dictionary<string, object[]>> tables = new Dictionary<string, Dictionary<string, object[]>>();
+
+            // The row of pSql's result whose first pKeyCount columns are pKey (joined by tabs), or
+            // null. pSql takes no values: its rows are read once a run, through Lookup.
+            public object[] Row(string pSql, int pKeyCount, string pKey)
+            {
+                Dictionary<string, object[]> rows;
+                if (!this.tables.TryGetValue(pSql, out rows))
+                {
+                    rows = new Dictionary<string, object[]>();
+                    for (this.Lookup.DoQuery(pSql); !this.Lookup.EoF; this.Lookup.MoveNext())
+                    {
+                        object[] row = new object[this.Lookup.Fields.Count];
+                        for (int column = 0; column < row.Length; column++)
+                        {
+                            row[column] = this.Lookup.Fields.Item(column).Value;
+                        }
+                        rows[string.Join("\t", row.Take(pKeyCount))] = row;
+                    }
+                    this.tables[pSql] = rows;
+                }
+                object[] found;
+                return rows.TryGetValue(pKey, out found) ? found : null;
+            }
 
             public void Log(string pMessage, clsGeneralSetting.Logger.En_LogDetail pLevel)
             {
@@ -481,13 +506,13 @@ namespace B1_AutoPriceLists_Tools
             {
                 return true;
             }
-            pRun.Lookup.DoQuery("Select \"ListNum\" from OPLN where \"ListName\"='" + IXVINOR_ClassLib.Objets.StrClean(pListName, false) + "'");
-            if (pRun.Lookup.EoF)
+            object[] row = pRun.Row("Select \"ListName\", \"ListNum\" from OPLN", 1, pListName);
+            if (row == null)
             {
                 pRun.Log(pPrefix + "La liste de prix " + pListName + " est introuvable (Recherche liste de prix)", clsGeneralSetting.Logger.En_LogDetail.Errors);
                 return false;
             }
-            pList = Conversions.ToInteger(pRun.Lookup.Fields.Item(0).Value);
+            pList = Conversions.ToInteger(row[1]);
             return true;
         }
 
@@ -499,22 +524,22 @@ namespace B1_AutoPriceLists_Tools
             pCurrency = "";
             if ((pList == -1) || (pList == -2))
             {
-                pRun.Lookup.DoQuery("Select \"LastPurPrc\", \"LastPurCur\", \"LastPurDat\", \"LstEvlPric\" from OITM where \"ItemCode\"='" + IXVINOR_ClassLib.Objets.StrClean(pItemCode, false) + "'");
-                if (pRun.Lookup.EoF)
+                object[] item = pRun.Row("Select \"ItemCode\", \"LastPurPrc\", \"LastPurCur\", \"LastPurDat\", \"LstEvlPric\" from OITM", 1, pItemCode);
+                if (item == null)
                 {
                     throw new Exception("L'article " + pItemCode + " est introuvable");
                 }
                 if (pList == -2)
                 {
-                    return Conversions.ToDouble(pRun.Lookup.Fields.Item(3).Value);
+                    return Conversions.ToDouble(item[4]);
                 }
-                double price = Conversions.ToDouble(pRun.Lookup.Fields.Item(0).Value);
-                pCurrency = Conversions.ToString(pRun.Lookup.Fields.Item(1).Value);
+                double price = Conversions.ToDouble(item[1]);
+                pCurrency = Conversions.ToString(item[2]);
                 string system = pConvertDPA ? Conversions.ToString(pRun.Bridge.GetSystemCurrency().Fields.Item(0).Value) : "";
                 if (pConvertDPA && (pCurrency != "") && (pCurrency != system))
                 {
                     // The rates are those of the local currency.
-                    DateTime date = Conversions.ToDate(pRun.Lookup.Fields.Item(2).Value);
+                    DateTime date = Conversions.ToDate(item[3]);
                     string local = Conversions.ToString(pRun.Bridge.GetLocalCurrency().Fields.Item(0).Value);
                     if (pCurrency != local)
                     {
@@ -574,8 +599,8 @@ namespace B1_AutoPriceLists_Tools
                 pLine.BatchNumbers.SetCurrentLine(row);
                 if (pLine.BatchNumbers.BatchNumber != "")
                 {
-                    pRun.Lookup.DoQuery("Select \"" + this.BasePriceZULots + "\" from OBTN where \"ItemCode\"='" + IXVINOR_ClassLib.Objets.StrClean(pLine.ItemCode, false) + "' and \"DistNumber\"='" + IXVINOR_ClassLib.Objets.StrClean(pLine.BatchNumbers.BatchNumber, false) + "'");
-                    total += pLine.BatchNumbers.Quantity * Conversions.ToDouble(pRun.Lookup.Fields.Item(0).Value);
+                    object[] batch = pRun.Row("Select \"ItemCode\", \"DistNumber\", \"" + this.BasePriceZULots + "\" from OBTN", 2, pLine.ItemCode + "\t" + pLine.BatchNumbers.BatchNumber);
+                    total += pLine.BatchNumbers.Quantity * ((batch == null) ? 0 : Conversions.ToDouble(batch[2]));
                     quantity += pLine.BatchNumbers.Quantity;
                 }
             }
