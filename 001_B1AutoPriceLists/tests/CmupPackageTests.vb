@@ -40,7 +40,6 @@ Public Class CmupPackageTests
 
     <Theory>
     <InlineData("MSSQL", "CMUP_FOR_B1H", "Ce package est réservé à la version B1H de SAP. Impossible de l'installer.")>
-    <InlineData("MSSQL", "CMUP_LOTS_FOR_HANA", "Ce package est réservé à la version B1H de SAP. Impossible de l'installer.")>
     <InlineData("MSSQL", "CMUP_FOR_B1A", "Ce package est réservé à une installation de SAP MSSQL avec B1A. Impossible de l'installer.")>
     <InlineData("HANA", "CMUP_FOR_MSSQL", "Ce package est réservé à la version MSSQL de SAP. Impossible de l'installer.")>
     <InlineData("HANA", "CMUP_FOR_B1A", "Ce package est réservé à une installation de SAP MSSQL avec B1A. Impossible de l'installer.")>

@@ -387,7 +387,7 @@ Partial Public Class SBOTools
                     If Not pAskUserConfirmation OrElse GetUserConfirmation(True) Then
                         DoWhatToDo(pUseB1ProgressBar, pUseB1StatusBar, pWinFormProgressBar, pWinFormLabel)
                         ' Without a client (DI only) there is no metadata reload to wait for.
-                        If pWaitForB1Notif AndAlso SBOapp IsNot Nothing Then WaitForB1Notif()
+                        If pWaitForB1Notif Then WaitForB1Notif()
                         Return True
                     End If
                 End If

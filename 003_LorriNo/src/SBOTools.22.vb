@@ -52,7 +52,7 @@ Partial Public Class SBOTools
 			CheckInstall_DEEESORECOP_OR_ECOTAXEV2 = False
 			Select Case enMngmt
 				Case clsEcotaxe.en_EcotaxeManagement.Ecotaxe_UDO
-					CheckInstall_DEEESORECOP_OR_ECOTAXEV2 = CheckInstall_DEEESORECOP_OR_ECOTAXEV2 Or clsEcotaxe.CheckInstall(True, pForceInstall)
+					CheckInstall_DEEESORECOP_OR_ECOTAXEV2 = CheckInstall_DEEESORECOP_OR_ECOTAXEV2 Or clsEcotaxe.CheckInstall(pForceInstall, False)
 				Case clsEcotaxe.en_EcotaxeManagement.DEEE_SORECOP_UDT
 					CheckInstall_DEEESORECOP_OR_ECOTAXEV2 = CheckInstall_DEEESORECOP_OR_ECOTAXEV2 Or CheckInstallDEEE()
 					CheckInstall_DEEESORECOP_OR_ECOTAXEV2 = CheckInstall_DEEESORECOP_OR_ECOTAXEV2 Or CheckInstallSORECOP()

@@ -126,13 +126,15 @@ Partial Public Class SBOTools
 
         'Paramètres : lignes "*" puis celles de l'utilisateur et du poste ; "-", -1 et "" laissent le réglage en cours
         Dim rPrm As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-        rPrm.DoQuery("SELECT ""U_LogInFile"", ""U_LogInDB"", ""U_LogLevel"", ""U_LogAutoType"", ""U_LogFile"" FROM ""@IXVINOR_SBOTLOGP"" WHERE ""U_Username"" IN ('*','" & StrClean(SBOcomp.UserName, False) & "') AND ""U_Hostname"" IN ('*','" & StrClean(Environment.MachineName, False) & "') ORDER BY CASE WHEN ""U_Username""='*' THEN 0 ELSE 1 END, CASE WHEN ""U_Hostname""='*' THEN 0 ELSE 1 END")
+        rPrm.DoQuery("SELECT ""U_Username"", ""U_Hostname"", ""U_LogInFile"", ""U_LogInDB"", ""U_LogLevel"", ""U_LogAutoType"", ""U_LogFile"" FROM ""@IXVINOR_SBOTLOGP"" ORDER BY CASE WHEN ""U_Username""='*' THEN 0 ELSE 1 END, CASE WHEN ""U_Hostname""='*' THEN 0 ELSE 1 END")
         While Not rPrm.EoF
-            If rPrm.Fields.Item(0).Value = "Y" Or rPrm.Fields.Item(0).Value = "N" Then LogInFile = (rPrm.Fields.Item(0).Value = "Y")
-            If rPrm.Fields.Item(1).Value = "Y" Or rPrm.Fields.Item(1).Value = "N" Then LogInDB = (rPrm.Fields.Item(1).Value = "Y")
-            If rPrm.Fields.Item(2).Value <> -1 Then LogLevel = rPrm.Fields.Item(2).Value
-            If rPrm.Fields.Item(3).Value <> -1 Then LogAutoType = rPrm.Fields.Item(3).Value
-            If rPrm.Fields.Item(4).Value <> "" Then LogFile = rPrm.Fields.Item(4).Value
+            If (rPrm.Fields.Item(0).Value = "*" Or rPrm.Fields.Item(0).Value = SBOcomp.UserName) And (rPrm.Fields.Item(1).Value = "*" Or rPrm.Fields.Item(1).Value = Environment.MachineName) Then
+                If rPrm.Fields.Item(2).Value = "Y" Or rPrm.Fields.Item(2).Value = "N" Then LogInFile = (rPrm.Fields.Item(2).Value = "Y")
+                If rPrm.Fields.Item(3).Value = "Y" Or rPrm.Fields.Item(3).Value = "N" Then LogInDB = (rPrm.Fields.Item(3).Value = "Y")
+                If rPrm.Fields.Item(4).Value <> -1 Then LogLevel = rPrm.Fields.Item(4).Value
+                If rPrm.Fields.Item(5).Value <> -1 Then LogAutoType = rPrm.Fields.Item(5).Value
+                If rPrm.Fields.Item(6).Value <> "" Then LogFile = rPrm.Fields.Item(6).Value
+            End If
             rPrm.MoveNext()
         End While
         SBOTools.ReleaseComObject(rPrm)

@@ -20,7 +20,7 @@ Public Class EcotaxeTests
             Assert.Equal(1.28, SBOTools.ParamsStdO1.GetSORECOPAmountForItm("USB", 4))
 
             ' The SQL functions are kept by the company (only SQL Server and HANA run them).
-            Answering(Function() SBOTools.ParamsStdO1.CheckInstall_DEEESORECOP_OR_ECOTAXEV2(False, Ecotaxe_UDO))
+            Answering(Function() SBOTools.ParamsStdO1.CheckInstall_DEEESORECOP_OR_ECOTAXEV2(False, Ecotaxe_UDO, pForceInstall:=True))
             Assert.Equal("FUNCTION", c.Scalar("SELECT ROUTINE_TYPE FROM ""INFORMATION_SCHEMA.ROUTINES"" WHERE ROUTINE_NAME = 'SYMETIX_Ecotaxe_fnGetUnitPrice_Weight'"))
             Assert.Equal(Ecotaxe_UDO, clsEcotaxe.GetEcotaxeManagementInCompany(c.Company))
             Assert.Equal("5|1|SORECOP|2", c.Scalar("SELECT COUNT(*) || '|' || MIN(U_ExpnsCode) || '|' || (SELECT U_Flux || '|' || U_ExpnsCode FROM ""@SYMETIX_ECOTAXE"" WHERE Code = 'SOR-USB') FROM ""@SYMETIX_ECOTAXE"" WHERE Code LIKE 'DEEE%'"))

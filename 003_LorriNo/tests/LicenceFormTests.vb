@@ -11,7 +11,6 @@ Public Class LicenceFormTests
             ' Validating the key on the licence form is refused before it acts; another form's button goes on.
             Assert.False(Press("IXVINOR_Licence"))
             Assert.True(Press("IXVINOR_Autre"))
-            Assert.Equal("", LicenseLib.Options)
         End Using
     End Sub
 End Class

@@ -47,7 +47,7 @@ Public Class MetadataInstallerTests
         Using c As New TestCompany()
             SBOTools.SBOapp = Nothing
             Dim f As String = Definitions(c)
-            Assert.True(SBOTools.CheckInstall(f, False))
+            Assert.True(SBOTools.CheckInstall(f, False, False))
             Assert.True(SBOTools.UDFExists("IXVINOR_INST", "Etat"))
             Assert.True(SBOTools.ValidValueExists("IXVINOR_INST", "Etat", "F"))
             Assert.Equal("O", c.Scalar("SELECT ""Dflt"" FROM CUFD WHERE ""AliasID""='Etat'"))
