@@ -19,8 +19,7 @@ Public Class CmupPackageTests
 
     ''' <summary>Opens the company in the main window, chooses the package and clicks its "Ok".</summary>
     Private Shared Sub Install(f As FrmMaster, pCompany As String, pPackage As String)
-        f.Show()
-        ModalAnswers.WaitFor(Function() f.tStatusText.Text.StartsWith("Sociétés") OrElse f.tStatusText.Text.StartsWith("Aucunes"))
+        Open(f)
         OpenList(f.cSociete)
         f.cSociete.SelectedItem = pCompany
         Dim lots As Boolean = pPackage.StartsWith("CMUP_LOTS")

@@ -12,9 +12,7 @@ Public Class FrmMasterTests
         Using c As New TestCompany(), boxes As New ModalAnswers()
             Objets.GlobalSaveSetting(B1AutoPriceLists_Tools.AppName, "ConfigSociété\" & c.Name, "UpdatePricesFromSQL", "True")
             Using f As New FrmMaster
-                f.Show()
-                ModalAnswers.WaitFor(Function() f.tStatusText.Text.StartsWith("Sociétés"))
-
+                Open(f)
                 Assert.Contains("Veuillez vérifier votre licence B1AutoPriceLists", boxes.Texts)
                 Assert.False(f.bExecListe.Enabled OrElse f.chUpdateSQL.Enabled OrElse f.bExecDocs.Enabled OrElse f.bExecNom.Enabled OrElse f.bExecUnitPrice.Enabled OrElse f.bExecZULots.Enabled)
                 Assert.True(B1PriceLists.LoadFromUDT(c.Name, 0, Nothing).UpdatePricesFromSQL)
@@ -31,7 +29,7 @@ Public Class FrmMasterTests
             Objets.GlobalSaveSetting(B1AutoPriceLists_Tools.AppName, "ConfigPlanifDoc", c.Name, "standard")
             Objets.GlobalSaveSetting(B1AutoPriceLists_Tools.AppName, "ConfigPlanifDoc", c.Name & "-1", "instance 1")
             Using f As New FrmMaster
-                f.Show()
+                Open(f)
                 f.bSaveSoc.PerformClick()
                 Assert.Contains("Définition du processus de mise à jour incorrect", boxes.Texts)
 
@@ -67,6 +65,13 @@ Public Class FrmMasterTests
         End Using
     End Sub
 
+    ''' <summary>Shows the window and waits for the scan of the companies that its loading starts on another
+    ''' thread, so that the scan neither runs beside the test nor outlives it.</summary>
+    Friend Shared Sub Open(f As FrmMaster)
+        f.Show()
+        ModalAnswers.WaitFor(Function() f.tStatusText.Text.StartsWith("Sociétés") OrElse f.tStatusText.Text.StartsWith("Aucunes"))
+    End Sub
+
     ''' <summary>Clicks a button, showing first the tabs that hold it.</summary>
     Friend Shared Sub Click(pButton As Button)
         Dim c As Control = pButton
@@ -86,7 +91,7 @@ Public Class FrmMasterTests
     Public Sub TheServiceIsNotInstalledSoStartingItReportsTheError()
         Using boxes As New ModalAnswers()
             Using f As New FrmMaster
-                f.Show()
+                Open(f)
                 f.bDemarrer.PerformClick()
                 Assert.StartsWith("ERREUR :", boxes.Texts.Last)
                 Assert.True(f.bDemarrer.Enabled)
@@ -99,7 +104,7 @@ Public Class FrmMasterTests
         Using c As New TestCompany(), boxes As New ModalAnswers()
             boxes.Fill = Sub(dialog) CType(dialog.Controls.OfType(Of DataGridView).First.DataSource, DataTable).Rows.Add("AUTRE", c.Folder, "AUTRE")
             Using f As New FrmMaster
-                f.Show()
+                Open(f)
                 f.ParamètresGénérauxToolStripMenuItem.PerformClick()
                 OpenList(f.cSociete)
                 Assert.Equal({c.Name, "AUTRE"}, f.cSociete.Items.Cast(Of String))
@@ -113,7 +118,7 @@ Public Class FrmMasterTests
         Using c As New TestCompany("INSERT INTO OPLN VALUES (1, 'Base'); INSERT INTO OITM (""ItemCode"") VALUES ('A'); INSERT INTO ITM1 VALUES ('A', 1, 1, 'EUR');"), boxes As New ModalAnswers()
             LorriNo.LicenseLib.Options = "UPDATELIST UPDATEDOCS UPDATENOM UPDATEUNITPRICE UPDATESNLOTS"
             Using f As New FrmMaster
-                f.Show()
+                Open(f)
                 OpenList(f.cSociete)
                 f.cSociete.SelectedItem = c.Name
                 For Each b As Button In {f.bExecDocs, f.bExecNom, f.bExecUnitPrice, f.bExecZULots}
@@ -138,7 +143,7 @@ Public Class FrmMasterTests
     Public Sub EachScheduleButtonEditsTheScheduleOfItsSectionAndKey()
         Using c As New TestCompany(), boxes As New ModalAnswers()
             Using f As New FrmMaster
-                f.Show()
+                Open(f)
                 OpenList(f.cSociete)
                 f.cSociete.SelectedItem = c.Name
                 f.bSaveSoc.PerformClick()
@@ -162,7 +167,7 @@ Public Class FrmMasterTests
             Dim about As String = ""
             boxes.Fill = Sub(dialog) If TypeOf dialog Is frmAPropos Then about = String.Join("|", {dialog.Text, CType(dialog, frmAPropos).LabelVersion.Text, CType(dialog, frmAPropos).LabelCompanyName.Text})
             Using f As New FrmMaster
-                f.Show()
+                Open(f)
                 boxes.Texts.Clear()
                 f.LicenceToolStripMenuItem.PerformClick()
                 Assert.Equal({"Licence B1AutoPriceLists", "Veuillez vérifier votre licence B1AutoPriceLists"}, boxes.Texts)
