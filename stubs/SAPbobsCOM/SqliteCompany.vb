@@ -86,14 +86,11 @@ Friend Module SqliteCompany
     ' when it is missing, holds the tables that the code reads of it; other qualifiers are left as they are.
     Private Function OtherDatabase(pCn As SqliteConnection, pTrans As SqliteTransaction, pQualifier As Match) As String
         Dim name As String = pQualifier.Groups(1).Value & pQualifier.Groups(2).Value
-        Dim dbs As SqlResult = Run(pCn, "SELECT name, file FROM pragma_database_list", pTrans)
-        If Not dbs.Rows.Exists(Function(r) String.Equals(CStr(r(0)), name, StringComparison.OrdinalIgnoreCase)) Then
-            Dim f As String = FilePath(Path.GetDirectoryName(CStr(dbs.Rows.Find(Function(r) CStr(r(0)) = "main")(1))), name)
-            Dim common As Boolean = name.Equals("SBO-COMMON", StringComparison.OrdinalIgnoreCase)
-            If Not File.Exists(f) Then
-                If Not common Then Return pQualifier.Value
-                SqliteConnection.CreateFile(f)
-            End If
+        Dim f As String = FilePath(Path.GetDirectoryName(CStr(New System.Data.Common.DbConnectionStringBuilder With {.ConnectionString = pCn.ConnectionString}("Data Source"))), name)
+        Dim common As Boolean = name.Equals("SBO-COMMON", StringComparison.OrdinalIgnoreCase)
+        If Not common AndAlso Not File.Exists(f) Then Return pQualifier.Value
+        If Run(pCn, "SELECT 1 FROM pragma_database_list WHERE name = @p0 COLLATE NOCASE", pTrans, name).Rows.Count = 0 Then
+            If Not File.Exists(f) Then SqliteConnection.CreateFile(f)
             Run(pCn, "ATTACH DATABASE @p0 AS """ & name & """", pTrans, f)
             If common Then
                 Run(pCn, "CREATE TABLE IF NOT EXISTS """ & name & """.SLSP (CompID INTEGER, CompType NVARCHAR(20))", pTrans)
