@@ -32,9 +32,7 @@ Public Class CmupPackageTests
 
     ''' <summary>Views, tables and indexes of the packages, and the functions and procedures kept.</summary>
     Private Shared Function Objects(c As TestCompany) As Long
-        Dim n As Long = CLng(c.Scalar("SELECT COUNT(*) FROM sqlite_master WHERE name LIKE '%SYMETIX%' OR name LIKE '%CMUP%'"))
-        If CLng(c.Scalar("SELECT COUNT(*) FROM sqlite_master WHERE name = 'INFORMATION_SCHEMA.ROUTINES'")) = 0 Then Return n
-        Return n + CLng(c.Scalar("SELECT COUNT(*) FROM ""INFORMATION_SCHEMA.ROUTINES"""))
+        Return CLng(c.Scalar("SELECT COUNT(*) FROM sqlite_master WHERE name LIKE '%SYMETIX%' OR name LIKE '%CMUP%'")) + CLng(c.Scalar("SELECT COUNT(*) FROM ""INFORMATION_SCHEMA.ROUTINES"""))
     End Function
 
     <Theory>
