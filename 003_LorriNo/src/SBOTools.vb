@@ -242,7 +242,6 @@ Partial Public Class SBOTools
         AddLog(GetSystemInfos(), pLevel)
     End Sub
     Public Shared Sub FlushLog()
-        If logs.Count = 0 Then Exit Sub                                                            ' rien à écrire : pas de verrou sur une table peut-être absente
         Dim NextCode, Addons As String : NextCode = "00000000"
         Dim rset As SAPbobsCOM.Recordset : rset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         Try

@@ -11,6 +11,7 @@ Public Class TransactionTests
     <InlineData(BoDataServerTypes.dst_HANADB)>
     Public Sub EndTransactionCommitsOrRollsBackWritesAndUnlinkBackups(pServerType As BoDataServerTypes)
         Using c As New TestCompany(pServerType:=pServerType)
+            SBOTools.InitLogTable()
             SBOTools.colBackupLinkServiceContract.Clear()
             SBOTools.colBackupLinkServiceContract.Add(Backup(1), "1")
             Try

@@ -118,7 +118,6 @@ End Class
 Public Class Form
     Inherits MarshalByRefObject
     Private ReadOnly mForms As Forms
-    Private ReadOnly mMenus As New Dictionary(Of String, Boolean)
     Private mVisible As Boolean
 
     Friend Sub New(pForms As Forms, UID As String, pTypeEx As String)
@@ -207,7 +206,6 @@ Public Class Form
     End Sub
 
     Public Sub EnableMenu(MenuUID As String, EnableFlag As Boolean)
-        mMenus(MenuUID) = EnableFlag
     End Sub
 
     ''' <summary>The form and its items as batch XML, in the shape Application.LoadBatchActions reads.</summary>
