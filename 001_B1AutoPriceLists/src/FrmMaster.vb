@@ -206,11 +206,13 @@ Partial Public Class FrmMaster
             MsgBox("Erreur lors de la migration du paramétrage entre la base de registre et la base de données avec le message suivant : " & ControlChars.NewLine & ex.Message, MsgBoxStyle.Critical, "Erreur Migration")
         End Try
 
+    End Sub
+
+    Private Sub frmMaster_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         ' The company scan connects to each configured company and can be slow. It runs on its own
-        ' thread so the form opens without waiting for it.
+        ' thread, started once the form is shown, so the form opens without waiting for it.
         Dim oSocieteThread As New Threading.Thread(AddressOf MajetatSociete)
         oSocieteThread.Start()
-
     End Sub
 
     Private Sub MigrateParamsRegistryToUDT()
@@ -351,7 +353,7 @@ Partial Public Class FrmMaster
         Dim oSQLString As String = ""
 
         Try
-            tStatusText.Text = "Chargement des sociétés paramétrées en cours..."
+            Me.Invoke(Sub() tStatusText.Text = "Chargement des sociétés paramétrées en cours...")
             Dim oListeSoc = "Sociétés paramétrées : "
 
             For index As Integer = 0 To Settings(False).DBCount - 1
@@ -371,9 +373,10 @@ Partial Public Class FrmMaster
                 oListeSoc = oListeSoc.Substring(0, oListeSoc.Length - 2)
             End If
 
-            tStatusText.Text = oListeSoc
+            Me.Invoke(Sub() tStatusText.Text = oListeSoc)
         Catch ex As Exception
-            tStatusText.Text = "Aucunes sociétés paramétrées"
+            ' A window closed before the scan ends has no status bar left to write to.
+            If IsHandleCreated Then Me.Invoke(Sub() tStatusText.Text = "Aucunes sociétés paramétrées")
         End Try
     End Sub
 
