@@ -178,6 +178,11 @@ Partial Public Class FrmMaster
       Me.cPriceListNom.Text = ""
       chBasePriceNomConvertDPA.Checked = False
 
+      Me.chUpdateBasePriceNomVte.Checked = False
+      Me.cBasePriceListNomVte.Text = ""
+      Me.cPriceListNomVte.Text = ""
+      Me.chBasePriceNomVteConvertDPA.Checked = False
+
       Me.chUpdateCompPrice.Checked = False
       Me.chUpdateCompAss.Checked = False
       Me.chUpdateCompModel.Checked = False
@@ -207,6 +212,7 @@ Partial Public Class FrmMaster
       Me.tPurDocUnitPriceRequete.Text = ""
 
       lPriceLots.Rows.Clear()
+      chUpdateLots.Checked = False
 
     End If
   End Sub
@@ -228,7 +234,7 @@ Partial Public Class FrmMaster
       ' is the empty new-row placeholder. With 4 rows shown, indexes 0 to 2 are read. With 0 or 1
       ' rows the loop does not run.
       For index As Integer = 0 To lPriceZU.Rows.Count - 2
-        If lPriceZU.Rows(index).Cells("cZUPriceList").Value IsNot Nothing AndAlso lPriceZU.Rows(index).Cells("cZu").Value IsNot Nothing AndAlso lPriceZU.Rows(index).Cells("cZuCurrency") IsNot Nothing Then
+        If lPriceZU.Rows(index).Cells("cZUPriceList").Value IsNot Nothing AndAlso lPriceZU.Rows(index).Cells("cZu").Value IsNot Nothing AndAlso lPriceZU.Rows(index).Cells("cZuCurrency").Value IsNot Nothing Then
           ' A row rejected by AddPriceList_FromZU is skipped without a message and is not counted.
           Try
             newSociete.AddPriceList_FromZU(CStr(lPriceZU.Rows(index).Cells("cZUPriceList").Value), CStr(lPriceZU.Rows(index).Cells("cZu").Value), CStr(lPriceZU.Rows(index).Cells("cZuCurrency").Value))

@@ -19,7 +19,7 @@ Partial Public Class FrmMaster
     End Sub
 
     Private Sub bDemarrer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bDemarrer.Click
-        Dim ctlService As New ServiceProcess.ServiceController
+        Using ctlService As New ServiceProcess.ServiceController
         Try
             ctlService.ServiceName = "B1AutoPriceLists"
             ctlService.Start()
@@ -27,10 +27,11 @@ Partial Public Class FrmMaster
         Catch ex As Exception
             MsgBox("ERREUR :" & ex.Message, MsgBoxStyle.Critical)
         End Try
+        End Using
     End Sub
 
     Private Sub bArreter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bArreter.Click
-        Dim ctlService As New ServiceProcess.ServiceController
+        Using ctlService As New ServiceProcess.ServiceController
         Try
             ctlService.ServiceName = "B1AutoPriceLists"
             ctlService.Stop()
@@ -38,6 +39,7 @@ Partial Public Class FrmMaster
         Catch ex As Exception
             MsgBox("ERREUR :" & ex.Message, MsgBoxStyle.Critical)
         End Try
+        End Using
     End Sub
 
     Private Sub bExecNow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bExecListe.Click

@@ -38,7 +38,7 @@ Partial Public Class FrmMaster
     End Sub
 
     Public Sub MajEtatService()
-        Dim srvcCntrl As New ServiceProcess.ServiceController()
+        Using srvcCntrl As New ServiceProcess.ServiceController()
         Try
             ' Images 0, 1 and 2 stand for running, stopped and any pending state. Both buttons are
             ' disabled while the service is starting or stopping.
@@ -62,6 +62,7 @@ Partial Public Class FrmMaster
             ' and the buttons keep whatever state they had before.
             StatutService.Image = Me.ImageList1.Images.Item(3)
         End Try
+        End Using
     End Sub
 
     Private Sub cSociete_DropDown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cSociete.DropDown

@@ -35,7 +35,6 @@ Public Class clsInstallPackage
 
         'Connections
         mComp = GetConnection(pSociete.DBName, Nothing)
-        ' GetADOcnx gets True here and False in InstallLotsPackageOnSociete.
         ' InstallCMUP_LOTS_FOR_B1A opens its own connections instead of using this one.
         newadocn = B1AutoPriceLists_Tools.Settings(False).DBItem(pSociete.DBName).GetADOcnx(True)
 
@@ -63,7 +62,7 @@ Public Class clsInstallPackage
 
         'Connections
         mComp = GetConnection(pSociete.DBName, Nothing)
-        newadocn = B1AutoPriceLists_Tools.Settings(False).DBItem(pSociete.DBName).GetADOcnx(False)
+        newadocn = B1AutoPriceLists_Tools.Settings(False).DBItem(pSociete.DBName).GetADOcnx(True)
 
         Select Case pPackage
             Case PackageLots.CMUP_LOTS_FOR_HANA

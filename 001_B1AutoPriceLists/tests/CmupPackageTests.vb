@@ -117,6 +117,18 @@ Public Class CmupPackageTests
     End Sub
 
     <Fact>
+    Public Sub TheHanaLotsPackageCreatesItsObjectsOnTheCompanyNotOnTheSecondaryServer()
+        Using hana As New TestCompany("", "B1H"), c As New TestCompany(Rows, pServerType:="HANA"), boxes As New ModalAnswers(), f As New FrmMaster
+            Dim xml As String = Objets.GlobalGetSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings")
+            Objets.GlobalSaveSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings", xml.Replace(" /></GeneralSetting>", " S_SERVEUR_Activated=""true"" S_SERVEUR_Type=""HANA"" S_SERVEUR_Server=""" & hana.Folder & """ S_SERVEUR_DB=""B1H"" S_SERVEUR_User=""sa"" /></GeneralSetting>"))
+            B1AutoPriceLists_Tools.Settings(True)
+            Install(f, c.Name, "CMUP_LOTS_FOR_HANA")
+            Assert.StartsWith("Installation effectuée.", boxes.Texts.Last)
+            Assert.Equal({29L, 0L}, {Objects(c), Objects(hana)})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheB1aPackageCreatesItsObjectsOnTheHanaServerAndTheDetectionOnTheCompany()
         Using hana As New TestCompany("", "B1H"), c As New TestCompany(Rows), boxes As New ModalAnswers(), f As New FrmMaster
             Dim xml As String = Objets.GlobalGetSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings")

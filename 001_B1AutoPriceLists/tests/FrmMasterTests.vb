@@ -32,9 +32,12 @@ Public Class FrmMasterTests
                 Open(f)
                 f.bSaveSoc.PerformClick()
                 Assert.Contains("Définition du processus de mise à jour incorrect", boxes.Texts)
+                f.chUpdateLots.Checked = True
+                f.chUpdateBasePriceNomVte.Checked = True
 
                 OpenList(f.cSociete)
                 f.cSociete.SelectedItem = c.Name
+                Assert.False(f.chUpdateLots.Checked OrElse f.chUpdateBasePriceNomVte.Checked)
                 Assert.Equal(1L, c.Scalar("SELECT COUNT(*) FROM CUFD WHERE ""TableID"" = 'OITM' AND ""AliasID"" = 'IXVINOR_B1APL_TOUPD'"))
                 Assert.Equal({"Base", "Gros"}, f.cSQLPriceList.Items.Cast(Of String))
                 Assert.Equal({"EUR"}, f.cZuCurrency.Items.Cast(Of String))
