@@ -347,9 +347,9 @@ Partial Public Class SBOTools
         End If
         If SBOcomp.UseTrusted = False Then
             ' The server type is fixed to dst_MSSQL2012 here. It is not taken from the company.
-            Return ADONETTools.GetConnectionStringFromParameters(GetType(System.Data.Odbc.OdbcConnection), SBOcomp.Server, SQLLogin, SQLPassword, SBOcomp.UseTrusted, SBOcomp.CompanyDB, ADONETTools.en_DataServerTypes.dst_MSSQL2012)
+            Return ADONETTools.GetConnectionStringFromParameters(GetType(System.Data.OleDb.OleDbConnection), SBOcomp.Server, SQLLogin, SQLPassword, SBOcomp.UseTrusted, SBOcomp.CompanyDB, ADONETTools.en_DataServerTypes.dst_MSSQL2012)
         Else
-            Return ADONETTools.GetConnectionStringFromParameters(GetType(System.Data.Odbc.OdbcConnection), SBOcomp.Server, "", "", SBOcomp.UseTrusted, SBOcomp.CompanyDB, ADONETTools.en_DataServerTypes.dst_MSSQL2012)
+            Return ADONETTools.GetConnectionStringFromParameters(GetType(System.Data.OleDb.OleDbConnection), SBOcomp.Server, "", "", SBOcomp.UseTrusted, SBOcomp.CompanyDB, ADONETTools.en_DataServerTypes.dst_MSSQL2012)
         End If
     End Function
     Public Shared Function GetConnectionStringODBC(Optional ByVal pForceAsk As Boolean = False) As String
@@ -465,16 +465,16 @@ Partial Public Class SBOTools
             Dim li_BackupLaSaveMode As SBOTools.enSQLSaveMode = SBOTools.SQLSaveMode
             SBOTools.SQLSaveMode = SBOTools.enSQLSaveMode.Global_Registre
             Try
-                li_Res.ConnectionString = GetConnectionString(False)
+                li_Res.ConnectionString = GetConnectionString(False, False)
                 li_Res.Open()
             Catch ex1 As Exception
                 SBOTools.SQLSaveMode = SBOTools.enSQLSaveMode.Database
                 Try
-                    li_Res.ConnectionString = GetConnectionString(False)
+                    li_Res.ConnectionString = GetConnectionString(False, False)
                     li_Res.Open()
                 Catch ex2 As Exception
                     SBOTools.SQLSaveMode = li_BackupLaSaveMode
-                    li_Res.ConnectionString = GetConnectionString(True)
+                    li_Res.ConnectionString = GetConnectionString(True, False)
                     li_Res.Open()
                 End Try
             End Try

@@ -373,10 +373,10 @@ Partial Public Class SBOTools
                     Dim FormType = pForm.SBOForm.TypeEx
                     If Not htAddedForms.ContainsKey(FormType) Then
                         Dim Filters As SAPbouiCOM.EventFilters = SBOTools.UI.SBOApp.GetFilter
-                        ' The filter is extended only when more than one filter is already set.
-                        ' The type is recorded either way, so a later call for that type never
-                        ' adds one.
-                        If Filters.Count > 1 Then
+                        ' The filter is extended only when a filter is already set: without one,
+                        ' every event passes. The type is recorded either way, so a later call for
+                        ' that type never adds one.
+                        If Filters.Count > 0 Then
                             Dim oFilter = Filters.Add(SAPbouiCOM.BoEventTypes.et_ALL_EVENTS)
                             oFilter.AddEx(FormType)
                             SBOTools.UI.SBOApp.SetFilter(Filters)

@@ -60,6 +60,7 @@ Partial Public Class SBOTools
                                 ' collection.
                                 FieldList = rs.GetAsXML().Replace("/>", ">")
                             Catch ex As Exception
+                                FieldList = ""
                                 For j = 0 To rs.Fields.Count - 1
                                     FieldList &= "<" & rs.Fields.Item(j).Name & ">"
                                 Next

@@ -20,6 +20,7 @@ Partial Public Class SBOTools
                     ' Quotes, "@" and brackets are stripped so the bare name can be wrapped again
                     ' when queries are built.
                     TableName = pTableName.Replace("""", "").Replace("@", "").Replace("[", "").Replace("]", "")
+                    CodeFixedSize = CodeSizeFixed
                 End Sub
 
                 Public Sub Push(ByVal pListColPart As String, ByVal pValuePart As String)

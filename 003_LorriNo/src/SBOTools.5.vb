@@ -413,18 +413,21 @@ Partial Public Class SBOTools
     End If
 
     If pGrid.SelectionMode = SAPbouiCOM.BoMatrixSelect.ms_Auto Then
-      ' Collapsed nodes are expanded first so their children exist as rows before the loop bound
-      ' is read. Children follow their parent, so the scan starts at pRow.
+      ' Collapsed nodes are expanded first so their children exist as rows. Children follow their
+      ' parent, so the scan starts at pRow; the row count is read again at each row, since the
+      ' children's own expansions add rows.
       If Not pGrid.Rows.IsLeaf(pRow) Then
         If Not pGrid.Rows.IsExpanded(pRow) Then
           pGrid.Rows.Expand(pRow)
         End If
-        For i As Int32 = pRow To pGrid.Rows.Count - 1
+        Dim i As Int32 = pRow
+        While i < pGrid.Rows.Count
           If pGrid.Rows.GetParent(i) = pRow Then
             SelectGridRow_Recurs(pGrid, i, pSelected)
           End If
 
-        Next
+          i += 1
+        End While
       End If
 
     End If

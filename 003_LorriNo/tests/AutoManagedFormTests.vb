@@ -5,9 +5,10 @@ Imports SAPbouiCOM
 Public Class SampleForm
     Inherits clsSBOForms
     Public ReadOnly Seen As New List(Of String)
+    Public FormType As String = "IXVTST"
 
     Public Overrides Function Load(Optional pFormUID As String = "") As String
-        SBOTools.SBOapp.LoadBatchActions("<Application><forms><action type=""add""><form uid=""IXVTST1"" FormType=""IXVTST"" visible=""1""><datasources><userdatasources><action type=""add"">" &
+        SBOTools.SBOapp.LoadBatchActions("<Application><forms><action type=""add""><form uid=""IXVTST1"" FormType=""" & FormType & """ visible=""1""><datasources><userdatasources><action type=""add"">" &
             String.Concat({"Code", "Name", "Ref"}.Select(Function(d) "<datasource uid=""" & d & """ type=""9"" size=""30""/>")) & "</action></userdatasources></datasources><items><action type=""add""><item uid=""1"" type=""4""/>" &
             String.Concat({"Code", "Name", "Ref"}.Select(Function(d) "<item uid=""t" & d & """ type=""16""><specific><databind databound=""1"" table="""" alias=""" & d & """/></specific></item>")) & "</action></items></form></action></forms></Application>")
         Return "IXVTST1"
@@ -68,6 +69,20 @@ Public Class AutoManagedFormTests
             ui.App.RaiseFormDataEvent(New BusinessObjectInfo With {.FormUID = f.FormUID, .EventType = BoEventTypes.et_FORM_DATA_ADD})
             Assert.Equal({"menu 1282", "et_CLICK 1", "et_ITEM_PRESSED 1", "menu 1290", "menu 1288", "menu 1281", "et_CLICK 1", "et_ITEM_PRESSED 1", "et_PICKER_CLICKED tCode", "right click tRef", "data IXVTST1"}, f.Seen)
             Assert.Empty(ui.App.StatusBar.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFormAddedUnderOneEventFilterReceivesItsEvents()
+        Using c As New TestCompany(), ui As New TestClient(c)
+            ' The add-on lets through the events of one form type of the client.
+            Dim filters As EventFilters = ui.App.GetFilter
+            filters.Add(BoEventTypes.et_ALL_EVENTS).AddEx("139")
+            ui.App.SetFilter(filters)
+            Dim f As New SampleForm With {.FormType = "IXVTSTF"}
+            SBOTools.UI.Forms.Add(f)
+            f.SBOForm.Items.Item("1").Click()
+            Assert.Equal({"et_CLICK 1", "et_ITEM_PRESSED 1"}, f.Seen)
         End Using
     End Sub
 End Class

@@ -65,6 +65,7 @@ Public Class ConnectionTests
             Assert.False(net.ContainsKey("Provider"))
             Assert.Equal({c.Folder, "sa"}, {net("Data Source"), net("User ID")})
             Assert.Equal({c.Folder, "sa"}, {Keys(SBOTools.GetConnectionStringODBC())("Server"), Keys(SBOTools.GetConnectionStringODBC())("UID")})
+            Assert.Equal("SQLOLEDB", Keys(SBOTools.GetConnectionStringOLEDB())("Provider"))
             c.Company.DbServerType = SAPbobsCOM.BoDataServerTypes.dst_HANADB
             Assert.Equal(c.Folder, Keys(SBOTools.GetConnectionString(New Odbc.OdbcConnection))("ServerNode"))
             c.Company.UseTrusted = True
@@ -101,6 +102,15 @@ Public Class ConnectionTests
             Assert.Equal(1, ask.Asked)
             Assert.Equal(ADODB.ObjectStateEnum.adStateOpen, cn.State)
             Assert.Equal(Local_Registre, SBOTools.SQLSaveMode)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GetSQLDataConnexionTriesEachStoreWithASqlClientString()
+        Using c As New TestCompany()
+            c.Company.UseTrusted = True
+            ' There is no SQL Server here: every attempt fails to reach it, the last one reaches the caller.
+            Assert.Throws(Of System.Data.SqlClient.SqlException)(Function() SBOTools.GetSQLDataConnexion())
         End Using
     End Sub
 
