@@ -94,6 +94,7 @@ Partial Public Class SBOTools
           oRsetTable.DoQuery("SELECT CAST(11000+""TblNum"" AS VARCHAR(5)) AS ""FormID"" FROM ""OUTB"" WHERE ""TableName""='" & StrClean(Form.Substring(1), False) & "'")
           If oRsetTable.EoF Then Throw New Exception("Impossible d'affecter la requête " & QueryName & " à la table " & Form & " : Table utilisateur inexistante")
           Form = oRsetTable.Fields.Item(0).Value
+          SBOTools.ReleaseComObject(oRsetTable)
           Col = Item
           Item = "3" 'Item 3 = Colonnes
         End If
