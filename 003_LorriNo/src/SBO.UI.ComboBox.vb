@@ -40,7 +40,7 @@ Partial Public Class SBOTools
 
                 While Not xRstAll.EOF
 
-                    xVal = xRstAll.Fields(0).Value
+                    xVal = Objets.GetStr(xRstAll.Fields(0).Value)
                     If xhasDesc = True Then
                         xDesc = Objets.GetStr(xRstAll.Fields(1).Value)
                     Else

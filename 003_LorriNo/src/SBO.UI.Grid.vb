@@ -45,13 +45,13 @@ Partial Public Class SBOTools
                     Dim iCollaped As Integer = 0
                     If pRow = -1 Then
                         If pGrid.Rows.SelectedRows.Count = 0 Then Return -1
-                        For i As Integer = pGrid.Rows.SelectedRows.Item(0, SAPbouiCOM.BoOrderType.ot_SelectionOrder) To pGrid.Rows.Count
+                        For i As Integer = pGrid.Rows.SelectedRows.Item(0, SAPbouiCOM.BoOrderType.ot_SelectionOrder) To pGrid.Rows.Count - 1
                             If pGrid.Rows.IsLeaf(i) = True Then Exit For
                             iCollaped += 1
                         Next i
                         xVal = pGrid.CollapseLevel - iCollaped
                     Else
-                        For i As Integer = pRow To pGrid.Rows.Count
+                        For i As Integer = pRow To pGrid.Rows.Count - 1
                             If pGrid.Rows.IsLeaf(i) = True Then Exit For
                             iCollaped += 1
                         Next i
