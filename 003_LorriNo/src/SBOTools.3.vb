@@ -411,14 +411,15 @@ Partial Public Class SBOTools
         Dim oCompDistrib As SAPbobsCOM.SBObob
         Dim rs As SAPbobsCOM.Recordset
         Try
-            ' Long numbers, dates and text are written as strings through ValueEx. Every other
-            ' type goes through the DI API price formatting below.
+            ' Short and long numbers, dates and text are written as strings through ValueEx. Every
+            ' other type goes through the DI API price formatting below.
             Select Case SBOforms.Item(pFormUID).DataSources.UserDataSources.Item(pBindAlias).DataType
-                Case SAPbouiCOM.BoDataType.dt_LONG_NUMBER, SAPbouiCOM.BoDataType.dt_DATE, SAPbouiCOM.BoDataType.dt_SHORT_TEXT, SAPbouiCOM.BoDataType.dt_LONG_TEXT
+                Case SAPbouiCOM.BoDataType.dt_SHORT_NUMBER, SAPbouiCOM.BoDataType.dt_LONG_NUMBER, SAPbouiCOM.BoDataType.dt_DATE, SAPbouiCOM.BoDataType.dt_SHORT_TEXT, SAPbouiCOM.BoDataType.dt_LONG_TEXT
                     SBOforms.Item(pFormUID).DataSources.UserDataSources.Item(pBindAlias).ValueEx = CStr(pValue)
                 Case Else
                     oCompDistrib = CType(SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoBridge), SAPbobsCOM.SBObob)
                     rs = CType(SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
+                    SBOTools.ReleaseComObject(rs)
                     ' CDbl fails on a value that is not numeric. That error lands in the Catch and
                     ' is recorded in the LastError fields.
                     rs = oCompDistrib.Format_MoneyToString(CDbl(pValue), SAPbobsCOM.BoMoneyPrecisionTypes.mpt_Price)

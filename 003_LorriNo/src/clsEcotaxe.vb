@@ -396,7 +396,7 @@ Public Class clsEcotaxe
                     'Si la fonction n'a pas la bonne signature, sauvegarde puis création de la nouvelle version
                     If ADOTools.GetParametersOfFunction(pADOComp, SBOTools.SBOcomp.CompanyDB, CurrentSQLFunct, SBOTools.SBOcomp.DbServerType).Count < 6 Then
                         RenamedFuncName = CurrentSQLFunct & "_" & Format(Now, "yyyyMMdd")
-                        pADOComp.Execute(Code.Replace(CurrentSQLFunct, CurrentSQLFunct & "_" & Format(Now, "yyyyMMdd")).Replace(PrevFuncName, RenamedFuncName))
+                        pADOComp.Execute(Code.Replace(PrevFuncName, RenamedFuncName))
                         ADOTools.DropFunction(pADOComp, SBOTools.SBOcomp.CompanyDB, CurrentSQLFunct, ADOTools.en_DataServerTypes.UsedForTempReplica)
                         pADOComp.Execute(IIf(SBOTools.IsB1HVersion, My.Resources.resEcotaxes.SQL_fnGetUnitPrice_HANA, My.Resources.resEcotaxes.SQL_fnGetUnitPrice_MSSQL))
                     End If

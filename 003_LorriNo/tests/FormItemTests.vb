@@ -4,7 +4,7 @@ Imports SAPbouiCOM
 Public Class FormItemTests
     ' A form of the add-on as the client loads it from batch XML: one item of each kind the helpers read or write.
     Friend Const FormXml As String = "<Application><forms><action type=""add""><form uid=""F1"" FormType=""TST"" visible=""1"">" &
-        "<datasources><userdatasources><action type=""add""><datasource uid=""UOpt"" type=""9"" size=""1""/><datasource uid=""UPrice"" type=""4""/></action></userdatasources>" &
+        "<datasources><userdatasources><action type=""add""><datasource uid=""UOpt"" type=""9"" size=""1""/><datasource uid=""UPrice"" type=""4""/><datasource uid=""UNum"" type=""0""/></action></userdatasources>" &
         "<dbdatasources><action type=""add""><datasource tablename=""OITM""/></action></dbdatasources></datasources>" &
         "<items><action type=""add""><item uid=""1"" type=""4""><specific caption=""OK""/></item><item uid=""8"" type=""16""/><item uid=""st"" type=""8""><specific caption=""Code""/></item>" &
         "<item uid=""cb"" type=""113""><specific><ValidValues><action type=""add""><ValidValue value=""A"" description=""Alpha""/></action></ValidValues></specific></item><item uid=""ck"" type=""121""/>" &
@@ -29,9 +29,10 @@ Public Class FormItemTests
             SBOTools.SetValOption("F1", "o2", "2")
             CType(ui.App.Forms.Item("F1").Items.Item("cb").Specific, ComboBox).Select("A")
             SBOTools.SetValDataSource("F1", "UPrice", 12.345)
-            Assert.Equal({"A1", "Code", "OK", "True", "A", "2", "12.35"},
+            SBOTools.SetValDataSource("F1", "UNum", 5)
+            Assert.Equal({"A1", "Code", "OK", "True", "A", "2", "12.35", "5"},
                          {SBOTools.GetValItem("F1", "8"), SBOTools.GetValItem("F1", "st"), SBOTools.GetValItem("F1", "1"), SBOTools.GetValItem("F1", "ck"),
-                          SBOTools.GetValItem("F1", "cb"), SBOTools.GetValItem("F1", "o1"), SBOTools.GetValDataSource("F1", "UPrice")})
+                          SBOTools.GetValItem("F1", "cb"), SBOTools.GetValItem("F1", "o1"), SBOTools.GetValDataSource("F1", "UPrice"), SBOTools.GetValDataSource("F1", "UNum")})
 
             ' A matrix cell set on another thread, after its delay.
             Dim mx As Matrix = ui.App.Forms.Item("F1").Items.Item("mx").Specific
