@@ -51,6 +51,7 @@ Partial Public Class SBOTools
                     _XML.Append("<ValidValue value=""" & Objets.StrCleanXML(xVal) & """ description=""" & Objets.StrCleanXML(xDesc) & """ />")
                     xRstAll.MoveNext()
                 End While
+                xRstAll.Close()
 
                 _XML.Append("</action></ValidValues></specific>")
                 _XML.Append("</item>")
@@ -104,6 +105,7 @@ Partial Public Class SBOTools
                     pCB.ValidValues.Add(xVal, xDesc)
                     xRst.MoveNext()
                 End While
+                SBOTools.ReleaseComObject(xRst)
             End Sub
 
             Public Shared Sub LoadUDFValidValuesByInLine(ByVal pCB As SAPbouiCOM.ComboBox, ByVal pTableID As String, ByVal pZUName As String, Optional ByVal pAppend As Boolean = False)

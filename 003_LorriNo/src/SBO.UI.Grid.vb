@@ -27,6 +27,7 @@ Partial Public Class SBOTools
                     pCB.ValidValues.Add(xVal, xDesc)
                     xRst.MoveNext()
                 End While
+                SBOTools.ReleaseComObject(xRst)
             End Sub
 
             Public Shared Sub LoadUDFValidValuesByInLine(ByVal pCB As SAPbouiCOM.ComboBoxColumn, ByVal pTableID As String, ByVal pZUName As String, Optional ByVal pAppend As Boolean = False)
@@ -116,7 +117,7 @@ Partial Public Class SBOTools
             ''' remaining columns keep their width. Each value is converted from text when assigned.
             ''' </summary>
             Public Shared Sub SetColumnsSize(ByVal pGrid As SAPbouiCOM.Grid, ByVal pSizes As String)
-                Dim xCols() As String = pSizes.Split(","c)
+                Dim xCols() As String = If(pSizes = "", New String() {}, pSizes.Split(","c))
                 Dim xColCount As Integer = xCols.Length
                 For i As Integer = 0 To xColCount - 1
                     pGrid.Columns.Item(i).Width = xCols(i)

@@ -95,8 +95,8 @@ Public Class clsEcotaxe
                         ' The size is read from the UDO's Code column so that any rule code fits
                         ' in the item field. This is why pass 2 must run after CheckInstallUDO.
                         UDF.Size = ADOTools.ColumnSize(SBOTools.ADO.ADOcnSBO, SBOTools.SBOcomp.CompanyDB, "@SYMETIX_ECOTAXE", "Code", SBOTools.SBOcomp.DbServerType)
-                        ' The field is linked to the UDO only above 920000. Below that, the user
-                        ' is told to make the link by hand.
+                        ' The field is linked to the UDO only above 920000. At or below that, the
+                        ' user is told to make the link by hand.
                         If SBOTools.SBOcomp.Version > 920000 Then UDF.LinkedUDO = "SYMETIX_ECOTAXE"
 
                         If UDF.Add() <> 0 Then Throw New Exception("Impossible de créer le champ 'SYMETIX_Ecotaxe" & i.ToString & "' pour la table 'OITM' : " & SBOTools.SBOcomp.GetLastErrorDescription)
@@ -106,7 +106,7 @@ Public Class clsEcotaxe
                     End If
                 Next i
 
-                If ResultAction AndAlso SBOTools.SBOcomp.Version < 920000 Then
+                If ResultAction AndAlso SBOTools.SBOcomp.Version <= 920000 Then
                     frmMessageBoxOO.ShowMsg("ATTENTION : Pour les ZUs OITM.U_SYMETIX_Ecotaxe1 (2 et 3), vous devez faire le lien avec l'UDO SYMETIX_ECOTAXE", 1, "OK", Nothing, Nothing, "Installation manuelle", frmMessageBoxOO.en_TypeMsg.Warning)
                 End If
             End If
