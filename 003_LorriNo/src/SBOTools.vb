@@ -150,8 +150,10 @@ Partial Public Class SBOTools
                     ' Entries are archived when they are 7 days old or older, counted from the
                     ' current time. For example, a run at 14:00 moves entries up to 14:00 seven
                     ' days earlier. Insert and delete share one transaction, so an entry is never
-                    ' both copied and kept.
+                    ' both copied and kept; xact_abort rolls it back when the insert fails (e.g. a
+                    ' code already archived), so the delete never drops entries that were not copied.
                     Dim IXVINOR_ArchiveLog As String = "create proc IXVINOR_ArchiveLog as" & vbTab & vbTab & _
+                            "set xact_abort on" & vbTab & vbTab & _
                             "begin tran" & vbTab & vbTab & _
                             "declare @DatePivot as datetime" & vbTab & vbTab & _
                             "select @DatePivot =DateAdd(d,-7,GetDate())" & vbTab & vbTab & _

@@ -258,7 +258,7 @@ Public Class clsDocMonitor
         ' Every Code in the table must be numeric text, or the cast makes the whole batch fail.
         Dim req_ins_Begin As String = "begin tran" & vbCrLf & _
                 "declare @NextCode as varchar(8) ;" & vbCrLf & _
-                "select @NextCode=cast(coalesce(Max(cast(Code as int)),0)+1 as varchar(8)) FROM [@IXVINOR_DocOuverts] updlock ; " & vbCrLf & _
+                "select @NextCode=cast(coalesce(Max(cast(Code as int)),0)+1 as varchar(8)) FROM [@IXVINOR_DocOuverts] with (updlock, holdlock) ; " & vbCrLf & _
                 "select @NextCode=stuff('00000000',9-len(@NextCode),len(@NextCode),@NextCode) ; " & vbCrLf
 
         ' FirstSeen and LastSeen are stored as text in "yyyy-MM-dd HH:mm:ss". The DATEDIFF filters

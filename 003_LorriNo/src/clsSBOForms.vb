@@ -109,9 +109,9 @@ Public MustInherit Class clsSBOForms
                     End If
                 End If
             Else
-                ' When the key is a user field, the row's Code is looked up through that field. If
-                ' nothing matches, a new row is added with the next numeric Code.
-                Dim pKeyVal As String = SBOTools.GetSelect("SELECT Code FROM [@" & UserTable & "] WHERE [U_" & KeyField & _
+                ' When the key is Name or a user field, the row's Code is looked up through that
+                ' field. If nothing matches, a new row is added with the next numeric Code.
+                Dim pKeyVal As String = SBOTools.GetSelect("SELECT Code FROM [@" & UserTable & "] WHERE [" & If(KeyField = "Name", "", "U_") & KeyField & _
                                                            "]='" & StrClean(oDataSources.Item(KeyField).ValueEx, False) & "'")
                 If pKeyVal <> "" Then
                     isUpdate = oTable.GetByKey(pKeyVal)
@@ -244,9 +244,9 @@ Public MustInherit Class clsSBOForms
             ' With no argument, the record named by the key field on the form is loaded.
             If KeyVal = "" Then KeyVal = oDataSources.Item(KeyField).ValueEx
             If KeyField <> "Code" Then
-                ' A key held in a user field is translated to the row's Code before GetByKey is
-                ' called.
-                KeyVal = SBOTools.GetSelect("SELECT Code FROM [@" & UserTable & "] WHERE [U_" & KeyField & _
+                ' A key held in Name or in a user field is translated to the row's Code before
+                ' GetByKey is called.
+                KeyVal = SBOTools.GetSelect("SELECT Code FROM [@" & UserTable & "] WHERE [" & If(KeyField = "Name", "", "U_") & KeyField & _
                                             "]='" & StrClean(KeyVal, False) & "'")
             End If
             ' Throws when no record matches the key.
@@ -369,7 +369,7 @@ Public MustInherit Class clsSBOForms
                     If KeyField = "Code" Then
                         Load(Rset.Fields.Item("Code").Value)
                     Else
-                        Load(Rset.Fields.Item("U_" & KeyField).Value)
+                        Load(Rset.Fields.Item(If(KeyField = "Name", "", "U_") & KeyField).Value)
                     End If
                 Case Is > 1
                     SBOTools.ReleaseComObject(Rset)

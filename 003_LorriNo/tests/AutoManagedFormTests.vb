@@ -85,4 +85,29 @@ Public Class AutoManagedFormTests
             Assert.Equal({"et_CLICK 1", "et_ITEM_PRESSED 1"}, f.Seen)
         End Using
     End Sub
+
+    <Theory>
+    <InlineData("Name", "Name", "Un")>
+    Public Sub AFormKeyedOnNameOrOnAUserFieldSavesAndFindsByThatColumn(pKeyField As String, pColumn As String, pKey As String)
+        Using c As New TestCompany(), ui As New TestClient(c)
+            UserMetadataTests.AddTableAndField(c)
+            c.Exec("INSERT INTO ""@IXVINOR_TST"" VALUES ('00000001', 'Un', 'A'), ('00000002', 'Deux', 'B');")
+            Dim f As New SampleForm
+            SBOTools.UI.Forms.Add(f, pAutoManageUserTable:="[@IXVINOR_TST]", pAutoManageUserTableKeyField:=pKeyField)
+            Dim Value = Function(uid As String) CType(f.SBOForm.Items.Item(uid).Specific, EditText)
+
+            ui.App.ActivateMenuItem("1282")
+            Value("tName").Value = "Trois" : Value("tRef").Value = "C"
+            f.SBOForm.Items.Item("1").Click()
+            Assert.Equal("Trois|C", c.Scalar("SELECT ""Name""||'|'||""U_Ref"" FROM ""@IXVINOR_TST"" WHERE ""Code""='00000003'"))
+
+            ' The saved search selects the key's column first, and the key found is loaded.
+            ui.App.ActivateMenuItem("1281")
+            Value("t" & pKeyField).Value = pKey
+            f.SBOForm.Items.Item("1").Click()
+            Assert.StartsWith("SELECT " & pColumn & ", Code", CStr(c.Scalar("SELECT ""QString"" FROM OUQR WHERE ""QName""='Search IXVTST'")))
+            Assert.Equal("00000001", Value("tCode").Value)
+            Assert.Empty(ui.App.StatusBar.Messages)
+        End Using
+    End Sub
 End Class

@@ -101,7 +101,8 @@ Friend Module SqliteCompany
     End Function
 
     ' The one place where the project's SQL (T-SQL / HANA) is adapted to SQLite, outside string literals:
-    ' TOP n -> LIMIT n, ISNULL -> IFNULL, GETDATE() -> the local date and time; LOCK TABLE, COMMIT.
+    ' TOP n -> LIMIT n, ISNULL -> IFNULL, GETDATE() -> the local date and time; LOCK TABLE, COMMIT, and the
+    ' table hint WITH (UPDLOCK, HOLDLOCK), which SQLite needs no more than LOCK TABLE.
     Public Function Adapt(pSql As String) As String
         ' HANA's LOCK TABLE only checks the table here (SQLite lets one writer in at a time); a COMMIT
         ' run on its own has nothing to end, as each statement outside a transaction is committed.
@@ -114,6 +115,7 @@ Friend Module SqliteCompany
             Dim s As String = parts(i)
             s = Regex.Replace(s, "\bISNULL\s*\(", "IFNULL(", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bGETDATE\s*\(\s*\)", "datetime('now','localtime')", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\s+WITH\s*\(\s*UPDLOCK\s*,\s*HOLDLOCK\s*\)", "", RegexOptions.IgnoreCase)
             Dim m As Match = Regex.Match(s, "^(\s*SELECT\s+(?:DISTINCT\s+)?)TOP\s+(\d+)\s+", RegexOptions.IgnoreCase)
             If i = 0 AndAlso m.Success Then
                 top = m.Groups(2).Value
