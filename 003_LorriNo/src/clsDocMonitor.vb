@@ -156,7 +156,7 @@ Public Class clsDocMonitor
             oUserField.Name = "Series"
             oUserField.Description = "Souche"
             oUserField.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
-            oUserField.Size = 250
+            oUserField.EditSize = 250
 
             rc = oUserField.Add()
             If rc <> 0 Then _
@@ -173,7 +173,7 @@ Public Class clsDocMonitor
             oUserField.Name = "DocNum"
             oUserField.Description = "Numero"
             oUserField.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
-            oUserField.Size = 250
+            oUserField.EditSize = 250
 
             rc = oUserField.Add()
             If rc <> 0 Then _
@@ -190,7 +190,7 @@ Public Class clsDocMonitor
             oUserField.Name = "FirstSeen"
             oUserField.Description = "FirstSeen"
             oUserField.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
-            oUserField.Size = 250
+            oUserField.EditSize = 250
 
             rc = oUserField.Add()
             If rc <> 0 Then _
@@ -207,7 +207,7 @@ Public Class clsDocMonitor
             oUserField.Name = "LastSeen"
             oUserField.Description = "LastSeen"
             oUserField.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
-            oUserField.Size = 250
+            oUserField.EditSize = 250
 
             rc = oUserField.Add()
             If rc <> 0 Then _

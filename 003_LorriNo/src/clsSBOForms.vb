@@ -78,82 +78,89 @@ Public MustInherit Class clsSBOForms
                 SBOTools.StartTransaction("")
             End If
 
-            SBOTools.LastErrorString = ""
-            SBOTools.LastErrorSource = "clsAutoManage.Save"
-            Dim isUpdate As Boolean = False
-            If KeyField = "Code" Then
-                ' The record is updated when the Code already exists and added otherwise.
-                isUpdate = oTable.GetByKey(oDataSources.Item(KeyField).ValueEx)
-                If isUpdate = False Then
-                    oTable.Code = oDataSources.Item("Code").ValueEx
-                    If oTable.Code = "" Then
-                        If CodeAuto Then
-                            ' New codes are the highest numeric Code plus one, zero-padded to
-                            ' eight digits. For example, a maximum of "00000041" gives "00000042",
-                            ' and an empty table gives "00000001". The padding keeps the string
-                            ' ordering used by MoveNext and MovePrevious in numeric order.
-                            oTable.Code = Format(CInt(SBOTools.GetSelect("SELECT ISNULL(MAX(CAST(Code AS INT)),0)+1 " & _
-                                                                         " FROM [@" & UserTable & "]")), "00000000")
-                            oDataSources.Item("Code").ValueEx = oTable.Code
-                        Else
-                            If Not AlreadyInTransact Then
-                                ' The rollback happens only when this method opened the
-                                ' transaction.
-                                SBOTools.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack, True, 3, False, "Opération annulée")
+            ' A failure below rolls back the transaction opened here, so that it never stays open on
+            ' the company's connection.
+            Try
+                SBOTools.LastErrorString = ""
+                SBOTools.LastErrorSource = "clsAutoManage.Save"
+                Dim isUpdate As Boolean = False
+                If KeyField = "Code" Then
+                    ' The record is updated when the Code already exists and added otherwise.
+                    isUpdate = oTable.GetByKey(oDataSources.Item(KeyField).ValueEx)
+                    If isUpdate = False Then
+                        oTable.Code = oDataSources.Item("Code").ValueEx
+                        If oTable.Code = "" Then
+                            If CodeAuto Then
+                                ' New codes are the highest numeric Code plus one, zero-padded to
+                                ' eight digits. For example, a maximum of "00000041" gives "00000042",
+                                ' and an empty table gives "00000001". The padding keeps the string
+                                ' ordering used by MoveNext and MovePrevious in numeric order.
+                                oTable.Code = Format(CInt(SBOTools.GetSelect("SELECT ISNULL(MAX(CAST(Code AS INT)),0)+1 " & _
+                                                                             " FROM [@" & UserTable & "]")), "00000000")
+                                oDataSources.Item("Code").ValueEx = oTable.Code
+                            Else
+                                If Not AlreadyInTransact Then
+                                    ' The rollback happens only when this method opened the
+                                    ' transaction.
+                                    SBOTools.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack, True, 3, False, "Opération annulée")
+                                End If
+                                SBOTools.LastErrorString = KeyField & " non renseigné."
+                                ' Returns -1 when no Code was entered and automatic numbering is off.
+                                ' Otherwise it returns the DI API return code of Add or Update.
+                                Return -1
                             End If
-                            SBOTools.LastErrorString = KeyField & " non renseigné."
-                            ' Returns -1 when no Code was entered and automatic numbering is off.
-                            ' Otherwise it returns the DI API return code of Add or Update.
-                            Return -1
                         End If
                     End If
-                End If
-            Else
-                ' When the key is Name or a user field, the row's Code is looked up through that
-                ' field. If nothing matches, a new row is added with the next numeric Code.
-                Dim pKeyVal As String = SBOTools.GetSelect("SELECT Code FROM [@" & UserTable & "] WHERE [" & If(KeyField = "Name", "", "U_") & KeyField & _
-                                                           "]='" & StrClean(oDataSources.Item(KeyField).ValueEx, False) & "'")
-                If pKeyVal <> "" Then
-                    isUpdate = oTable.GetByKey(pKeyVal)
                 Else
-                    isUpdate = False
-                End If
-                If isUpdate = False Then
-                    pKeyVal = Format(CInt(SBOTools.GetSelect("SELECT ISNULL(MAX(CAST(Code AS INT)),0)+1 " & _
-                                                                 " FROM [@" & UserTable & "]")), "00000000")
-                    oTable.Code = pKeyVal
-                End If
-            End If
-            CheckhtChampsTable()
-            Dim k As String
-            Dim v As String
-            For i As Integer = 0 To oDataSources.Count - 1
-                k = oDataSources.Item(i).UID
-                v = oDataSources.Item(i).ValueEx
-                If k = "Name" Then
-                    oTable.Name = v
-                Else
-                    k = "U_" & k
-                    ' Only data sources whose "U_" & UID matches a column of the user table are
-                    ' written. All other data sources are ignored.
-                    If htChampsTable.ContainsKey(k) Then
-                        If oDataSources.Item(i).DataType = SAPbouiCOM.BoDataType.dt_DATE Then
-                            oFields.Item(k).Value = SBOTools.DStr2Date(v)
-                        Else
-                            oFields.Item(k).Value = v
-                        End If
+                    ' When the key is Name or a user field, the row's Code is looked up through that
+                    ' field. If nothing matches, a new row is added with the next numeric Code.
+                    Dim pKeyVal As String = SBOTools.GetSelect("SELECT Code FROM [@" & UserTable & "] WHERE [" & If(KeyField = "Name", "", "U_") & KeyField & _
+                                                               "]='" & StrClean(oDataSources.Item(KeyField).ValueEx, False) & "'")
+                    If pKeyVal <> "" Then
+                        isUpdate = oTable.GetByKey(pKeyVal)
+                    Else
+                        isUpdate = False
+                    End If
+                    If isUpdate = False Then
+                        pKeyVal = Format(CInt(SBOTools.GetSelect("SELECT ISNULL(MAX(CAST(Code AS INT)),0)+1 " & _
+                                                                     " FROM [@" & UserTable & "]")), "00000000")
+                        oTable.Code = pKeyVal
                     End If
                 End If
-            Next
-            ' If no name was given, Name falls back to the Code.
-            If oTable.Name = "" AndAlso NameAuto Then
-                oTable.Name = oTable.Code
-            End If
-            If isUpdate Then
-                RetCode = oTable.Update
-            Else
-                RetCode = oTable.Add
-            End If
+                CheckhtChampsTable()
+                Dim k As String
+                Dim v As String
+                For i As Integer = 0 To oDataSources.Count - 1
+                    k = oDataSources.Item(i).UID
+                    v = oDataSources.Item(i).ValueEx
+                    If k = "Name" Then
+                        oTable.Name = v
+                    Else
+                        k = "U_" & k
+                        ' Only data sources whose "U_" & UID matches a column of the user table are
+                        ' written. All other data sources are ignored.
+                        If htChampsTable.ContainsKey(k) Then
+                            If oDataSources.Item(i).DataType = SAPbouiCOM.BoDataType.dt_DATE Then
+                                oFields.Item(k).Value = SBOTools.DStr2Date(v)
+                            Else
+                                oFields.Item(k).Value = v
+                            End If
+                        End If
+                    End If
+                Next
+                ' If no name was given, Name falls back to the Code.
+                If oTable.Name = "" AndAlso NameAuto Then
+                    oTable.Name = oTable.Code
+                End If
+                If isUpdate Then
+                    RetCode = oTable.Update
+                Else
+                    RetCode = oTable.Add
+                End If
+            Catch ex As Exception
+                If Not AlreadyInTransact Then SBOTools.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack, True, 3, False, "Opération annulée")
+                Throw
+            End Try
             If Not AlreadyInTransact Then
                 SBOTools.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_Commit, True, 3, False, "Opération annulée")
             End If
@@ -407,7 +414,7 @@ Public MustInherit Class clsSBOForms
 
                 Dim ItemTest As String
 
-                Dim sSELECT As String = "SELECT " & KeyField
+                Dim sSELECT As String = "SELECT " & If(KeyField = "Code" OrElse KeyField = "Name", "", "U_") & KeyField
                 Dim sWHERE As String = " FROM [@" & UserTable & "] WHERE 1=1"
                 Dim ud As SAPbouiCOM.UserDataSource
                 For i As Integer = 0 To MyForm.SBOForm.Items.Count - 1
@@ -481,12 +488,17 @@ Public MustInherit Class clsSBOForms
                     Dim oItem As SAPbouiCOM.Item = Nothing
                     Do While i <= .Count - 1 AndAlso Not Found
                         oItem = .Item(i)
-                        Select Case oItem.Type
-                            Case SAPbouiCOM.BoFormItemTypes.it_EDIT
-                                Found = DirectCast(oItem.Specific, SAPbouiCOM.EditText).DataBind.Alias = KeyField
-                            Case SAPbouiCOM.BoFormItemTypes.it_COMBO_BOX
-                                Found = DirectCast(oItem.Specific, SAPbouiCOM.ComboBox).DataBind.Alias = KeyField
-                        End Select
+                        ' Items with no data binding throw here, as in CheckSearchQuery, and are
+                        ' skipped.
+                        Try
+                            Select Case oItem.Type
+                                Case SAPbouiCOM.BoFormItemTypes.it_EDIT
+                                    Found = DirectCast(oItem.Specific, SAPbouiCOM.EditText).DataBind.Alias = KeyField
+                                Case SAPbouiCOM.BoFormItemTypes.it_COMBO_BOX
+                                    Found = DirectCast(oItem.Specific, SAPbouiCOM.ComboBox).DataBind.Alias = KeyField
+                            End Select
+                        Catch ex As Exception
+                        End Try
                         i += 1
                     Loop
                     If Found Then

@@ -69,6 +69,13 @@ Public Class AutoManagedFormTests
             ui.App.RaiseFormDataEvent(New BusinessObjectInfo With {.FormUID = f.FormUID, .EventType = BoEventTypes.et_FORM_DATA_ADD})
             Assert.Equal({"menu 1282", "et_CLICK 1", "et_ITEM_PRESSED 1", "menu 1290", "menu 1288", "menu 1281", "et_CLICK 1", "et_ITEM_PRESSED 1", "et_PICKER_CLICKED tCode", "right click tRef", "data IXVTST1"}, f.Seen)
             Assert.Empty(ui.App.StatusBar.Messages)
+
+            ' A date the calendar lacks stops the save, and the transaction it opened is rolled back.
+            With f.SBOForm.DataSources.UserDataSources.Item("Ref")
+                .DataType = BoDataType.dt_DATE : .ValueEx = "20240230"
+            End With
+            Assert.ThrowsAny(Of ArgumentException)(Function() f.AutoManage.Save())
+            Assert.False(c.Company.InTransaction)
         End Using
     End Sub
 
@@ -88,6 +95,7 @@ Public Class AutoManagedFormTests
 
     <Theory>
     <InlineData("Name", "Name", "Un")>
+    <InlineData("Ref", "U_Ref", "A")>
     Public Sub AFormKeyedOnNameOrOnAUserFieldSavesAndFindsByThatColumn(pKeyField As String, pColumn As String, pKey As String)
         Using c As New TestCompany(), ui As New TestClient(c)
             UserMetadataTests.AddTableAndField(c)
