@@ -215,7 +215,7 @@ Partial Public Class SBOTools
             If IsB1HVersion = False Then
                 IXVINOR_SBOToolsLog = "begin tran" & vbNewLine & _
                                                 "declare @NextCode as varchar(8) ;" & vbNewLine & _
-                                                "select @NextCode=cast(coalesce(Max(cast(Code as int)),0)+1 as varchar(8)) FROM [@IXVINOR_SBOTLog] updlock ; " & vbNewLine & _
+                                                "select @NextCode=cast(coalesce(Max(cast(Code as int)),0)+1 as varchar(8)) FROM [@IXVINOR_SBOTLog] with (updlock, holdlock) ; " & vbNewLine & _
                                                 "select @NextCode=stuff('00000000',9-len(@NextCode),len(@NextCode),@NextCode) ; " & vbNewLine
             End If
             ' @NextCode is a placeholder that both branches fill in later. The date is written as

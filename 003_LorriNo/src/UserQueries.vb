@@ -30,8 +30,9 @@ Partial Public Class SBOTools
                     If Form.StartsWith("@") Then
                         Dim oRecordTable As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                         oRecordTable.DoQuery("SELECT CAST(11000+TblNum AS VARCHAR(5)) AS FormID FROM OUTB WHERE TableName='" & StrClean(Form.Substring(1), False) & "'")
-                        If oRecordTable.EoF Then Throw New Exception("Impossible d'affecter la requête " & QueryName & " à la table " & Form & " : Table utilisateur inexistante")
+                        If oRecordTable.EoF Then SBOTools.ReleaseComObject(oRecordTable) : SBOTools.ReleaseComObject(oRecordSet) : Throw New Exception("Impossible d'affecter la requête " & QueryName & " à la table " & Form & " : Table utilisateur inexistante")
                         Form = oRecordTable.Fields(0).Value
+                        SBOTools.ReleaseComObject(oRecordTable)
                         Col = Item
                         Item = "3"
                     End If

@@ -183,7 +183,7 @@ Partial Public Class SBOTools
             If RstAdrFormat.EoF Then RstAdrFormat.DoQuery("SELECT ""Code"", ""Name"", ""AddrFormat"" FROM OCRY WHERE ""Name""='" & StrClean(Pays, False) & "'")
             If RstAdrFormat.EoF Then RstAdrFormat.DoQuery("SELECT ""Code"", ""Name"", ""AddrFormat"" FROM OCRY WHERE ""Code""='" & StrClean(Pays, False) & "'")
             If RstAdrFormat.EoF Then RstAdrFormat.DoQuery("SELECT ""Code"", ""Name"", ""AddrFormat"" FROM OCRY WHERE ""Name""='" & StrClean(CodePays, False) & "'")
-            If RstAdrFormat.EoF Then Throw New Exception("Country not found.")
+            If RstAdrFormat.EoF Then SBOTools.ReleaseComObject(RstAdrFormat) : Throw New Exception("Country not found.")
             Dim sFormat As String = GetSelect("SELECT ""Format"" FROM OADF WHERE ""Code""=" & RstAdrFormat.Fields.Item("AddrFormat").Value.ToString)
             ' The stored country code and name are replaced by the table values, so this call
             ' changes the public fields.
