@@ -295,7 +295,8 @@ Partial Public Class SBOTools
                                 If objPropInfo.GetValue(pObjectSource, Nothing).ToString <> "" Then
                                     valCode = objPropInfo.GetValue(pObjectSource, Nothing).ToString
                                     valRestitue = pHashSource(valCode)
-                                    StockValue = pHashDest(valRestitue.ToString)
+                                    ' A code missing from the source table has no label, so no value.
+                                    StockValue = If(valRestitue Is Nothing, Nothing, pHashDest(valRestitue))
                                     If StockValue Is Nothing Then
                                         ' "Index" is a marker message. The catch below turns it
                                         ' into a detailed error and rethrows it. Any other
@@ -482,7 +483,7 @@ Partial Public Class SBOTools
 
                                         If objPropInfo.GetValue(pObjectSource, Nothing).ToString <> "" Then
                                             valRestitue = pHashSource(objPropInfo.GetValue(pObjectSource, Nothing).ToString)
-                                            StockValue = pHashDest(valRestitue.ToString)
+                                            StockValue = If(valRestitue Is Nothing, Nothing, pHashDest(valRestitue))
                                             If StockValue Is Nothing Then
                                                 Throw New Exception("Index")
                                             End If

@@ -124,11 +124,11 @@ Partial Public Class SBOTools
 
                                     strConcordance = hddoc(oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectSource, Nothing).ToString)
                                     strValeurActuelle = hdDstRevDoc(oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing).ToString)
-                                    Dim valJdtDst = hdDstDoc(strConcordance)
+                                    Dim valJdtDst = If(strConcordance Is Nothing, Nothing, hdDstDoc(strConcordance))
 
-                                    ' A shared key with no destination counterpart counts as a
-                                    ' difference and is logged as "Index introuvable" with the
-                                    ' actual value.
+                                    ' A source value missing from the source table, or a shared
+                                    ' key with no destination counterpart, counts as a difference
+                                    ' and is logged as "Index introuvable" with the actual value.
                                     If Not valJdtDst Is Nothing Then
                                         If oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing).ToString <> valJdtDst.ToString Then
 
@@ -145,7 +145,7 @@ Partial Public Class SBOTools
                                     Else
 
                                         If Not ofileLog Is Nothing Then
-                                            ofileLog.WriteLine(oProperty.Name & ";" & strConcordance.ToString & ";Index introuvable (Valeur Actuelle : " & strValeurActuelle & ");'")
+                                            ofileLog.WriteLine(oProperty.Name & ";" & strConcordance & ";Index introuvable (Valeur Actuelle : " & strValeurActuelle & ");'")
                                             blnResultat = False
                                         Else
                                             Return False
@@ -271,7 +271,7 @@ Partial Public Class SBOTools
 
                                                 strValeurActuelle = hdDstRevDoc(oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing).ToString)
 
-                                                Dim valJdtDst = hdDstDoc(strConcordance)
+                                                Dim valJdtDst = If(strConcordance Is Nothing, Nothing, hdDstDoc(strConcordance))
 
                                                 If Not valJdtDst Is Nothing Then
                                                     If (oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing).ToString <> valJdtDst) Then
@@ -286,7 +286,7 @@ Partial Public Class SBOTools
                                                 Else
 
                                                     If Not ofileLog Is Nothing Then
-                                                        ofileLog.WriteLine(oProperty.Name & " (Ligne " & index.ToString & ");" & strConcordance.ToString & ";Index introuvable (Valeur Actuelle : " & strValeurActuelle & ");'")
+                                                        ofileLog.WriteLine(oProperty.Name & " (Ligne " & index.ToString & ");" & strConcordance & ";Index introuvable (Valeur Actuelle : " & strValeurActuelle & ");'")
                                                         blnResultat = False
                                                     Else
                                                         Return False

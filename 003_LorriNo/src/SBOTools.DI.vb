@@ -234,6 +234,15 @@ Partial Public Class SBOTools
                     Dim chrongetval As New IXVINOR_ClassLib.clsChrono(True, True)
                     AddLog("CorrigeDoc : Ligne #" & i.ToString & " : DocSource.SetCurrentLine", 6)
                     oLinesSource.SetCurrentLine(i)
+                    ' A source line whose item code no dest line from j on holds is skipped, so
+                    ' that no dest line is deleted for it.
+                    Dim k As Integer = j
+                    While k < oLinesDest.Count
+                        oLinesDest.SetCurrentLine(k)
+                        If oLinesDest.ItemCode.ToUpper = oLinesSource.ItemCode.ToUpper Then Exit While
+                        k = k + 1
+                    End While
+                    If k >= oLinesDest.Count Then Continue For
                     AddLog("CorrigeDoc : Ligne #" & i.ToString & " : DocDest.SetCurrentLine", 6)
                     oLinesDest.SetCurrentLine(j)
 
@@ -435,9 +444,10 @@ Partial Public Class SBOTools
                 oSpeLinesDest = pDocDest.SpecialLines
                 oSpeLinesSource = pDocSource.SpecialLines
                 ' Special lines are matched by position, and only AfterLineNumber is
-                ' realigned.
+                ' realigned. Source special lines beyond the dest ones have no line to realign.
                 Dim iMax As Integer = IXVINOR_ClassLib.Objets.Max(oSpeLinesDest.Count, oSpeLinesSource.Count)
                 For i = 0 To iMax - 1
+                    If i >= oSpeLinesDest.Count Then Exit For
                     oSpeLinesDest.SetCurrentLine(i)
                     If i < oSpeLinesSource.Count Then
                         oSpeLinesSource.SetCurrentLine(i)

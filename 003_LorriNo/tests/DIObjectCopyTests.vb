@@ -43,6 +43,24 @@ Public Class DIObjectCopyTests
         End Using
     End Sub
 
+    <Theory>
+    <InlineData("DefaultBankCode")>
+    <InlineData("BankCode")>
+    Public Sub ACodeMissingFromTheSourceMappingFailsTheCopyAndIsADifference(pProp As String)
+        Using c As New TestCompany(pSql:=Partners)
+            Dim src As New Hashtable From {{pProp, New Hashtable From {{"CIC", "K"}}}}
+            Dim dst As New Hashtable From {{pProp, New Hashtable From {{"K", "BNPP"}}}}
+            Dim excl As New ArrayList From {"CardCode", "BPCode"}
+            SBOTools.LastErrorNum = 0
+            SBOTools.UpdateSboObjectFromAnother(Partner("C1"), Partner("C2"), "BusinessPartners", excl, Nothing, False, src, dst)
+            Assert.Equal(-1, SBOTools.LastErrorNum)
+            Assert.False(SBOTools.CompareSboObjectFromAnother(Partner("C1"), Partner("C1"), "BusinessPartners", excl, Nothing, src, dst, dst))
+            Using w As New StreamWriter(New MemoryStream)
+                Assert.False(SBOTools.CompareSboObjectFromAnother(Partner("C1"), Partner("C1"), "BusinessPartners", excl, w, src, dst, dst))
+            End Using
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CopiesOfContractAndEquipmentCardAreAddedAsNewOnes()
         Using c As New TestCompany(pSql:="INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('C1', 'X', 'C');" &

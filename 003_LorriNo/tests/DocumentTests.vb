@@ -41,6 +41,19 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub CorrectionSkipsAnEnteredLineTheSavedDocumentLacksAndSpecialLinesBeyondItsOwn()
+        Using c As New TestCompany()
+            Dim saved As Documents = Order("A", 1, "X", 1, "B", 1)
+            Assert.Equal(0, saved.Add())
+            Dim entered As Documents = Order("A", 2, "Z", 1, "B", 3)
+            entered.SpecialLines.Add()
+            Assert.True(SBOTools.DI.Documents.CorrigeDocFromSource(entered, saved))
+            Assert.Equal(0, saved.Update())
+            Assert.Equal("A 2,B 3", c.Scalar("SELECT GROUP_CONCAT(ItemCode || ' ' || Quantity) FROM RDR1"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FailedSaveLeavesNoTransactionOpenSoTheNextSaveIsKept()
         Using c As New TestCompany()
             Assert.NotEqual(0, SBOTools.DI.Documents.Update(Order("A", 1)))
