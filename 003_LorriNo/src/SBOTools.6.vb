@@ -164,12 +164,11 @@ Partial Public Class SBOTools
                     'S'il est en ecriture, pas question de le retirer.
                     If Not objPropInfo.CanWrite OrElse (exclusions IsNot Nothing AndAlso exclusions.Contains(objPropInfo.Name)) Then
                         Try
-                            ' The "//" search starts at the document root, not at the row.
-                            ' RemoveChild throws unless the node found is a direct child of the
-                            ' row node. That error is swallowed and the node stays. Only the first
-                            ' match is removed for each property.
-                            If pXMLDoc.SelectSingleNode(optXpathRacine).SelectSingleNode("//" & objPropInfo.Name) IsNot Nothing Then
-                                pXMLDoc.SelectSingleNode(optXpathRacine).RemoveChild(pXMLDoc.SelectSingleNode("//" & objPropInfo.Name))
+                            ' The search looks only among the children of the first row, so a
+                            ' field of the same name elsewhere in the document stays. A missing
+                            ' row throws, that error is swallowed and nothing is removed.
+                            If pXMLDoc.SelectSingleNode(optXpathRacine).SelectSingleNode(objPropInfo.Name) IsNot Nothing Then
+                                pXMLDoc.SelectSingleNode(optXpathRacine).RemoveChild(pXMLDoc.SelectSingleNode(optXpathRacine).SelectSingleNode(objPropInfo.Name))
                             End If
                         Catch exRemove As Exception
 

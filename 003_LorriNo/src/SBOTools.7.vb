@@ -70,8 +70,8 @@ Partial Public Class SBOTools
             For Each oProp1 In oListProperties1
                 'SubObject
                 If oProp1.PropertyType.ToString.StartsWith("SAPbobsCOM") AndAlso Not oProp1.PropertyType.ToString.StartsWith("SAPbobsCOM.Bo") AndAlso Not oProp1.PropertyType.ToString.EndsWith("Enum") AndAlso Not (exclusions IsNot Nothing AndAlso exclusions.Contains(oProp1.Name)) And Not oProp1.Name = "Browser" And Not oProp1.Name = "BPBankAccounts" And Not oProp1.Name = "UserFields" Then
-                    ' An exception inside the copy is caught and does not stop this stage. Only a
-                    ' nonzero LastErrorNum after the copy skips the save and leaves the method.
+                    ' An exception inside the copy is caught and sets LastErrorNum like a failed
+                    ' copy. A nonzero LastErrorNum after the copy skips the save and leaves the method.
                     LastErrorNum = 0
                     Try
                         ' The name is added before the copy, so the final member copy skips it
@@ -123,6 +123,8 @@ Partial Public Class SBOTools
 
                         End Select
                     Catch ex As Exception
+                        LastErrorNum = -1
+                        LastErrorString = "Echec de la copie du sous objet " & oProp1.PropertyType.ToString.Substring("SAPbobsCOM.".Length) & " : " & ex.Message
                     End Try
                     If LastErrorNum = 0 Then
                         CleanBP(pBP2)

@@ -202,8 +202,8 @@ Partial Public Class SBOTools
 
                             Dim hddoc As Hashtable = pConcordanceSrc("PriceList")
                             Dim hdDstDoc As Hashtable = pConcordanceDst("PriceList")
-                            strConcordance = hddoc(oType.GetInterface("I" & pTypeObjSBO).GetProperty("PriceList").GetValue(pObjectSource, Nothing))
-                            oParamsMethod(0) = hdDstDoc(strConcordance) - 1
+                            strConcordance = hddoc(oType.GetInterface("I" & pTypeObjSBO).GetProperty("PriceList").GetValue(pObjectSource, Nothing).ToString)
+                            oParamsMethod(0) = If(strConcordance Is Nothing, -1, CInt(hdDstDoc(strConcordance)) - 1)
 
                         Else
 

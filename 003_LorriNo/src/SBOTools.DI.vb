@@ -67,9 +67,12 @@ Partial Public Class SBOTools
                     End If
 
                     ' A nonzero DI error code from Add or Update is returned as is, after the
-                    ' transaction started here is rolled back, and no check runs.
+                    ' transaction started here is rolled back and the copies are released, and
+                    ' no check runs.
                     If iRetCode <> 0 Then
                         If bStartedTransaction Then SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
+                        SBOTools.ReleaseComObject(oDocTreated)
+                        SBOTools.ReleaseComObject(oDocOriginal)
                         Return iRetCode
                     End If
 
@@ -147,6 +150,8 @@ Partial Public Class SBOTools
                         If (iRetCode <> 0) Then
                             oDocOriginal.SaveXML(My.Computer.FileSystem.SpecialDirectories.Temp & "\errdoc.xml")
                             If bStartedTransaction Then SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
+                            SBOTools.ReleaseComObject(oDocTreated)
+                            SBOTools.ReleaseComObject(oDocOriginal)
                             Return iRetCode
                         End If
                     End If

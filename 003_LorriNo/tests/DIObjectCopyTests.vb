@@ -62,6 +62,33 @@ Public Class DIObjectCopyTests
     End Sub
 
     <Fact>
+    Public Sub CompareReadsTheDestinationPriceOfTheMappedPriceList()
+        Using c As New TestCompany(pSql:="INSERT INTO OITM (ItemCode) VALUES ('I1'), ('I2');" &
+                                         "INSERT INTO ITM1 (ItemCode, PriceList, Price) VALUES ('I1', 1, 10), ('I1', 2, 20), ('I2', 1, 20), ('I2', 2, 10);")
+            Dim i1 As SAPbobsCOM.Items = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oItems), i2 As SAPbobsCOM.Items = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oItems)
+            Assert.True(i1.GetByKey("I1") AndAlso i2.GetByKey("I2"))
+            Dim src As New Hashtable From {{"PriceList", New Hashtable From {{"1", "K1"}, {"2", "K2"}}}}
+            Dim dst As New Hashtable From {{"PriceList", New Hashtable From {{"K1", "2"}, {"K2", "1"}}}}
+            Dim rev As New Hashtable From {{"PriceList", New Hashtable From {{"2", "K1"}, {"1", "K2"}}}}
+            Assert.True(SBOTools.CompareSboObjectFromAnother(i1, i2, "Items", New ArrayList From {"ItemCode"}, Nothing, src, dst, rev), SBOTools.LastErrorString)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFieldToRemoveIsTakenFromTheRowOfEachObjectThatHasIt()
+        Using c As New TestCompany()
+            Dim d As SAPbobsCOM.Documents = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oOrders)
+            d.Lines.ItemCode = "A"
+            d.Lines.Add()
+            d.Lines.ItemCode = "B"
+            Dim x As New Xml.XmlDocument
+            x.LoadXml(d.GetAsXML())
+            SBOTools.XMLRemoveReadOnly(x, "Documents", "/BOM/BO", New ArrayList From {"LineTotal"})
+            Assert.Null(x.SelectSingleNode("/BOM/BO/DocumentsAdditionalExpenses/row/LineTotal"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CopiesOfContractAndEquipmentCardAreAddedAsNewOnes()
         Using c As New TestCompany(pSql:="INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('C1', 'X', 'C');" &
                                          "INSERT INTO OCTR (ContractID, CstmrCode, Descriptio, CntrcType, Status, StartDate, EndDate) VALUES (1, 'C1', 'Maintenance', 'S', 'A', '2024-01-01', '2024-12-31');" &
