@@ -169,9 +169,9 @@ Partial Public Class SBOTools
                     Return iRetCode
 
                 Catch ex As Exception
-                    ' Any exception rolls back the open transaction and is rethrown to the
-                    ' caller.
-                    SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
+                    ' Any exception rolls back the transaction started here and is rethrown to
+                    ' the caller.
+                    If bStartedTransaction Then SBOcomp.EndTransaction(SAPbobsCOM.BoWfTransOpt.wf_RollBack)
                     Throw
                 End Try
             End Function
