@@ -139,6 +139,11 @@ Partial Public Class SBOTools
                 Else
                     s.colContractID.Add(rs.Fields.Item(0).Value(), rs.Fields.Item(0).Value.ToString())
                     If UnLinkServiceContract(rs.Fields.Item(0).Value()) = False Then
+                        ' The contracts unlinked so far are recorded so that relinking the card
+                        ' restores them.
+                        colBackupLinkCustomerEquipmentCard.Add(s, pInsID.ToString())
+                        SBOTools.ReleaseComObject(rs)
+                        SBOTools.ReleaseComObject(contract)
                         Return False
                     End If
                 End If
@@ -231,6 +236,8 @@ Partial Public Class SBOTools
         If lDocument.GetByKey(pDocEntry) = False Then
             LastErrorNum = 0
             LastErrorString = "Devis " & pDocEntry & " inaccessible."
+            SBOTools.ReleaseComObject(lDocument)
+            SBOTools.ReleaseComObject(lNewDocument)
             Return ""
         End If
         ' The quotation is updated in place only when the customer is unchanged, the series is

@@ -33,6 +33,8 @@ Partial Public Class SBOTools
         If vQut.GetByKey(CInt(pDocEntry)) = False Then
             LastErrorNum = 0
             LastErrorString = "Devis " & pDocEntry & " inaccessible."
+            SBOTools.ReleaseComObject(vQut)
+            SBOTools.ReleaseComObject(vNewQut)
             Return ("")
         End If
 

@@ -111,9 +111,9 @@ Partial Public Class SBOTools
                     ' matching types. CInt rounds half to even, so "2.5" becomes 2.
                     Select Case t.ToString
                         Case "System.Decimal", "System.Single", "System.Double"
-                            pFieldValue = CDbl(pFieldValue)
+                            pFieldValue = Convert.ChangeType(CDbl(pFieldValue), t)
                         Case "System.Int32", "System.Int16", "System.Int64"
-                            pFieldValue = CInt(pFieldValue)
+                            pFieldValue = Convert.ChangeType(CInt(pFieldValue), t)
                     End Select
 
                     ' Unchanged values are neither written nor reported as changed. Both cases are

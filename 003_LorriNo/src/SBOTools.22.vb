@@ -540,6 +540,7 @@ Partial Public Class SBOTools
 				Else
 					Throw New Exception("Suppression ZU test impossible (" & pTag & ") : chargement ZU impossible")
 				End If
+				SBOTools.ReleaseComObject(ooUDFMD)
 			Catch ex As Exception
 				' The COM object is released before the exception is rethrown unchanged.
 				SBOTools.ReleaseComObject(ooUDFMD) : Throw
@@ -630,7 +631,7 @@ Public Class VersionFilesLib
 					unSubDirShared = sDirectoryList(iFile)
 					unSubDirNew = SharedDirectory & "\Save_" & VersionNumber.Replace(".", "_") & "\" & unSubDir.Substring(unSubDir.LastIndexOf("\") + 1)
 
-					If File.Exists(unSubDirNew) Then File.Delete(unSubDirNew)
+					If System.IO.Directory.Exists(unSubDirNew) Then System.IO.Directory.Delete(unSubDirNew, True)
 
 					System.IO.Directory.Move(unSubDirShared, unSubDirNew)
 				End If

@@ -320,7 +320,8 @@ Partial Public Class SBOTools
             AddLog("SBOTools:UnLinkServiceContract(" & pContractID.ToString & ") : Infos : Aucune FE à délinker, le contrat sera simplement passé en type ""groupe d'articles""", IXVINOR_LogType.EXECUTE)
         End If
 
-        ' The backup is stored before Update, so it remains even if the update fails.
+        ' The backup is stored before Update and dropped again if the update fails, so a failed
+        ' unlink can be retried.
         colBackupLinkServiceContract.Add(lBackupCS, pContractID.ToString)
 
         oCS.ContractType = SAPbobsCOM.BoContractTypes.ct_ItemGroup
@@ -348,6 +349,7 @@ Partial Public Class SBOTools
             ' Update.
             SBOcomp.GetLastError(LastErrorNum, LastErrorString)
             LastErrorSource = "UnLinkServiceContract"
+            colBackupLinkServiceContract.Remove(pContractID.ToString)
             AddLog("SBOTools:UnLinkServiceContract(" & pContractID.ToString & ") FAILED : " & LastErrorString, IXVINOR_LogType.CRITICAL_ERROR)
 
             SBOTools.ReleaseComObject(rssCS)

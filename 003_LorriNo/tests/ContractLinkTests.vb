@@ -27,4 +27,27 @@ Public Class ContractLinkTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub CardWhoseSecondContractRefusesUnlinkIsRelinkedAndTheContractUnlinkedOnRetry()
+        Using c As New TestCompany(pSql:="INSERT INTO OCTR (ContractID, CstmrCode, CntrcType, Status, EndDate) VALUES (1, 'C1', 'S', 'A', '2030-12-31'), (2, 'C1', 'S', 'A', '2030-12-31');" &
+                                         "INSERT INTO CTR1 (ContractID, Line, ItemCode, InternalSN, InsID, EndDate) VALUES (1, 1, 'PUMP', 'SN1', 1, '2030-12-31'), (2, 1, 'PUMP', 'SN1', 1, '2030-12-31');" &
+                                         "INSERT INTO OINS (insID, customer, itemCode, internalSN) VALUES (1, 'C1', 'PUMP', 'SN1');" &
+                                         "CREATE TRIGGER Refus BEFORE UPDATE ON OCTR WHEN OLD.ContractID = 2 BEGIN SELECT RAISE(ABORT, 'refus'); END;")
+            Try
+                SBOTools.oItemGroupsDeLink = 7
+                Assert.False(SBOTools.UnLinkCustomerEquipmentCard(1))
+                Assert.Equal("G S", c.Scalar("SELECT GROUP_CONCAT(CntrcType, ' ') FROM (SELECT * FROM OCTR ORDER BY ContractID)"))
+                Assert.True(SBOTools.ReLinkCustomerEquipmentCard(1), SBOTools.LastErrorString)
+                Assert.Equal("S S", c.Scalar("SELECT GROUP_CONCAT(CntrcType, ' ') FROM (SELECT * FROM OCTR ORDER BY ContractID)"))
+
+                c.Exec("DROP TRIGGER Refus")
+                Assert.True(SBOTools.UnLinkServiceContract("2"), SBOTools.LastErrorString)
+                Assert.Equal("G", c.Scalar("SELECT CntrcType FROM OCTR WHERE ContractID = 2"))
+            Finally
+                SBOTools.colBackupLinkServiceContract.Clear()
+                SBOTools.colBackupLinkCustomerEquipmentCard.Clear()
+            End Try
+        End Using
+    End Sub
 End Class
