@@ -44,6 +44,8 @@ Partial Public Class SBOTools
             ' Restoring only proceeds while the contract is still of the item-group type that
             ' unlinking left. Otherwise the call returns True and the backup entry is kept.
             If contract.ContractType <> SAPbobsCOM.BoContractTypes.ct_ItemGroup Then
+                SBOTools.ReleaseComObject(rs)
+                SBOTools.ReleaseComObject(contract)
                 Return True 'C'est pas vraiment une erreur, souvent le contrat est en service by contract, donc on ne peut pas relinké
             End If
             Dim s As structBackupLinkServiceContract = colBackupLinkServiceContract.Item(pContractID.ToString)

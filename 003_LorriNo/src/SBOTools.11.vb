@@ -146,8 +146,8 @@ Partial Public Class SBOTools
             vRcs = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             ' AutoKey is the next number the system hands to object type 190, so it becomes
             ' highest ContractID + 1: with contracts up to 41, the next one gets 42. If OCTR has
-            ' no rows, MAX yields NULL.
-            vRcs.DoQuery("UPDATE ""ONNM"" SET ""AutoKey""=(SELECT MAX(""ContractID"")+1 FROM ""OCTR"") WHERE ""ObjectCode""='190'")
+            ' no rows, the next one gets 1.
+            vRcs.DoQuery("UPDATE ""ONNM"" SET ""AutoKey""=(SELECT COALESCE(MAX(""ContractID""),0)+1 FROM ""OCTR"") WHERE ""ObjectCode""='190'")
             CorrectServiceContractNextKey = True
             SBOTools.ReleaseComObject(vRcs)
         Catch ex As Exception
