@@ -89,8 +89,8 @@ Partial Public Class SBOTools
             ' contain one, otherwise the exception path returns Nothing.
             If pSBOCompDestination.Version > 882000 Then lXML.SelectSingleNode("//BOM/BO/BusinessPartners/row").RemoveChild(lXML.SelectSingleNode("//BOM/BO/BusinessPartners/row/Series"))
 
-            ' LastErrorNum is not reset here. A nonzero value left by an earlier call skips the
-            ' import and returns the blank object from GetBusinessObject.
+            ' XMLRemoveReadOnly above sets LastErrorNum to 0 once the XML is cleaned, so a value
+            ' left by an earlier call does not skip the import.
             If LastErrorNum = 0 Then
                 ' The file is overwritten on every call, but it is read only by the branch for
                 ' versions up to 881000.
