@@ -217,7 +217,6 @@ Public Class XMLHelper2_TEST
             ' clsDocumentLines builds its clsLinesAdditionalExpenses inside its constructor, so
             ' this element must exist before Lines is created.
             If XMLDoc.SelectSingleNode("/BOM/BO/Document_LinesAdditionalExpenses") Is Nothing Then XMLDoc.SelectSingleNode("/BOM/BO").AppendChild(XMLDoc.CreateNode(XmlNodeType.Element, "Document_LinesAdditionalExpenses", ""))
-            Lines = New clsDocumentLines(Me)
 
             If XMLDoc.SelectSingleNode("/BOM/BO/Document_SpecialLines") Is Nothing Then XMLDoc.SelectSingleNode("/BOM/BO").AppendChild(XMLDoc.CreateNode(XmlNodeType.Element, "Document_SpecialLines", ""))
             SpecialLines = New clsDocumentSpecialLines(Me)
@@ -234,6 +233,9 @@ Public Class XMLHelper2_TEST
 
             If XMLDoc.SelectSingleNode("/BOM/BO/SerialNumbers") Is Nothing Then XMLDoc.SelectSingleNode("/BOM/BO").AppendChild(XMLDoc.CreateNode(XmlNodeType.Element, "SerialNumbers", ""))
             Lines_SerialNumbers = New clsGlobalSerialNumbers(Me)
+
+            ' Last, because its constructor also takes Lines_BatchNumbers and Lines_SerialNumbers.
+            Lines = New clsDocumentLines(Me)
         End Sub
 
         ''' <summary>
@@ -1485,10 +1487,13 @@ clean_loop:
             CurrentLine = Count - 1
         End Sub
         Public Overridable Sub Delete()
-            ' Only the index moves: to the last row, or to -1 when none is left. _Row keeps
-            ' referring to the removed node until the next SetCurrentLine.
+            ' The row now at the same index becomes current, or the last row, or none (-1) when
+            ' none is left. _Row follows before CurrentLine is set, so the batch and serial views
+            ' are built on that row; with no row left it is cleared, and the next write adds one.
             _Rows.RemoveChild(_Row)
+            If Count > 0 Then _Row = _Rows.SelectNodes("row").Item(Min(_CurrentLine, Count - 1))
             CurrentLine = Min(_CurrentLine, Count - 1)
+            If Count = 0 Then _Row = Nothing
         End Sub
         Public Overridable ReadOnly Property Count As Integer
             Get
@@ -1569,9 +1574,10 @@ clean_loop:
         End Function
         Public Overridable Sub MoveCurrentLineToIndex(pIndex As Integer)
             ' Works on ChildNodes, while Count uses row elements only, so the container must hold
-            ' nothing but row elements. The current row is inserted before the node now at pIndex;
-            ' past the end, InsertBefore with Nothing appends it.
-            _Rows.InsertBefore(_Rows.ChildNodes.Item(_CurrentLine), _Rows.ChildNodes.Item(pIndex))
+            ' nothing but row elements. The current row is inserted before the node now at pIndex,
+            ' or before the one after it when moving forward, so that it ends at pIndex; past the
+            ' end, InsertBefore with Nothing appends it.
+            _Rows.InsertBefore(_Rows.ChildNodes.Item(_CurrentLine), _Rows.ChildNodes.Item(If(pIndex > _CurrentLine, pIndex + 1, pIndex)))
             CurrentLine = pIndex
         End Sub
         Public Overridable Sub InsertToIndex(pIndex As Integer)
@@ -1581,14 +1587,15 @@ clean_loop:
             CurrentLine = pIndex
         End Sub
         ''' <summary>
-        ''' Open rows lose LineNum, while closed rows (bost_Close) keep it. GetProp translates
-        ''' LineStatus through Enum.Parse, so each row must carry a LineStatus value.
+        ''' Open rows lose LineNum, while closed rows (bost_Close) keep it. LineStatus is read as
+        ''' stored, since the tax and address extensions have no such property; a row without it
+        ''' counts as open.
         ''' </summary>
         Public Overridable Sub RemoveAllLineNum()
             'On délie le substituant de la ligne d'OA
             For lCount As Integer = 0 To Count - 1
                 SetCurrentLine(lCount)
-                If GetProp("LineStatus") <> "bost_Close" Then RemoveProp("LineNum")
+                If GetProp("LineStatus", False) <> "bost_Close" Then RemoveProp("LineNum")
             Next
         End Sub
     End Class

@@ -45,4 +45,49 @@ Public Class XmlHelperTests
             Assert.Equal("C2 B 2", c.Scalar("SELECT CardCode || ' ' || ItemCode || ' ' || Quantity FROM OQUT JOIN QUT1 USING (DocEntry) WHERE DocEntry = 2"))
         End Using
     End Sub
+    Private Shared Function Rows(pRows As XMLHelper2_TEST.clsObjectWithRows, pField As String) As String
+        Dim s As String = ""
+        For i As Integer = 0 To pRows.Count - 1
+            pRows.SetCurrentLine(i)
+            s &= pRows.GetProp(pField) & " "
+        Next
+        Return s.Trim
+    End Function
+
+    <Fact>
+    Public Sub LinesMovedOrDeletedKeepTheCurrentRow()
+        Using c As New TestCompany()
+            Using d As New XMLHelper2_TEST.clsDocument(BoObjectTypes.oQuotations)
+                d.Lines.SetCurrentLine(0)
+                d.Lines.ItemCode = "A"
+                For Each i As String In {"B", "C", "D"}
+                    d.Lines.Add()
+                    d.Lines.ItemCode = i
+                Next
+                d.Lines.SetCurrentLine(0)
+                d.Lines.MoveCurrentLineToIndex(2)
+                Assert.Equal("B C A D", Rows(d.Lines, "ItemCode"))
+                d.Lines.SetCurrentLine(1)
+                d.Lines.Delete()
+                d.Lines.Quantity = 5
+                Assert.Equal("B A D", Rows(d.Lines, "ItemCode"))
+                Assert.Equal("5", Rows(d.Lines, "Quantity"))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SharedBatchAndSerialRowsAreReachedFromTheLinesAndExtensionsLoseTheirLineNumbers()
+        Using c As New TestCompany()
+            Using d As New XMLHelper2_TEST.clsDocument(BoObjectTypes.oQuotations)
+                d.Lines.SetCurrentLine(0)
+                d.Lines.SerialNumbers.InternalSerialNumber = "S1"
+                d.Lines.BatchNumbers.BatchNumber = "L1"
+                Assert.Equal("L1 S1", d.Lines.GlobalBatchNumbers.GetProp("BatchNumber") & " " & d.Lines.GlobalSerialNumbers.GetProp("InternalSerialNumber"))
+                d.TaxExtension.SetProp("CityS", "Lyon")
+                d.TaxExtension.RemoveAllLineNum()
+                Assert.Equal("Lyon", d.AddressExtension.GetProp("ShipToCity"))
+            End Using
+        End Using
+    End Sub
 End Class
