@@ -1168,9 +1168,10 @@ clean_loop:
         End Sub
         ''' <summary>
         ''' Sets every LineNum to its 0-based position, with the special lines following their
-        ''' anchor. First each line takes the negative of its old number, recorded with its
-        ''' position. Then each is renumbered to that position, e.g. 1, 3, 7 become -1, -3, -7, then
-        ''' 0, 1, 2. A duplicate LineNum makes Hashtable.Add throw.
+        ''' anchor. First each line takes -2 minus its old number, recorded with its position: a
+        ''' number that no position and no special line placed before the first line (-1) holds.
+        ''' Then each is renumbered to that position, e.g. 0, 3, 7 become -2, -5, -9, then 0, 1, 2.
+        ''' A duplicate LineNum makes Hashtable.Add throw.
         ''' </summary>
         Public Sub RenumLignes()
             Dim htLignes As New Hashtable
@@ -1181,8 +1182,8 @@ clean_loop:
             For lCount = 0 To Lines.Count - 1
                 Lines.SetCurrentLine(lCount)
                 lNumOld = Lines.LineNum
-                htLignes.Add(-lNumOld, lCount)
-                RenumCurrentLigne(-lNumOld)
+                htLignes.Add(-2 - lNumOld, lCount)
+                RenumCurrentLigne(-2 - lNumOld)
             Next
             For Each lNewIndex In htLignes.Keys
                 RenumLigne(lNewIndex, htLignes(lNewIndex))
@@ -2391,7 +2392,7 @@ clean_loop:
             For Each lNodeRow As XmlNode In _Rows.SelectNodes("row")
                 For Each lNode As XmlNode In lNodeRow.SelectNodes("node()[starts-with(name(),'U_')]")
                     If pSaufSiPresentDansCetteListe Is Nothing OrElse Array.IndexOf(pSaufSiPresentDansCetteListe, lNode.Name) < 0 Then
-                        RemoveProp(lNode.Name)
+                        lNodeRow.RemoveChild(lNode)
                     End If
                 Next
             Next

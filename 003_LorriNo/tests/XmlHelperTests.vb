@@ -77,6 +77,27 @@ Public Class XmlHelperTests
     End Sub
 
     <Fact>
+    Public Sub LinesRenumberedFromZeroKeepTheirSpecialLines()
+        Using c As New TestCompany()
+            Using d As New XMLHelper2_TEST.clsDocument(BoObjectTypes.oQuotations)
+                d.Lines.SetCurrentLine(0)
+                d.Lines.LineNum = 1
+                d.Lines.Add()
+                d.Lines.LineNum = 0
+                d.Lines.Add()
+                d.Lines.LineNum = 2
+                d.SpecialLines.SetCurrentLine(0)
+                d.SpecialLines.AfterLineNumber = 0
+                d.SpecialLines.Add()
+                d.SpecialLines.AfterLineNumber = -1
+                d.RenumLignes()
+                Assert.Equal("0 1 2", Rows(d.Lines, "LineNum"))
+                Assert.Equal("1 -1", Rows(d.SpecialLines, "AfterLineNumber"))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SharedBatchAndSerialRowsAreReachedFromTheLinesAndExtensionsLoseTheirLineNumbers()
         Using c As New TestCompany()
             Using d As New XMLHelper2_TEST.clsDocument(BoObjectTypes.oQuotations)
@@ -84,6 +105,12 @@ Public Class XmlHelperTests
                 d.Lines.SerialNumbers.InternalSerialNumber = "S1"
                 d.Lines.BatchNumbers.BatchNumber = "L1"
                 Assert.Equal("L1 S1", d.Lines.GlobalBatchNumbers.GetProp("BatchNumber") & " " & d.Lines.GlobalSerialNumbers.GetProp("InternalSerialNumber"))
+                d.Lines.SerialNumbers.SetProp("U_A", "a", False, False)
+                d.Lines.Add()
+                d.Lines.SerialNumbers.InternalSerialNumber = "S2"
+                d.Lines.SerialNumbers.SetProp("U_A", "a", False, False)
+                d.Lines.SerialNumbers.RemoveUserFields()
+                Assert.DoesNotContain("U_", d.ToString())
                 d.TaxExtension.SetProp("CityS", "Lyon")
                 d.TaxExtension.RemoveAllLineNum()
                 Assert.Equal("Lyon", d.AddressExtension.GetProp("ShipToCity"))
