@@ -45,6 +45,7 @@ Public Class XmlHelperTests
             Assert.Equal("C2 B 2", c.Scalar("SELECT CardCode || ' ' || ItemCode || ' ' || Quantity FROM OQUT JOIN QUT1 USING (DocEntry) WHERE DocEntry = 2"))
         End Using
     End Sub
+
     Private Shared Function Rows(pRows As XMLHelper2_TEST.clsObjectWithRows, pField As String) As String
         Dim s As String = ""
         For i As Integer = 0 To pRows.Count - 1
