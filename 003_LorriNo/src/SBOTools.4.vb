@@ -159,6 +159,7 @@ Partial Public Class SBOTools
         Dim oRset As SAPbobsCOM.Recordset
         oSboBob = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoBridge)
         oRset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+        SBOTools.ReleaseComObject(oRset)
         oRset = oSboBob.GetItemPrice(pCardCode, pItemCode, pQte, pDateTransaction)
         GetItemPrice = oRset.Fields.Item(0).Value
         SBOTools.ReleaseComObject(oSboBob)
@@ -173,6 +174,7 @@ Partial Public Class SBOTools
         Dim oRset As SAPbobsCOM.Recordset
         oSboBob = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoBridge)
         oRset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+        SBOTools.ReleaseComObject(oRset)
         oRset = oSboBob.GetItemPrice(pCardCode, pItemCode, pQte, pDateTransaction)
         GetItemDevise = oRset.Fields.Item(1).Value
         SBOTools.ReleaseComObject(oSboBob)
