@@ -30,6 +30,13 @@ Public Class CmupPackageTests
         Click(If(lots, f.bImportPackageLots, f.bImportPackageSQL))
     End Sub
 
+    ''' <summary>Makes the HANA company B1H the secondary server of the company last set up.</summary>
+    Private Shared Sub UseSecondaryServer(hana As TestCompany)
+        Dim xml As String = Objets.GlobalGetSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings")
+        Objets.GlobalSaveSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings", xml.Replace(" /></GeneralSetting>", " S_SERVEUR_Activated=""true"" S_SERVEUR_Type=""HANA"" S_SERVEUR_Server=""" & hana.Folder & """ S_SERVEUR_DB=""B1H"" S_SERVEUR_User=""sa"" /></GeneralSetting>"))
+        B1AutoPriceLists_Tools.Settings(True)
+    End Sub
+
     ''' <summary>Views, tables and indexes of the packages, and the functions and procedures kept.</summary>
     Private Shared Function Objects(c As TestCompany) As Long
         Return CLng(c.Scalar("SELECT COUNT(*) FROM sqlite_master WHERE name LIKE '%SYMETIX%' OR name LIKE '%CMUP%'")) + CLng(c.Scalar("SELECT COUNT(*) FROM ""INFORMATION_SCHEMA.ROUTINES"""))
@@ -119,9 +126,7 @@ Public Class CmupPackageTests
     <Fact>
     Public Sub TheHanaLotsPackageCreatesItsObjectsOnTheCompanyNotOnTheSecondaryServer()
         Using hana As New TestCompany("", "B1H"), c As New TestCompany(Rows, pServerType:="HANA"), boxes As New ModalAnswers(), f As New FrmMaster
-            Dim xml As String = Objets.GlobalGetSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings")
-            Objets.GlobalSaveSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings", xml.Replace(" /></GeneralSetting>", " S_SERVEUR_Activated=""true"" S_SERVEUR_Type=""HANA"" S_SERVEUR_Server=""" & hana.Folder & """ S_SERVEUR_DB=""B1H"" S_SERVEUR_User=""sa"" /></GeneralSetting>"))
-            B1AutoPriceLists_Tools.Settings(True)
+            UseSecondaryServer(hana)
             Install(f, c.Name, "CMUP_LOTS_FOR_HANA")
             Assert.StartsWith("Installation effectuée.", boxes.Texts.Last)
             Assert.Equal({29L, 0L}, {Objects(c), Objects(hana)})
@@ -131,9 +136,7 @@ Public Class CmupPackageTests
     <Fact>
     Public Sub TheB1aPackageCreatesItsObjectsOnTheHanaServerAndTheDetectionOnTheCompany()
         Using hana As New TestCompany("", "B1H"), c As New TestCompany(Rows), boxes As New ModalAnswers(), f As New FrmMaster
-            Dim xml As String = Objets.GlobalGetSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings")
-            Objets.GlobalSaveSetting(B1AutoPriceLists_Tools.AppName, "ConfigConnexions", "ConnectionSettings", xml.Replace(" /></GeneralSetting>", " S_SERVEUR_Activated=""true"" S_SERVEUR_Type=""HANA"" S_SERVEUR_Server=""" & hana.Folder & """ S_SERVEUR_DB=""B1H"" S_SERVEUR_User=""sa"" /></GeneralSetting>"))
-            B1AutoPriceLists_Tools.Settings(True)
+            UseSecondaryServer(hana)
             Install(f, c.Name, "CMUP_FOR_B1A")
             Assert.StartsWith("Installation effectuée.", boxes.Texts.Last)
             Assert.Equal({1L, 28L}, {Objects(c), Objects(hana)})
