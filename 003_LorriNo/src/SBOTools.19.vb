@@ -75,7 +75,7 @@ Partial Public Class SBOTools
 
                             For i = 0 To Me.InsertListColPart.Count - 1
                                 strReqSql = "INSERT INTO ""@" & TableName & """ (""Code"", ""Name"", " & InsertListColPart(i) & ")" & _
-                                            "VALUES ('" & (iNextCode + i).ToString & "', '" & (iNextCode + i).ToString & "', " & InsertValuesPart(i) & ")"
+                                            "VALUES ('" & (iNextCode + i).ToString.PadLeft(CodeFixedSize, "0"c) & "', '" & (iNextCode + i).ToString.PadLeft(CodeFixedSize, "0"c) & "', " & InsertValuesPart(i) & ")"
                                 Me.RunQuery(strReqSql)
                             Next
                         Catch ex As Exception
@@ -135,9 +135,11 @@ Partial Public Class SBOTools
 
                         ReqSQL.Append("SELECT @NextCode = coalesce(max(cast(""Code"" as integer)+1),0) from ""@" & TableName & """ " & vbNewLine)
 
+                        ' A fixed code size pads the code with zeros (FORMAT 'D<size>').
+                        Dim strCode As String = If(CodeFixedSize > 0, "FORMAT(@NextCode, 'D" & CodeFixedSize & "')", "@NextCode")
                         For i = 0 To Me.InsertListColPart.Count - 1
                             ReqSQL.Append("Insert into ""@" & TableName & """ (""Code"", ""Name"", " & InsertListColPart(i) & ")")
-                            ReqSQL.Append("Values (@NextCode, @NextCode, " & InsertValuesPart(i) & ")" & vbNewLine)
+                            ReqSQL.Append("Values (" & strCode & ", " & strCode & ", " & InsertValuesPart(i) & ")" & vbNewLine)
                             ReqSQL.Append("SELECT @NextCode = @NextCode + 1" & vbNewLine)
                         Next
                     End If

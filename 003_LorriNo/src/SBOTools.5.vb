@@ -92,7 +92,12 @@ Partial Public Class SBOTools
         If Form.StartsWith("@") Then
           oRsetTable = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
           oRsetTable.DoQuery("SELECT CAST(11000+""TblNum"" AS VARCHAR(5)) AS ""FormID"" FROM ""OUTB"" WHERE ""TableName""='" & StrClean(Form.Substring(1), False) & "'")
-          If oRsetTable.EoF Then Throw New Exception("Impossible d'affecter la requête " & QueryName & " à la table " & Form & " : Table utilisateur inexistante")
+          If oRsetTable.EoF Then
+            SBOTools.ReleaseComObject(oRsetTable)
+            SBOTools.ReleaseComObject(oQREncours)
+            SBOTools.ReleaseComObject(oRset)
+            Throw New Exception("Impossible d'affecter la requête " & QueryName & " à la table " & Form & " : Table utilisateur inexistante")
+          End If
           Form = oRsetTable.Fields.Item(0).Value
           SBOTools.ReleaseComObject(oRsetTable)
           Col = Item

@@ -16,6 +16,11 @@ Public Class UserTableTests
             Assert.Equal("7A|8A|9B", c.Scalar("SELECT group_concat(""Code""||""U_Ref"", '|') FROM (SELECT * FROM ""@IXVINOR_TST"" ORDER BY ""Code"")"))
             m.Flush()
             Assert.Equal(3L, c.Scalar("SELECT COUNT(*) FROM ""@IXVINOR_TST"""))
+            ' A fixed code size pads the codes that follow with zeros.
+            m = New SBOTools.DI.UserTables.InsertManager("@IXVINOR_TST", 4)
+            m.Push("""U_Ref""", "'C'")
+            m.Flush()
+            Assert.Equal("0010", c.Scalar("SELECT ""Name"" FROM ""@IXVINOR_TST"" WHERE ""U_Ref"" = 'C'"))
         End Using
     End Sub
 

@@ -1,7 +1,7 @@
 ' Shared by the stand-ins for the SAP Business One DI API and for Microsoft ADO (compiled into both):
 ' opens a company file <folder>/<database>.sqlite (another database of the server is the file of its name
 ' in the same folder), adapts the project's SQL where SQLite lacks what it
-' uses (T-SQL's STUFF and LEN are added to SQLite as functions; SQL functions and procedures are only
+' uses (T-SQL's STUFF, LEN and FORMAT are added to SQLite as functions; SQL functions and procedures are only
 ' catalogued), and reads a statement's rows into memory.
 Imports System.IO
 Imports System.Text.RegularExpressions
@@ -33,6 +33,7 @@ Friend Module SqliteCompany
         If Not TsqlFunctionsRegistered Then
             SqliteFunction.RegisterFunction(GetType(TsqlStuff))
             SqliteFunction.RegisterFunction(GetType(TsqlLen))
+            SqliteFunction.RegisterFunction(GetType(TsqlFormat))
             TsqlFunctionsRegistered = True
         End If
         Dim cn As New SqliteConnection("Data Source=" & f & ";FailIfMissing=True;Default Timeout=30")
@@ -240,5 +241,15 @@ Friend Class TsqlLen
     Public Overrides Function Invoke(args As Object()) As Object
         If args(0) Is Nothing OrElse IsDBNull(args(0)) Then Return DBNull.Value
         Return Convert.ToString(args(0), Globalization.CultureInfo.InvariantCulture).TrimEnd(" "c).Length
+    End Function
+End Class
+
+' T-SQL's FORMAT(number, format): the number written with the .NET format given, such as 'D4'.
+<SqliteFunction(Name:="format", Arguments:=2, FuncType:=FunctionType.Scalar)>
+Friend Class TsqlFormat
+    Inherits SqliteFunction
+    Public Overrides Function Invoke(args As Object()) As Object
+        If args.Any(Function(a) a Is Nothing OrElse IsDBNull(a)) Then Return DBNull.Value
+        Return Convert.ToInt64(args(0)).ToString(CStr(args(1)), Globalization.CultureInfo.InvariantCulture)
     End Function
 End Class
