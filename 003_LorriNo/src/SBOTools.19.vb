@@ -74,8 +74,9 @@ Partial Public Class SBOTools
                             Dim strReqSql As String
 
                             For i = 0 To Me.InsertListColPart.Count - 1
+                                Dim strCode As String = (iNextCode + i).ToString.PadLeft(CodeFixedSize, "0"c)
                                 strReqSql = "INSERT INTO ""@" & TableName & """ (""Code"", ""Name"", " & InsertListColPart(i) & ")" & _
-                                            "VALUES ('" & (iNextCode + i).ToString.PadLeft(CodeFixedSize, "0"c) & "', '" & (iNextCode + i).ToString.PadLeft(CodeFixedSize, "0"c) & "', " & InsertValuesPart(i) & ")"
+                                            "VALUES ('" & strCode & "', '" & strCode & "', " & InsertValuesPart(i) & ")"
                                 Me.RunQuery(strReqSql)
                             Next
                         Catch ex As Exception
