@@ -21,21 +21,21 @@ namespace B1_AutoPriceLists_Tools
             int errorCount = 0;
             try
             {
-                SAPbobsCOM.Company in_company = B1AutoPriceLists_Tools.GetConnection(this.DBName, null);
-                LorriNo.SBOTools.SBOcomp = in_company;
+                SAPbobsCOM.Company company = B1AutoPriceLists_Tools.GetConnection(this.DBName, null);
+                LorriNo.SBOTools.SBOcomp = company;
                 SAPbobsCOM.Company refCompany = null;
                 LorriNo.SBOTools.DI.BusinessObjectManager manager = new LorriNo.SBOTools.DI.BusinessObjectManager(ref refCompany);
                 try
                 {
                     SAPbobsCOM.Recordset recordset = (SAPbobsCOM.Recordset) manager.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
-                    Hashtable hashtable = new Hashtable();
+                    Hashtable listNumbers = new Hashtable();
                     recordset.DoQuery("Select \"ListName\",  \"ListNum\" from OPLN ");
                     while (!recordset.EoF)
                     {
                         // This maps each price list name to its number. A duplicate name makes
                         // Hashtable.Add throw, which ends the run through the outer catch and
                         // returns false.
-                        hashtable.Add(RuntimeHelpers.GetObjectValue(recordset.Fields.Item(0).Value), RuntimeHelpers.GetObjectValue(recordset.Fields.Item(1).Value));
+                        listNumbers.Add(RuntimeHelpers.GetObjectValue(recordset.Fields.Item(0).Value), RuntimeHelpers.GetObjectValue(recordset.Fields.Item(1).Value));
                         recordset.MoveNext();
                     }
                     // The licence must include UPDATELIST before either mode runs. With neither
@@ -91,7 +91,7 @@ namespace B1_AutoPriceLists_Tools
                                         // A list name absent from OPLN gives null from the
                                         // Hashtable. It converts to 0, which then fails the line
                                         // search below.
-                                        int priceListNum = Conversions.ToInteger(hashtable[this.get_SQL_ListName(listIndex)]);
+                                        int priceListNum = Conversions.ToInteger(listNumbers[this.get_SQL_ListName(listIndex)]);
                                         this.addlogs("Mise à jour SQL : Article " + item.ItemCode + "(" + this.get_SQL_ListName(listIndex) + ")", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.Minimal, pInfos, RuntimeHelpers.GetObjectValue(pMyApp));
                                         // This searches the item's price lines for the target list
                                         // number. After the loop the current line is either the
@@ -189,7 +189,7 @@ namespace B1_AutoPriceLists_Tools
                                     // error text is read from the same company connection.
                                     if (item.Update() != 0)
                                     {
-                                        this.addlogs("Mise à jour SQL : La mise à jour de l'article " + item.ItemCode + " à échouée : " + in_company.GetLastErrorDescription() + " (oItem.Update())", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.Warnings, pInfos, RuntimeHelpers.GetObjectValue(pMyApp));
+                                        this.addlogs("Mise à jour SQL : La mise à jour de l'article " + item.ItemCode + " à échouée : " + company.GetLastErrorDescription() + " (oItem.Update())", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.Warnings, pInfos, RuntimeHelpers.GetObjectValue(pMyApp));
                                         errorCount++;
                                     }
                                     else
@@ -309,7 +309,7 @@ namespace B1_AutoPriceLists_Tools
                                     // counted only by the absence of an error.
                                     if (item.Update() != 0)
                                     {
-                                        this.addlogs("Mise à jour depuis ZU : La mise à jour de l'article " + item.ItemCode + " à échouée : " + in_company.GetLastErrorDescription() + " (oItem.Update())", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.Warnings, pInfos, RuntimeHelpers.GetObjectValue(pMyApp));
+                                        this.addlogs("Mise à jour depuis ZU : La mise à jour de l'article " + item.ItemCode + " à échouée : " + company.GetLastErrorDescription() + " (oItem.Update())", IXVINOR_GeneralServiceSettings.clsGeneralSetting.Logger.En_LogDetail.Warnings, pInfos, RuntimeHelpers.GetObjectValue(pMyApp));
                                         errorCount++;
                                     }
                                     if ((pProgressBar != null) && (pProgressBar.Maximum > pProgressBar.Value))
