@@ -200,7 +200,7 @@ Partial Public Class FrmMaster
     End Sub
 
     Private Sub ParamètresGénérauxToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ParamètresGénérauxToolStripMenuItem.Click
-        Dim sGeneralSetting As String = IXVINOR_ClassLib.Objets.GlobalGetSetting("B1AutoPriceLists", "ConfigConnexions", "ConnectionSettings", CType(New IXVINOR_GeneralServiceSettings.clsGeneralSetting().ToXML(), String), Nothing)
+        Dim sGeneralSetting As String = IXVINOR_ClassLib.Objets.GlobalGetSetting("B1AutoPriceLists", "ConfigConnexions", "ConnectionSettings", New IXVINOR_GeneralServiceSettings.clsGeneralSetting().ToXML(), Nothing)
         Dim oGeneralSetting As IXVINOR_GeneralServiceSettings.clsGeneralSetting = IXVINOR_GeneralServiceSettings.clsGeneralSetting.FromXML(sGeneralSetting)
         If oGeneralSetting Is Nothing Then oGeneralSetting = New IXVINOR_GeneralServiceSettings.clsGeneralSetting
         oGeneralSetting = oGeneralSetting.ShowParamsWindows(False, True, True)
