@@ -66,7 +66,6 @@ Partial Public Class FrmMaster
     End Sub
 
     Private Sub cSociete_DropDown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cSociete.DropDown
-        Dim oSociete As SAPbobsCOM.Company = New SAPbobsCOM.Company
         Try
             cSociete.Items.Clear()
 
@@ -84,7 +83,6 @@ Partial Public Class FrmMaster
 
     Private Sub LoadDBValues(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim oSociete As SAPbobsCOM.Company = New SAPbobsCOM.Company
-        Dim oSQLString As String = ""
         Try
             ' Nothing is loaded or cleared until a company is chosen.
             If cSociete.Text <> "" Then
@@ -351,8 +349,6 @@ Partial Public Class FrmMaster
     End Sub
 
     Private Sub MajetatSociete()
-        Dim oSQLString As String = ""
-
         Try
             Me.Invoke(Sub() tStatusText.Text = "Chargement des sociétés paramétrées en cours...")
             Dim oListeSoc = "Sociétés paramétrées : "
