@@ -405,10 +405,10 @@ Partial Public Class FrmMaster
 
         ' ValueMember and DisplayMember are set before DataSource, so the binding uses Code and
         ' Name from the start.
-        Dim R As DataTable = B1_AutoPriceLists_Tools.B1PriceLists.LoadInstances(Me.cSociete.Text)
+        Dim instances As DataTable = B1_AutoPriceLists_Tools.B1PriceLists.LoadInstances(Me.cSociete.Text)
         Me.cInstance.ValueMember = "Code"
         Me.cInstance.DisplayMember = "Name"
-        Me.cInstance.DataSource = R
+        Me.cInstance.DataSource = instances
         ' Instance 0 is the standard one. The define-standard button is disabled for it, and its
         ' schedule key has no suffix.
         Me.cInstance.SelectedValue = 0
@@ -427,10 +427,10 @@ Partial Public Class FrmMaster
       If instanceID = -1 Then
         MsgBox("Veuillez d'abord définir une instance standard", MsgBoxStyle.Exclamation, Me.Text)
       Else
-        Dim R As DataTable = B1_AutoPriceLists_Tools.B1PriceLists.LoadInstances(Me.cSociete.Text)
+        Dim instances As DataTable = B1_AutoPriceLists_Tools.B1PriceLists.LoadInstances(Me.cSociete.Text)
         Me.cInstance.ValueMember = "Code"
         Me.cInstance.DisplayMember = "Name"
-        Me.cInstance.DataSource = R
+        Me.cInstance.DataSource = instances
         ' The new instance is selected right away, so the form shows its configuration.
         Me.cInstance.SelectedValue = instanceID
 
