@@ -78,22 +78,22 @@ Partial Public Class FrmMaster
 
     Private Sub bPlanifPriceList_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bPlanifPriceList.Click
         If cSociete.Text <> "" Then
-            Dim cls As New IXVINOR_ClassLib.clsPlanifTools("B1AutoPriceLists", "ConfigPlanifList", cSociete.Text & IIf(cInstance.SelectedValue <> 0, "-" & cInstance.SelectedValue.ToString, ""), False, False)
-            cls.ShowParamsWindows()
+            Dim oPlanif As New IXVINOR_ClassLib.clsPlanifTools("B1AutoPriceLists", "ConfigPlanifList", cSociete.Text & IIf(cInstance.SelectedValue <> 0, "-" & cInstance.SelectedValue.ToString, ""), False, False)
+            oPlanif.ShowParamsWindows()
         End If
     End Sub
 
     Private Sub bPlanifDocs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bPlanifDocs.Click
         If cSociete.Text <> "" Then
-            Dim cls As New IXVINOR_ClassLib.clsPlanifTools("B1AutoPriceLists", "ConfigPlanifDoc", cSociete.Text & IIf(cInstance.SelectedValue <> 0, "-" & cInstance.SelectedValue.ToString, ""), False, False)
-            cls.ShowParamsWindows()
+            Dim oPlanif As New IXVINOR_ClassLib.clsPlanifTools("B1AutoPriceLists", "ConfigPlanifDoc", cSociete.Text & IIf(cInstance.SelectedValue <> 0, "-" & cInstance.SelectedValue.ToString, ""), False, False)
+            oPlanif.ShowParamsWindows()
         End If
     End Sub
 
     Private Sub bPlanifNom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bPlanifNom.Click
         If cSociete.Text <> "" Then
-            Dim cls As New IXVINOR_ClassLib.clsPlanifTools("B1AutoPriceLists", "ConfigPlanifNom", cSociete.Text & IIf(cInstance.SelectedValue <> 0, "-" & cInstance.SelectedValue.ToString, ""), False, False)
-            cls.ShowParamsWindows()
+            Dim oPlanif As New IXVINOR_ClassLib.clsPlanifTools("B1AutoPriceLists", "ConfigPlanifNom", cSociete.Text & IIf(cInstance.SelectedValue <> 0, "-" & cInstance.SelectedValue.ToString, ""), False, False)
+            oPlanif.ShowParamsWindows()
         End If
     End Sub
 
@@ -235,8 +235,8 @@ Partial Public Class FrmMaster
 
     Private Sub bPlanifUnitPrice_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bPlanifUnitPrice.Click
         If cSociete.Text <> "" Then
-            Dim cls As New IXVINOR_ClassLib.clsPlanifTools("B1AutoPriceLists", "ConfigPlanifUnitPrice", cSociete.Text & IIf(cInstance.SelectedValue <> 0, "-" & cInstance.SelectedValue.ToString, ""), False, False)
-            cls.ShowParamsWindows()
+            Dim oPlanif As New IXVINOR_ClassLib.clsPlanifTools("B1AutoPriceLists", "ConfigPlanifUnitPrice", cSociete.Text & IIf(cInstance.SelectedValue <> 0, "-" & cInstance.SelectedValue.ToString, ""), False, False)
+            oPlanif.ShowParamsWindows()
         End If
     End Sub
 
@@ -309,8 +309,8 @@ Partial Public Class FrmMaster
 
     Private Sub bPlanifZuLots_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bPlanifZuLots.Click
         If cSociete.Text <> "" Then
-            Dim cls As New IXVINOR_ClassLib.clsPlanifTools("B1AutoPriceLists", "ConfigPlanifLots", cSociete.Text & IIf(cInstance.SelectedValue <> 0, "-" & cInstance.SelectedValue.ToString, ""), False, False)
-            cls.ShowParamsWindows()
+            Dim oPlanif As New IXVINOR_ClassLib.clsPlanifTools("B1AutoPriceLists", "ConfigPlanifLots", cSociete.Text & IIf(cInstance.SelectedValue <> 0, "-" & cInstance.SelectedValue.ToString, ""), False, False)
+            oPlanif.ShowParamsWindows()
         End If
     End Sub
 
