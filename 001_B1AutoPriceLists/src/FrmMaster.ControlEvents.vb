@@ -278,13 +278,13 @@ Partial Public Class FrmMaster
     Private Sub bImportPackageSQL_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bImportPackageSQL.Click
         Try
             If cPackageList.SelectedIndex <> -1 Then
-                Dim sCie As B1PriceLists = CreateSociete()
-                If sCie.DBName = "" Then
+                Dim oParamsSoc As B1PriceLists = CreateSociete()
+                If oParamsSoc.DBName = "" Then
                     MsgBox("Vous devez sélectionner une societé", MsgBoxStyle.Critical)
                     Exit Sub
                 End If
-                clsInstallPackage.InstallSQLPackageOnSociete(sCie, CType([Enum].Parse(GetType(clsInstallPackage.PackageSQL), cPackageList.SelectedItem.ToString), clsInstallPackage.PackageSQL))
-                LoadSociete(sCie)
+                clsInstallPackage.InstallSQLPackageOnSociete(oParamsSoc, CType([Enum].Parse(GetType(clsInstallPackage.PackageSQL), cPackageList.SelectedItem.ToString), clsInstallPackage.PackageSQL))
+                LoadSociete(oParamsSoc)
             End If
         Catch ex As Exception
             MsgBox("Exception lors de l'import du paramétrage : " & ex.Message)
@@ -352,13 +352,13 @@ Partial Public Class FrmMaster
     Private Sub bImportPackageLots_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bImportPackageLots.Click
         Try
             If cPackageList_Lot.SelectedIndex <> -1 Then
-                Dim sCie As B1PriceLists = CreateSociete()
-                If sCie.DBName = "" Then
+                Dim oParamsSoc As B1PriceLists = CreateSociete()
+                If oParamsSoc.DBName = "" Then
                     MsgBox("Vous devez sélectionner une societé", MsgBoxStyle.Critical)
                     Exit Sub
                 End If
-                clsInstallPackage.InstallLotsPackageOnSociete(sCie, CType([Enum].Parse(GetType(clsInstallPackage.PackageLots), cPackageList_Lot.SelectedItem.ToString), clsInstallPackage.PackageLots))
-                LoadSociete(sCie)
+                clsInstallPackage.InstallLotsPackageOnSociete(oParamsSoc, CType([Enum].Parse(GetType(clsInstallPackage.PackageLots), cPackageList_Lot.SelectedItem.ToString), clsInstallPackage.PackageLots))
+                LoadSociete(oParamsSoc)
             End If
         Catch ex As Exception
             MsgBox("Exception lors de l'import du paramétrage : " & ex.Message)
