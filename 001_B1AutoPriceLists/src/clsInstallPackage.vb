@@ -213,7 +213,7 @@ Public Class clsInstallPackage
             Dim dashBoardPrecalc As String
             Dim pItemMeth As String
             Dim actQuery As String
-            Dim pInferior As String = ""
+            Dim pMethodKey As String = ""
             Dim pMessage As String
 
             ' Load rate and exchange difference are offered only by the HANA-based installers.
@@ -398,26 +398,26 @@ Public Class clsInstallPackage
                     adocn.Execute(My.Resources.CMUP_LOTSN_HANA_PROC.I_SYMETIX_APL_spDetectedStockMvt)
                 End If
 
-                ' pInferior is the method key put into the saved queries. Its segments are
+                ' pMethodKey is put into the saved queries. Its segments are
                 ' joined by // in a fixed order: warehouse, ordering, freight, costs, load
                 ' rate, exchange difference, and then //SNDetails in batch mode. Example:
                 ' empty warehouse, document order, freight only, price list mode gives
                 ' WHS:ALL//ByDocOrder//InFret//Not_InCtsAdd//Not_InTauxCharge//Not_InExchDiff.
-                pInferior &= IIf(pForm.tMagasin.Text = "", "WHS:ALL", "WHS:" & pForm.tMagasin.Text) & "//"
+                pMethodKey &= IIf(pForm.tMagasin.Text = "", "WHS:ALL", "WHS:" & pForm.tMagasin.Text) & "//"
                 pItemMeth = "Mag = " & IIf(pForm.tMagasin.Text = "", "Tous", pForm.tMagasin.Text)
-                pInferior &= IIf(pForm.rbOrderBySysDate.Checked = True, "BySysDate", IIf(pForm.rbOrderByDocOrder.Checked = True, "ByDocOrder", "ByDocDate")) & "//"
+                pMethodKey &= IIf(pForm.rbOrderBySysDate.Checked = True, "BySysDate", IIf(pForm.rbOrderByDocOrder.Checked = True, "ByDocOrder", "ByDocDate")) & "//"
                 pItemMeth &= IIf(pForm.rbOrderBySysDate.Checked = True, "/Date système", IIf(pForm.rbOrderByDocOrder.Checked = True, "/Ordre document", "/Date comptable"))
-                pInferior &= IIf(pForm.chInclFrets.Checked = True, "InFret", "Not_InFret") & "//"
+                pMethodKey &= IIf(pForm.chInclFrets.Checked = True, "InFret", "Not_InFret") & "//"
                 pItemMeth &= IIf(pForm.chInclFrets.Checked = True, "/Fret", "")
-                pInferior &= IIf(pForm.chInclCtsAdd.Checked = True, "InCtsAdd", "Not_InCtsAdd") & "//"
+                pMethodKey &= IIf(pForm.chInclCtsAdd.Checked = True, "InCtsAdd", "Not_InCtsAdd") & "//"
                 pItemMeth &= IIf(pForm.chInclCtsAdd.Checked = True, "/couts", "")
-                pInferior &= IIf(pForm.chInclTauxCharge.Checked = True, "InTauxCharge", "Not_InTauxCharge") & "//"
+                pMethodKey &= IIf(pForm.chInclTauxCharge.Checked = True, "InTauxCharge", "Not_InTauxCharge") & "//"
                 pItemMeth &= IIf(pForm.chInclTauxCharge.Checked = True, "/taux charge", "")
-                pInferior &= IIf(pForm.chInclExchDiff.Checked = True, "InExchDiff", "Not_InExchDiff")
+                pMethodKey &= IIf(pForm.chInclExchDiff.Checked = True, "InExchDiff", "Not_InExchDiff")
                 pItemMeth &= IIf(pForm.chInclExchDiff.Checked = True, "/écart change", "")
                 ' Price list mode adds nothing and batch mode adds //SNDetails, so keys from
                 ' the two modes never coincide.
-                pInferior &= IIf(pInstallSQL = True, "", "//SNDetails")
+                pMethodKey &= IIf(pInstallSQL = True, "", "//SNDetails")
 
                 ' These texts become the saved query names. They are cut to 100 characters
                 ' when registered, and pItemMeth gives each option combination its own name.
@@ -467,7 +467,7 @@ Public Class clsInstallPackage
 
                     ' Every @Methode in the saved query is replaced by the cleaned method key,
                     ' which ties the query to the options chosen in the form.
-                    recSQL = My.Resources.CMUP_LOTSN_HANA_PROC.Z_UserQuerie_Globale.Replace("@Methode", StrClean(pInferior, False))
+                    recSQL = My.Resources.CMUP_LOTSN_HANA_PROC.Z_UserQuerie_Globale.Replace("@Methode", StrClean(pMethodKey, False))
                     SBOTools.CheckFormatedSearch("SYMETIX_B1APL", Left(dashBoardPrecalc, 100), recSQL, Nothing, Nothing, "-1", Nothing, pForm.chForceRebuild.Checked)
 
                     ' For the detail query, @Methode becomes the option argument list from
@@ -533,7 +533,7 @@ Public Class clsInstallPackage
 
                     ' Batch mode registers only the global query, taken from the BySN
                     ' resource, with a key ending in //SNDetails.
-                    recSQL = My.Resources.CMUP_LOTSN_HANA_PROC.Z_UserQuerie_Globale_BySN.Replace("@Methode", StrClean(pInferior, False))
+                    recSQL = My.Resources.CMUP_LOTSN_HANA_PROC.Z_UserQuerie_Globale_BySN.Replace("@Methode", StrClean(pMethodKey, False))
                     SBOTools.CheckFormatedSearch("SYMETIX_B1APL", Left(dashBoardPrecalc, 100), recSQL, Nothing, Nothing, "-1", Nothing, pForm.chForceRebuild.Checked)
 
                 End If
@@ -571,7 +571,7 @@ Public Class clsInstallPackage
             Dim dashBoardPrecalc As String
             Dim pItemMeth As String
             Dim actSQLQuery As String
-            Dim pInferior As String = ""
+            Dim pMethodKey As String = ""
             Dim adocnB1H As ADODB.Connection
             Dim pMessage As String
 
@@ -763,20 +763,20 @@ Public Class clsInstallPackage
                     adocn.Execute(My.Resources.CMUP_MSSQL_PROC.I_SYMETIX_APL_spDetectedStockMvt)
                 End If
 
-                pInferior &= IIf(pForm.tMagasin.Text = "", "WHS:ALL", "WHS:" & pForm.tMagasin.Text) & "//"
+                pMethodKey &= IIf(pForm.tMagasin.Text = "", "WHS:ALL", "WHS:" & pForm.tMagasin.Text) & "//"
                 pItemMeth = "Mag = " & IIf(pForm.tMagasin.Text = "", "Tous", pForm.tMagasin.Text)
-                pInferior &= IIf(pForm.rbOrderBySysDate.Checked = True, "BySysDate", IIf(pForm.rbOrderByDocOrder.Checked = True, "ByDocOrder", "ByDocDate")) & "//"
+                pMethodKey &= IIf(pForm.rbOrderBySysDate.Checked = True, "BySysDate", IIf(pForm.rbOrderByDocOrder.Checked = True, "ByDocOrder", "ByDocDate")) & "//"
                 pItemMeth &= IIf(pForm.rbOrderBySysDate.Checked = True, "/Date système", IIf(pForm.rbOrderByDocOrder.Checked = True, "/Ordre document", "/Date système"))
-                pInferior &= IIf(pForm.chInclFrets.Checked = True, "InFret", "Not_InFret") & "//"
+                pMethodKey &= IIf(pForm.chInclFrets.Checked = True, "InFret", "Not_InFret") & "//"
                 pItemMeth &= IIf(pForm.chInclFrets.Checked = True, "/Fret", "")
-                pInferior &= IIf(pForm.chInclCtsAdd.Checked = True, "InCtsAdd", "Not_InCtsAdd") & "//"
+                pMethodKey &= IIf(pForm.chInclCtsAdd.Checked = True, "InCtsAdd", "Not_InCtsAdd") & "//"
                 pItemMeth &= IIf(pForm.chInclCtsAdd.Checked = True, "/couts", "")
 
-                pInferior &= IIf(pForm.chInclTauxCharge.Checked = True, "InTauxCharge", "Not_InTauxCharge") & "//"
+                pMethodKey &= IIf(pForm.chInclTauxCharge.Checked = True, "InTauxCharge", "Not_InTauxCharge") & "//"
                 pItemMeth &= IIf(pForm.chInclTauxCharge.Checked = True, "/taux charge", "")
-                pInferior &= IIf(pForm.chInclExchDiff.Checked = True, "InExchDiff", "Not_InExchDiff")
+                pMethodKey &= IIf(pForm.chInclExchDiff.Checked = True, "InExchDiff", "Not_InExchDiff")
                 pItemMeth &= IIf(pForm.chInclExchDiff.Checked = True, "/écart change", "")
-                pInferior &= IIf(pInstallSQL = True, "", "//SNDetails")
+                pMethodKey &= IIf(pInstallSQL = True, "", "//SNDetails")
 
                 dashBoardPrecalc = IIf(pInstallSQL = True, "Valorisation article", "Valorisation lots") & " (" & pItemMeth & ")"
                 dashBoardTitle = IIf(pInstallSQL = True, "Détail valorisation article", "Détail valorisation lots") & " (" & pItemMeth & ")"
