@@ -109,18 +109,18 @@ Partial Public Class SBOTools
     End Function
     Public Shared Function GetLastFormByType(ByVal pFormType As String) As SAPbouiCOM.Form
         Dim itm As Integer
-        Dim itm2 As Integer
+        Dim mCount As Integer
         itm = 0
-        itm2 = 0
+        mCount = 0
         ' Counts every open form of this type. GetFormByTypeAndCount then takes that count, so
         ' with three forms of type "139" open it asks for the third one.
         While itm < SBOforms.Count
             If SBOforms.Item(itm).TypeEx = pFormType Then
-                itm2 = itm2 + 1
+                mCount = mCount + 1
             End If
             itm = itm + 1
         End While
-        GetLastFormByType = SBOforms.GetFormByTypeAndCount(pFormType, itm2)
+        GetLastFormByType = SBOforms.GetFormByTypeAndCount(pFormType, mCount)
     End Function
     ''' <summary>
     ''' Polls until a form of the type exists, or is the active form when pActive is set. pTimeOut
@@ -128,7 +128,7 @@ Partial Public Class SBOTools
     ''' the timeout.
     ''' </summary>
     Public Shared Function WaitForm(ByVal pFormType As String, Optional ByVal pActive As Boolean = False, Optional ByVal pTimeOut As Integer = 5)
-        Dim Toto As Boolean
+        Dim mFound As Boolean
         Dim mDateBegin As DateTime
         Dim mDateTimeOut As DateTime
         Dim mStr As String
@@ -140,11 +140,11 @@ Partial Public Class SBOTools
             System.Windows.Forms.Application.DoEvents()
             If pActive Then
                 ' AndAlso keeps TypeEx from being read when there is no active form.
-                Toto = Not SboActiveForm Is Nothing AndAlso SboActiveForm.TypeEx = pFormType
+                mFound = Not SboActiveForm Is Nothing AndAlso SboActiveForm.TypeEx = pFormType
             Else
-                Toto = FormTypeExists(pFormType)
+                mFound = FormTypeExists(pFormType)
             End If
-            If Toto Then Return True
+            If mFound Then Return True
         End While
         mStr = "L'attente d'une fenêtre "
         If pActive Then
@@ -408,7 +408,7 @@ Partial Public Class SBOTools
     End Sub
 
     Public Shared Sub SetValDataSource(ByVal pFormUID As String, ByVal pBindAlias As String, ByVal pValue As Object, Optional ByVal pShowError As Boolean = True)
-        Dim oCompDistrib As SAPbobsCOM.SBObob
+        Dim oSboBob As SAPbobsCOM.SBObob
         Dim rs As SAPbobsCOM.Recordset
         Try
             ' Short and long numbers, dates and text are written as strings through ValueEx. Every
@@ -417,14 +417,14 @@ Partial Public Class SBOTools
                 Case SAPbouiCOM.BoDataType.dt_SHORT_NUMBER, SAPbouiCOM.BoDataType.dt_LONG_NUMBER, SAPbouiCOM.BoDataType.dt_DATE, SAPbouiCOM.BoDataType.dt_SHORT_TEXT, SAPbouiCOM.BoDataType.dt_LONG_TEXT
                     SBOforms.Item(pFormUID).DataSources.UserDataSources.Item(pBindAlias).ValueEx = CStr(pValue)
                 Case Else
-                    oCompDistrib = CType(SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoBridge), SAPbobsCOM.SBObob)
+                    oSboBob = CType(SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoBridge), SAPbobsCOM.SBObob)
                     rs = CType(SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset), SAPbobsCOM.Recordset)
                     SBOTools.ReleaseComObject(rs)
                     ' CDbl fails on a value that is not numeric. That error lands in the Catch and
                     ' is recorded in the LastError fields.
-                    rs = oCompDistrib.Format_MoneyToString(CDbl(pValue), SAPbobsCOM.BoMoneyPrecisionTypes.mpt_Price)
+                    rs = oSboBob.Format_MoneyToString(CDbl(pValue), SAPbobsCOM.BoMoneyPrecisionTypes.mpt_Price)
                     SBOforms.Item(pFormUID).DataSources.UserDataSources.Item(pBindAlias).ValueEx = rs.Fields.Item(0).Value.ToString
-                    SBOTools.ReleaseComObject(oCompDistrib)
+                    SBOTools.ReleaseComObject(oSboBob)
                     SBOTools.ReleaseComObject(rs)
             End Select
         Catch ex As Exception
