@@ -161,12 +161,12 @@ Partial Public Class SBOTools
     Dim MenuOp As SAPbouiCOM.Menus
     ' Static cache of menu UIDs, keyed on category and query name, kept for the life of the
     ' process. The key is case-sensitive, while the menu scan below is not.
-    Static hash As New Hashtable
+    Static MenuUIDs As New Hashtable
     Dim Actif As Boolean
     Dim IMcat As Integer
     Dim IMqy As Integer
-    If hash.ContainsKey(CatName & "->" & QueryName) Then
-      SBOapp.ActivateMenuItem(hash(CatName & "->" & QueryName))
+    If MenuUIDs.ContainsKey(CatName & "->" & QueryName) Then
+      SBOapp.ActivateMenuItem(MenuUIDs(CatName & "->" & QueryName))
       Exit Sub
     End If
     MenuOp = SBOapp.Menus.Item("53248").SubMenus
@@ -185,7 +185,7 @@ Partial Public Class SBOTools
         MenuOp = MenuOp.Item(IMcat).SubMenus
         For IMqy = 0 To MenuOp.Count - 1
           If MenuOp.Item(IMqy).String.ToUpper = QueryName.ToUpper Then
-            hash.Add(CatName & "->" & QueryName, MenuOp.Item(IMqy).UID)
+            MenuUIDs.Add(CatName & "->" & QueryName, MenuOp.Item(IMqy).UID)
             MenuOp.Item(IMqy).Activate()
             Exit Sub
           End If
@@ -220,7 +220,7 @@ Partial Public Class SBOTools
         ' "11" plus TblNum padded to three digits, so TblNum 5 gives "11005". This matches 11000 +
         ' TblNum used elsewhere while TblNum stays below 1000.
         oAccEncours.UserPermissionForms.FormType = "11" & oRset.Fields.Item("TblNum").Value.ToString.PadLeft(3, "0"c)
-        oAccEncours.Options = CType(0, SAPbobsCOM.BoUPTOptions)
+        oAccEncours.Options = SAPbobsCOM.BoUPTOptions.bou_FullReadNone
         SBOTools.ReleaseComObject(oRset)
         Return oAccEncours.Add
       Else
