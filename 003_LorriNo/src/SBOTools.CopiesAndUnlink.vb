@@ -16,8 +16,7 @@ Partial Public Class SBOTools
         Dim i As Integer
         Dim lUnMatch As Boolean
         Dim oType As System.Type
-        Dim oParam As New Object
-        oParam = New Object(0) {}
+        Dim oParam As Object = New Object(0) {}
 
         ' Resolves "SAPbobsCOM.<name>" from the Interop.SAPbobsCOM assembly, ignoring case. The
         ' matching "I<name>" interface is where properties are read from.

@@ -191,7 +191,6 @@ Partial Public Class SBOTools
 
                     For index As Int32 = 1 To oType.GetInterface("I" & pTypeObjSBO).GetProperty("Count").GetValue(pObjectSource, Nothing)
 
-                        oParamsMethod = New Object()
                         oParamsMethod = New Object(0) {}
                         oParamsMethod(0) = (index - 1)
                         oType.GetInterface("I" & pTypeObjSBO).GetMethod("SetCurrentLine").Invoke(pObjectSource, oParamsMethod)
@@ -332,7 +331,6 @@ Partial Public Class SBOTools
                     ' Fields collections are compared field by field, keyed on the field name
                     ' rather than on line cursors.
                     For index As Int32 = 1 To oType.GetInterface("I" & pTypeObjSBO).GetProperty("Count").GetValue(pObjectSource, Nothing)
-                        oParamsMethod = New Object()
                         oParamsMethod = New Object(0) {}
                         oParamsMethod(0) = (index - 1)
 
@@ -345,7 +343,6 @@ Partial Public Class SBOTools
                             ' different order.
                             Dim oFieldSource As SAPbobsCOM.Field = oType.GetInterface("I" & pTypeObjSBO).GetMethod("Item").Invoke(pObjectSource, oParamsMethod)
 
-                            oParamsMethod = New Object()
                             oParamsMethod = New Object(0) {}
                             oParamsMethod(0) = oFieldSource.Name
                             Try

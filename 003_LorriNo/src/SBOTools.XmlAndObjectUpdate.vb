@@ -344,7 +344,6 @@ Partial Public Class SBOTools
                     ' raises in Item and is ignored.
                     If pTypeObjSBO.EndsWith("Fields") Then
                         'on commence avec oUserFields contient WmsLogs
-                        oCOMObject = New Object
 
                         'Recuperation des champs UF (WmsLogs en UI pour UTL en DI) _
                         'l'écran graphique utilisé dans Business One manipule "directement" _
@@ -357,7 +356,6 @@ Partial Public Class SBOTools
                         oUfSource = CType(IType.GetMethod("Item").Invoke(pObjectSource, oCOMObject), SAPbobsCOM.Field)
 
                         'Appel de la méthode Item sur l'objet pObjectDest
-                        oCOMObject = New Object
                         oCOMObject = New Object(0) {}
                         oCOMObject(0) = oUfSource.Name
                         If ofileLog IsNot Nothing Then
@@ -391,7 +389,6 @@ Partial Public Class SBOTools
                         If ofileLog IsNot Nothing Then
                             ofileLog.WriteLine("Copie du SousObjet indéxé " & pTypeObjSBO & " (" & idx.ToString & ")")
                         End If
-                        oCOMObject = New Object
                         oCOMObject = New Object(0) {}
                         oCOMObject(0) = idx - 1
                         ' Source lines are zero-based while idx starts at 1, so line idx - 1 is
@@ -411,8 +408,7 @@ Partial Public Class SBOTools
                             valRestitue = pHashSource(IType.GetProperty("PriceList").GetValue(pObjectSource, Nothing).ToString)
                             Dim valDest As Integer = pHashDest(valRestitue.ToString)
 
-                            Dim idxDest As Object = New Object
-                            idxDest = New Object(0) {}
+                            Dim idxDest As Object = New Object(0) {}
 
                             For idx2 As Integer = 1 To IType.GetProperty("Count").GetValue(pObjectDest, Nothing)
                                 idxDest(0) = idx2 - 1
