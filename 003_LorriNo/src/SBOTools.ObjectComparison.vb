@@ -124,13 +124,13 @@ Partial Public Class SBOTools
 
                                     strConcordance = hddoc(oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectSource, Nothing).ToString)
                                     strValeurActuelle = hdDstRevDoc(oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing).ToString)
-                                    Dim valJdtDst = If(strConcordance Is Nothing, Nothing, hdDstDoc(strConcordance))
+                                    Dim valExpectedDst = If(strConcordance Is Nothing, Nothing, hdDstDoc(strConcordance))
 
                                     ' A source value missing from the source table, or a shared
                                     ' key with no destination counterpart, counts as a difference
                                     ' and is logged as "Index introuvable" with the actual value.
-                                    If Not valJdtDst Is Nothing Then
-                                        If oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing).ToString <> valJdtDst.ToString Then
+                                    If Not valExpectedDst Is Nothing Then
+                                        If oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing).ToString <> valExpectedDst.ToString Then
 
                                             If Not ofileLog Is Nothing Then
                                                 ' The mapped form also writes the shared key beside
@@ -270,10 +270,10 @@ Partial Public Class SBOTools
 
                                                 strValeurActuelle = hdDstRevDoc(oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing).ToString)
 
-                                                Dim valJdtDst = If(strConcordance Is Nothing, Nothing, hdDstDoc(strConcordance))
+                                                Dim valExpectedDst = If(strConcordance Is Nothing, Nothing, hdDstDoc(strConcordance))
 
-                                                If Not valJdtDst Is Nothing Then
-                                                    If (oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing).ToString <> valJdtDst) Then
+                                                If Not valExpectedDst Is Nothing Then
+                                                    If (oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing).ToString <> valExpectedDst) Then
 
                                                         If Not ofileLog Is Nothing Then
                                                             ofileLog.WriteLine(oProperty.Name & " (Ligne " & index.ToString & ");'" & oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectSource, Nothing).ToString & "'(" & strConcordance & ");'" & oType.GetInterface("I" & pTypeObjSBO).GetProperty(oProperty.Name).GetValue(pObjectDest, Nothing).ToString.Replace(vbCr, " ") & "'(" & strValeurActuelle & ")")
