@@ -23,17 +23,11 @@ Partial Public Class SBOTools
                                                    Optional ByVal linkedObjectListSource As Hashtable = Nothing, Optional ByVal linkedObjectListDest As Hashtable = Nothing)
         Try
 
-            Dim oNull As New Object
-            Dim ocard As String
-            Dim oCardCode As String
+            Dim oDestCardCode As String
             Dim oStructureName As String = "BusinessPartners"
             ' The destination code is captured once so each GetByKey reloads the same record after
             ' an Update.
-            ocard = pBP2.CardCode
-            oCardCode = pBP1.CardCode
-
-            Dim oTimer As Date = Now
-            Dim oTimer2 As Date = Now
+            oDestCardCode = pBP2.CardCode
 
             Dim olistExcludedprops As New ArrayList
             If exclusions IsNot Nothing Then
@@ -50,14 +44,13 @@ Partial Public Class SBOTools
                     LastErrorString = "Echec de la mise à jour du type du partenaire"
                     Exit Sub
                 Else
-                    If Not pBP2.GetByKey(ocard) Then
+                    If Not pBP2.GetByKey(oDestCardCode) Then
                         LastErrorNum = -1
-                        LastErrorString = "Echec de la recherche du partenaire " & ocard
+                        LastErrorString = "Echec de la recherche du partenaire " & oDestCardCode
                         Exit Sub
                     End If
                 End If
             End If
-            oTimer = Now
 
 
             'DEBUT COPIE
@@ -128,25 +121,22 @@ Partial Public Class SBOTools
                     End Try
                     If LastErrorNum = 0 Then
                         CleanBP(pBP2)
-                        oTimer = Now
                         If Not pBP2.Update() = 0 Then
                             LastErrorNum = -1
                             LastErrorString = "Echec de la mise à jour du sous objet " & oProp1.PropertyType.ToString.Substring("SAPbobsCOM.".Length)
                             Exit Sub
                         Else
-                            oTimer = Now
                             ' The record is reloaded so the next sub-object is copied onto the
                             ' saved state.
-                            If Not pBP2.GetByKey(ocard) Then
+                            If Not pBP2.GetByKey(oDestCardCode) Then
                                 LastErrorNum = -1
-                                LastErrorString = "Echec de la recherche du partenaire " & ocard
+                                LastErrorString = "Echec de la recherche du partenaire " & oDestCardCode
                                 Exit Sub
                             End If
                         End If
                     Else
                         Exit Sub
                     End If
-                    oTimer = Now
                 End If
             Next
             If Not (exclusions IsNot Nothing AndAlso exclusions.Contains("BPBankAccounts")) Then
@@ -166,13 +156,12 @@ Partial Public Class SBOTools
                         LastErrorString = "Echec de la mise à jour du sous objet BPBankAccounts"
                         Exit Sub
                     Else
-                        If Not pBP2.GetByKey(ocard) Then
+                        If Not pBP2.GetByKey(oDestCardCode) Then
                             LastErrorNum = -1
-                            LastErrorString = "Echec de la recherche du partenaire " & ocard
+                            LastErrorString = "Echec de la recherche du partenaire " & oDestCardCode
                             Exit Sub
                         End If
                     End If
-                    oTimer = Now
 
                 Next
             End If
