@@ -127,13 +127,13 @@ Partial Public Class SBOTools
     ''' <returns>Fiche d'équipement répliquée</returns>
     ''' <remarks></remarks>
     Public Shared Function CopyCustomerEquipmentCards(ByVal pCustomerEquipmentCards As SAPbobsCOM.CustomerEquipmentCards) As SAPbobsCOM.CustomerEquipmentCards
-        Dim oBP As SAPbobsCOM.CustomerEquipmentCards
+        Dim oCard As SAPbobsCOM.CustomerEquipmentCards
         Dim z As System.Reflection.PropertyInfo
         Dim oType As System.Type
         Dim lXML As New Xml.XmlDocument
 
         Try
-            oBP = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oCustomerEquipmentCards)
+            oCard = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oCustomerEquipmentCards)
 
             SBOcomp.XmlExportType = SAPbobsCOM.BoXmlExportTypes.xet_ExportImportMode
             SBOcomp.XMLAsString = True
@@ -152,8 +152,8 @@ Partial Public Class SBOTools
                 End If
             Next
 
-            oBP.Browser.ReadXml(IXVINOR_ClassLib.Objets.StrCleanInnerXMLForDIAPI(lXML.OuterXml), 0)
-            Return oBP
+            oCard.Browser.ReadXml(IXVINOR_ClassLib.Objets.StrCleanInnerXMLForDIAPI(lXML.OuterXml), 0)
+            Return oCard
         Catch ex As Exception
             ' LastErrorNum is left unchanged here, so callers must test the result for Nothing.
             LastErrorString = ex.Message
@@ -169,13 +169,13 @@ Partial Public Class SBOTools
     ''' <returns>Contrat répliqué</returns>
     ''' <remarks></remarks>
     Public Shared Function CopyServiceContracts(ByVal pServiceContracts As SAPbobsCOM.ServiceContracts) As SAPbobsCOM.ServiceContracts
-        Dim oBP As SAPbobsCOM.ServiceContracts
+        Dim oContract As SAPbobsCOM.ServiceContracts
         Dim z As System.Reflection.PropertyInfo
         Dim oType As System.Type
         Dim lXML As New Xml.XmlDocument
 
         Try
-            oBP = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oServiceContracts)
+            oContract = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oServiceContracts)
 
             SBOcomp.XmlExportType = SAPbobsCOM.BoXmlExportTypes.xet_ExportImportMode
             SBOcomp.XMLAsString = True
@@ -191,8 +191,8 @@ Partial Public Class SBOTools
                 End If
             Next
 
-            oBP.Browser.ReadXml(IXVINOR_ClassLib.Objets.StrCleanInnerXMLForDIAPI(lXML.OuterXml), 0)
-            Return oBP
+            oContract.Browser.ReadXml(IXVINOR_ClassLib.Objets.StrCleanInnerXMLForDIAPI(lXML.OuterXml), 0)
+            Return oContract
         Catch ex As Exception
             LastErrorString = ex.Message
             LastErrorSource = ex.StackTrace
