@@ -103,7 +103,7 @@ Partial Public Class SBOTools
         ' Returns "" whenever the source is missing, the copy fails or the new quote cannot be
         ' read back. LastErrorString tells the cases apart.
         LastErrorSource = "DuplicateClosedQuotations(pDocNum=" & pDocNum.ToString & ")"
-        Dim vQutNum As String
+        Dim vNewDocEntry As String
         Dim vRcs As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
 
         vRcs.DoQuery("SELECT ""DocEntry"" FROM ""OQUT"" WHERE ""DocNum""=" & StrClean(pDocNum, False))
@@ -113,15 +113,15 @@ Partial Public Class SBOTools
             SBOTools.ReleaseComObject(vRcs)
             Return ("")
         End If
-        vQutNum = DuplicateClosedQuotations_ByDocEntry(vRcs.Fields.Item("DocEntry").Value.ToString, pNewSouche, pInitDate)
-        If vQutNum = "" Then
+        vNewDocEntry = DuplicateClosedQuotations_ByDocEntry(vRcs.Fields.Item("DocEntry").Value.ToString, pNewSouche, pInitDate)
+        If vNewDocEntry = "" Then
             SBOTools.ReleaseComObject(vRcs)
             Return ("")
         End If
-        ' vQutNum holds the new DocEntry here. It is read back so the caller gets the DocNum.
-        vRcs.DoQuery("SELECT ""DocNum"" FROM ""OQUT"" WHERE ""DocEntry""=" & vQutNum)
+        ' The new DocEntry is read back so the caller gets the DocNum.
+        vRcs.DoQuery("SELECT ""DocNum"" FROM ""OQUT"" WHERE ""DocEntry""=" & vNewDocEntry)
         If vRcs.EoF Then
-            LastErrorString = "Nouvau devis DocEntry=" & vQutNum & " introuvable."
+            LastErrorString = "Nouvau devis DocEntry=" & vNewDocEntry & " introuvable."
             LastErrorNum = -1
             SBOTools.ReleaseComObject(vRcs)
             Return ("")
@@ -181,7 +181,7 @@ Partial Public Class SBOTools
         Dim vWidth, vLeft As Integer
         Dim vHeight, vTop As Integer
         Dim vCWidth, vCHeight As Integer
-        Dim vForx As SAPbouiCOM.Form
+        Dim vForm As SAPbouiCOM.Form
 
         Dim vInitX, vInitY As Integer
         Dim vApplicationWidth, vApplicationHeight As Integer
@@ -190,16 +190,16 @@ Partial Public Class SBOTools
 
         vApplicationWidth = SBOapp.Desktop.Width
         vApplicationHeight = SBOapp.Desktop.Height
-        vForx = SBOapp.Forms.Item(pFormUID)
-        vTypeEx = vForx.TypeEx
+        vForm = SBOapp.Forms.Item(pFormUID)
+        vTypeEx = vForm.TypeEx
         vForceKeyName = IIf(pForceKeyName = "", vTypeEx, pForceKeyName)
 
-        vWidth = vForx.Width
-        vHeight = vForx.Height
-        vCWidth = vForx.ClientWidth
-        vCHeight = vForx.ClientHeight
-        vLeft = vForx.Left
-        vTop = vForx.Top
+        vWidth = vForm.Width
+        vHeight = vForm.Height
+        vCWidth = vForm.ClientWidth
+        vCHeight = vForm.ClientHeight
+        vLeft = vForm.Left
+        vTop = vForm.Top
 
         ' Integer assignment rounds the Double from / to even: desktop 1280 and form 701 give
         ' 289.5, stored as 290. Load computes it the same way, so a form placed by default at
@@ -212,12 +212,12 @@ Partial Public Class SBOTools
 
         ' Si minimzed ne retient rien (ça arrive quand la sauvegarde intervient
         ' alors qu'un formulaire "enfant" est en cours d'affichage.
-        If vForx.State = SAPbouiCOM.BoFormStateEnum.fs_Minimized Then Exit Sub
+        If vForm.State = SAPbouiCOM.BoFormStateEnum.fs_Minimized Then Exit Sub
 
         If pSaveInGlobal = True Then
             ' Sauvegarde GLOBALE
-            GlobalSaveSetting(pAppName, "FormsStates", vForceKeyName, CInt(vForx.State), Nothing)
-            If vForx.State = SAPbouiCOM.BoFormStateEnum.fs_Maximized Then Exit Sub
+            GlobalSaveSetting(pAppName, "FormsStates", vForceKeyName, CInt(vForm.State), Nothing)
+            If vForm.State = SAPbouiCOM.BoFormStateEnum.fs_Maximized Then Exit Sub
             ' A centered form writes no coordinates, so coordinates saved earlier stay and are
             ' used on the next load.
             If pOnlyIfNotCentered = False OrElse vCentered = False Then
@@ -232,8 +232,8 @@ Partial Public Class SBOTools
             End If
         Else
             ' Sauvegarde LOCALE
-            LocalSaveSetting(pAppName, "FormsStates", vForceKeyName, CInt(vForx.State))
-            If vForx.State = SAPbouiCOM.BoFormStateEnum.fs_Maximized Then Exit Sub
+            LocalSaveSetting(pAppName, "FormsStates", vForceKeyName, CInt(vForm.State))
+            If vForm.State = SAPbouiCOM.BoFormStateEnum.fs_Maximized Then Exit Sub
             If pOnlyIfNotCentered = False OrElse vCentered = False Then
                 LocalSaveSetting(pAppName, "FormsSettings", vForceKeyName & ".X", vLeft)
                 LocalSaveSetting(pAppName, "FormsSettings", vForceKeyName & ".Y", vTop)
@@ -254,18 +254,18 @@ Partial Public Class SBOTools
         Dim vInitX, vInitY As Integer
         Dim vApplicationWidth, vApplicationHeight As Integer
         Dim vWidth, vHeight As Integer
-        Dim vForx As SAPbouiCOM.Form
+        Dim vForm As SAPbouiCOM.Form
         Dim vTypeEx, vForceKeyName As String
         Dim vDefaultY, vDefaultX As Integer
 
         vApplicationWidth = SBOapp.Desktop.Width
         vApplicationHeight = SBOapp.Desktop.Height
-        vForx = SBOapp.Forms.Item(pFormUID)
+        vForm = SBOapp.Forms.Item(pFormUID)
 
-        vTypeEx = vForx.TypeEx
+        vTypeEx = vForm.TypeEx
         vForceKeyName = IIf(pForceKeyName = "", vTypeEx, pForceKeyName)
-        vWidth = vForx.Width
-        vHeight = vForx.Height
+        vWidth = vForm.Width
+        vHeight = vForm.Height
 
         vInitX = (vApplicationWidth - vWidth) / 2
         vInitY = (vApplicationHeight - vHeight) / 2
@@ -275,41 +275,41 @@ Partial Public Class SBOTools
             ' size are then not applied.
             If GlobalGetSetting(pAppName, "FormsStates", vForceKeyName, SAPbouiCOM.BoFormStateEnum.fs_Restore, Nothing) _
               <> SAPbouiCOM.BoFormStateEnum.fs_Restore Then
-                vForx.State = SAPbouiCOM.BoFormStateEnum.fs_Maximized
+                vForm.State = SAPbouiCOM.BoFormStateEnum.fs_Maximized
             Else
                 ' Restaurer les settings globals.
                 If pCenterByDefault Then
-                    vForx.Left = GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".X", vInitX, Nothing)
-                    vForx.Top = GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".Y", vInitY, Nothing)
+                    vForm.Left = GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".X", vInitX, Nothing)
+                    vForm.Top = GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".Y", vInitY, Nothing)
                 Else
                     ' vDefaultX and vDefaultY are never set, so without a saved value the form
                     ' goes to 0,0.
-                    vForx.Left = GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".X", vDefaultX, Nothing)
-                    vForx.Top = GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".Y", vDefaultY, Nothing)
+                    vForm.Left = GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".X", vDefaultX, Nothing)
+                    vForm.Top = GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".Y", vDefaultY, Nothing)
                 End If
                 ' The saved size is applied only to forms with the fbs_Fixed border style.
-                If vForx.BorderStyle = SAPbouiCOM.BoFormBorderStyle.fbs_Fixed Then
-                    SBOTools.UI.Forms.Resize(vForx, GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".W", vWidth, Nothing), GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".H", vHeight, Nothing))
+                If vForm.BorderStyle = SAPbouiCOM.BoFormBorderStyle.fbs_Fixed Then
+                    SBOTools.UI.Forms.Resize(vForm, GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".W", vWidth, Nothing), GlobalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".H", vHeight, Nothing))
                 End If
             End If
         ElseIf LocalGetSetting(pAppName, "FormsStates", vForceKeyName, SAPbouiCOM.BoFormStateEnum.fs_Restore) _
           <> SAPbouiCOM.BoFormStateEnum.fs_Restore Then
-            vForx.State = SAPbouiCOM.BoFormStateEnum.fs_Maximized
+            vForm.State = SAPbouiCOM.BoFormStateEnum.fs_Maximized
         Else
             ' Restaurer les settings locaux.
             If pCenterByDefault Then
-                vForx.Left = LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".X", vInitX)
-                vForx.Top = LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".Y", vInitY)
+                vForm.Left = LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".X", vInitX)
+                vForm.Top = LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".Y", vInitY)
             Else
-                vForx.Left = LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".X", vDefaultX)
-                vForx.Top = LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".Y", vDefaultY)
+                vForm.Left = LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".X", vDefaultX)
+                vForm.Top = LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".Y", vDefaultY)
             End If
-            If vForx.BorderStyle = SAPbouiCOM.BoFormBorderStyle.fbs_Fixed Then
-                SBOTools.UI.Forms.Resize(vForx, LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".W", vWidth), LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".H", vHeight))
+            If vForm.BorderStyle = SAPbouiCOM.BoFormBorderStyle.fbs_Fixed Then
+                SBOTools.UI.Forms.Resize(vForm, LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".W", vWidth), LocalGetSetting(pAppName, "FormsSettings", vForceKeyName & ".H", vHeight))
             End If
         End If
         ' Runs on every path, the maximized one included.
-        SBOTools.UI.Forms.CorrigeFormSize(vForx)
+        SBOTools.UI.Forms.CorrigeFormSize(vForm)
     End Sub
 
     ''' <summary>

@@ -412,9 +412,9 @@ Partial Public Class SBOTools
             SBOTools.ReleaseComObject(lRs)
             Return ""
         End If
-        Dim ldevOrig As String = lRs.Fields.Item("DocNum").Value
+        Dim lNewDocNum As String = lRs.Fields.Item("DocNum").Value
         SBOTools.ReleaseComObject(lRs)
-        Return ldevOrig
+        Return lNewDocNum
     End Function
 #End Region
 
