@@ -61,7 +61,7 @@ Partial Public Class SBOTools
 
     ' Create/check s'assure l'existence des tbls des logs 
     Public Shared Function InitLogTable() As Boolean
-        Dim RetVal, ErrCode As Integer
+        Dim RetVal As Integer
         Dim oUserTablesMD As SAPbobsCOM.UserTablesMD = Nothing                                      ' APPEL EN DESTRUC
         Dim oUserFieldsMD As SAPbobsCOM.UserFieldsMD = Nothing                                      ' APPEL EN DESTRUC
         Dim IXVINOR_SBOToolsLogTable As String
@@ -244,7 +244,7 @@ Partial Public Class SBOTools
         AddLog(GetSystemInfos(), pLevel)
     End Sub
     Public Shared Sub FlushLog()
-        Dim NextCode, Addons As String : NextCode = "00000000"
+        Dim NextCode, QueuedSql As String : NextCode = "00000000"
         Dim rset As SAPbobsCOM.Recordset : rset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         Try
             If IsB1HVersion Then
@@ -256,19 +256,19 @@ Partial Public Class SBOTools
                 ' cannot pick the same code.
                 NextCode = Format(xVal(GetStr(rset.Fields.Item(0).Value, False)) + 1, "00000000")
             End If
-            For Each Addons In logs
+            For Each QueuedSql In logs
                 Try
                     If IsB1HVersion Then
                         ' On HANA the @NextCode placeholder is replaced with the quoted code. On
                         ' SQL Server the queued batch declares @NextCode itself, so the statement
                         ' runs as it is.
-                        Addons = Addons.Replace("@NextCode", "'" & NextCode & "'")
-                        rset.DoQuery(Addons)
-                    Else : rset.DoQuery(Addons) : End If
+                        QueuedSql = QueuedSql.Replace("@NextCode", "'" & NextCode & "'")
+                        rset.DoQuery(QueuedSql)
+                    Else : rset.DoQuery(QueuedSql) : End If
                 Catch ex As Exception
                     ' Retry the same statement once. If that also fails, the entry is lost from
                     ' the database and is written to the file only when LogInFile is set.
-                    Try : rset.DoQuery(Addons)
+                    Try : rset.DoQuery(QueuedSql)
                     Catch exx As Exception
                         If LogInFile Then FileWrite(LogFile, "Attention : impossible d'enregistrer le log dans la base de données : " & ex.Message & vbNewLine, True, False, Nothing)
                     End Try
