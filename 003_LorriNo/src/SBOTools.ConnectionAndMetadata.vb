@@ -225,9 +225,9 @@ Partial Public Class SBOTools
                 Throw New Exception("Connexion alternative non définie")
             End If
         Else
-            Dim fTmp As New SAPbobsCOM.Company
+            Dim fAltCompany As New SAPbobsCOM.Company
 
-            With fTmp
+            With fAltCompany
 
                 If (.Connected) Then .Disconnect()
 
@@ -256,10 +256,10 @@ Partial Public Class SBOTools
                 If errCode = 0 Then
                     ' _SBOcomp_Alt is set only after a successful Connect and is reset to Nothing
                     ' on failure.
-                    _SBOcomp_Alt = fTmp
+                    _SBOcomp_Alt = fAltCompany
                 Else
                     _SBOcomp_Alt = Nothing
-                    fTmp.GetLastError(LastErrorNum, LastErrorString)
+                    fAltCompany.GetLastError(LastErrorNum, LastErrorString)
                     If LastErrorString = "Resource error" Then
                         LastErrorString &= " (essayez de supprimer le répertoire %TEMP%\SM_OBS_DLL et relancez SAP Business One)"
                     End If
@@ -350,10 +350,10 @@ Partial Public Class SBOTools
 
         ' Both table and alias are compared in upper case, so the caller's casing does not matter.
         fQue.DoQuery("SELECT 1 FROM ""CUFD"" WHERE UPPER(""TableID"") =UPPER('" & IXVINOR_ClassLib.Objets.StrClean(fTable, False) & "') AND UPPER(""AliasID"") =UPPER('" & IXVINOR_ClassLib.Objets.StrClean(fUDF, False) & "')")
-        Dim fTmp As Boolean = Not fQue.EoF
+        Dim fExists As Boolean = Not fQue.EoF
         ' The recordset is released right away rather than left for the garbage collector.
         SBOTools.ReleaseComObject(fQue)
-        Return (fTmp)
+        Return (fExists)
     End Function
 
     ''' <summary>
@@ -412,9 +412,9 @@ Partial Public Class SBOTools
         ' Valid values live in UFD1, keyed by the same TableID and FieldID as the field in CUFD.
         ' The value is compared ignoring case.
         fQue.DoQuery("SELECT 1 FROM ""CUFD"" INNER JOIN ""UFD1"" ON ""UFD1"".""TableID""=""CUFD"".""TableID"" AND ""UFD1"".""FieldID""=""CUFD"".""FieldID"" WHERE UPPER(""CUFD"".""TableID"")=UPPER('" & IXVINOR_ClassLib.Objets.StrClean(fTable, False) & "') AND UPPER(""CUFD"".""AliasID"")=UPPER('" & IXVINOR_ClassLib.Objets.StrClean(fUDF, False) & "')AND UPPER(""UFD1"".""FldValue"")=UPPER('" & IXVINOR_ClassLib.Objets.StrClean(pValue, False) & "')")
-        Dim fTmp As Boolean = Not fQue.EoF
+        Dim fExists As Boolean = Not fQue.EoF
         SBOTools.ReleaseComObject(fQue)
-        Return (fTmp)
+        Return (fExists)
     End Function
 
     ''' <summary>
@@ -439,9 +439,9 @@ Partial Public Class SBOTools
         If fQue.EoF Then
             fQue.DoQuery("select * from ""OUKD""  where UPPER(""TableName"") = UPPER('@" & IXVINOR_ClassLib.Objets.StrClean(pTable, False) & "') and UPPER(""KeyName"") =UPPER('" & IXVINOR_ClassLib.Objets.StrClean(pIndexName, False) & "')")
         End If
-        Dim fTmp As Boolean = Not fQue.EoF
+        Dim fExists As Boolean = Not fQue.EoF
         SBOTools.ReleaseComObject(fQue)
-        Return (fTmp)
+        Return (fExists)
     End Function
 
     ''' <summary>
