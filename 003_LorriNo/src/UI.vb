@@ -6,7 +6,7 @@ Partial Public Class SBOTools
         ''' <summary>
         ''' Set from SBOTools.SBOapp when this class is first used, and again by Connect and ConnectOnlyUI.
         ''' WithEvents lets FormDataEvent be handled below, and the item, menu and right-click events
-        ''' in SBOTools.15.vb.
+        ''' in SBOTools.UIEvents.vb.
         ''' </summary>
         Public Shared WithEvents SBOApp As SAPbouiCOM.Application = SBOTools.SBOapp
 
