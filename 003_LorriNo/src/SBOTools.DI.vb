@@ -95,14 +95,14 @@ Partial Public Class SBOTools
                             Dim _curLineTotal As Double
                             Dim _curNetPrice As Double
                             Dim _curDiscP As Double
-                            Dim _tmpValue As Double
+                            Dim _curWeight1 As Double
                             With oDocTreated.Lines
                                 .SetCurrentLine(i)
                                 _curPrice = .UnitPrice
                                 _curLineTotal = .LineTotal
                                 _curNetPrice = .Price
                                 _curDiscP = .DiscountPercent
-                                _tmpValue = .Weight1
+                                _curWeight1 = .Weight1
                             End With
 
                             With oDocOriginal.Lines
@@ -131,10 +131,10 @@ Partial Public Class SBOTools
                                         .DiscountPercent = _curDiscP
                                     End If
                                 End If
-                                If _tmpValue <> 0 Then
-                                    If _tmpValue <> .Weight1 Then
+                                If _curWeight1 <> 0 Then
+                                    If _curWeight1 <> .Weight1 Then
                                         bNewDocHasBeeCorrected = True
-                                        .Weight1 = _tmpValue
+                                        .Weight1 = _curWeight1
                                     End If
                                 End If
                             End With
@@ -196,7 +196,7 @@ Partial Public Class SBOTools
                 Dim i As Integer = 0
                 ' The loop runs once per source line; the dest line count is read live from
                 ' oLinesDest.Count.
-                Dim iDestLineCount As Integer = oLinesSource.Count
+                Dim iSourceLineCount As Integer = oLinesSource.Count
                 Dim j As Integer = 0
                 Dim bChanged As Boolean = False
                 ' These are the default exclusions, used when the parameter query fails.
@@ -234,7 +234,7 @@ Partial Public Class SBOTools
                 bIsSalesTreeModif = False
 
 
-                For i = 0 To iDestLineCount - 1
+                For i = 0 To iSourceLineCount - 1
                     Dim chrono As New IXVINOR_ClassLib.clsChrono(True, True)
                     Dim chrongetval As New IXVINOR_ClassLib.clsChrono(True, True)
                     AddLog("CorrigeDoc : Ligne #" & i.ToString & " : DocSource.SetCurrentLine", 6)
