@@ -45,7 +45,7 @@ Partial Public Class SBOTools
                 Private Sub RunQuery(ByVal pReqSql As String)
                     SBOTools.AddLog("RunQuery : " & pReqSql, 5)
                     If RunQuery_ADOcnSBO Is Nothing Then
-                        If RunQuery_Tb Is Nothing Then RunQuery_Tb = DirectCast(SBOTools.SBOcomp, SAPbobsCOM.Company).GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                        If RunQuery_Tb Is Nothing Then RunQuery_Tb = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                         RunQuery_Tb.DoQuery(pReqSql)
                     Else
                         RunQuery_ADOcnSBO.Execute(pReqSql)
@@ -54,7 +54,7 @@ Partial Public Class SBOTools
 
                 Private Function GetSelect(ByVal pReqSql As String) As String
                     If RunQuery_ADOcnSBO Is Nothing Then
-                        If RunQuery_Tb Is Nothing Then RunQuery_Tb = DirectCast(SBOTools.SBOcomp, SAPbobsCOM.Company).GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                        If RunQuery_Tb Is Nothing Then RunQuery_Tb = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                         RunQuery_Tb.DoQuery(pReqSql)
                         If RunQuery_Tb.EoF Then Return ""
                         Return RunQuery_Tb.Fields.Item(0).Value
@@ -170,14 +170,14 @@ Partial Public Class SBOTools
             ''' <param name="pZUName">Sans le préfixe U_. Renvoi une exception si la ZU n'est pas trouvée.</param>
             Public Shared Sub Remove(ByVal pTableID As String, ByVal pZUName As String)
                 Dim oUserFields As SAPbobsCOM.UserFieldsMD
-                oUserFields = DirectCast(SBOTools.SBOcomp, SAPbobsCOM.Company).GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
+                oUserFields = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
                 If oUserFields.GetByKey(pTableID, CInt(SBOTools.GetSelect("SELECT ""FieldID"" FROM ""CUFD"" WHERE ""TableID"" = '" & Objets.StrClean(pTableID) & "' AND ""AliasID"" = '" & Objets.StrClean(pZUName) & "'"))) = False Then
                     Throw New Exception("La ZU " & pTableID & ".U_" & pZUName & " n'est pas accessible pour sa suppression")
                 End If
 
                 If oUserFields.Remove <> 0 Then
                     SBOTools.ReleaseComObject(oUserFields)
-                    Throw New Exception("Erreur lors de la suppression de la ZU " & pTableID & ".U_" & pZUName & " avec le message suivant : " & DirectCast(SBOTools.SBOcomp, SAPbobsCOM.Company).GetLastErrorDescription)
+                    Throw New Exception("Erreur lors de la suppression de la ZU " & pTableID & ".U_" & pZUName & " avec le message suivant : " & SBOTools.SBOcomp.GetLastErrorDescription)
                 End If
                 SBOTools.ReleaseComObject(oUserFields)
             End Sub
@@ -189,7 +189,7 @@ Partial Public Class SBOTools
             ''' <param name="pZUName">Sans le préfixe U_. Renvoi une exception si la ZU n'est pas trouvée.</param>
             ''' <returns>True : ValidValue ajouté / False : ValidValue existante</returns>
             Public Shared Function AddValidValue(ByVal pTableID As String, ByVal pZUName As String, ByVal pValidValue As String, ByVal pDescription As String) As Boolean
-                Dim oUserFields As SAPbobsCOM.UserFieldsMD = DirectCast(SBOTools.SBOcomp, SAPbobsCOM.Company).GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
+                Dim oUserFields As SAPbobsCOM.UserFieldsMD = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
                 Dim oValidValue As SAPbobsCOM.ValidValuesMD
 
                 If oUserFields.GetByKey(pTableID, CInt(SBOTools.GetSelect("SELECT ""FieldID"" FROM ""CUFD"" WHERE ""TableID"" = '" & Objets.StrClean(pTableID) & "' AND ""AliasID"" = '" & Objets.StrClean(pZUName) & "'"))) = False Then
@@ -230,7 +230,7 @@ Partial Public Class SBOTools
                 oDIOM = New SBOTools.DI.BusinessObjectManager(oCompany)
                 Try
                     'Récupération de la liste des ValidValue
-                    oRecordSet = DirectCast(SBOTools.SBOcomp, SAPbobsCOM.Company).GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                    oRecordSet = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
 
                     oRecordSet.DoQuery("SELECT T2.""FldValue"" ,T2.""Descr"" FROM CUFD T1 LEFT JOIN UFD1 T2 ON T1.""TableID""=T2.""TableID"" AND T1.""FieldID""=T2.""FieldID"" WHERE T1.""TableID""='" & Objets.StrClean(pTableID) & "' AND T1.""AliasID""='" & Objets.StrClean(pZUName) & "'")
 
@@ -243,7 +243,7 @@ Partial Public Class SBOTools
                     Return htValidValues
                 Finally
                     If Not oDIOM Is Nothing Then
-                        DirectCast(oDIOM, IDisposable).Dispose()
+                        oDIOM.Dispose()
                     End If
                 End Try
             End Function
@@ -548,7 +548,7 @@ Partial Public Class SBOTools
             Public Shared Function CheckInstall(Optional ByVal pAskUserConfirmation As Boolean = True, Optional ByVal pWaitForB1Notif As Boolean = True, Optional ByVal pUseB1ProgressBar As Boolean = True, Optional ByVal pUseB1StatusBar As Boolean = True, Optional ByVal pWinFormProgressBar As System.Windows.Forms.ProgressBar = Nothing, Optional ByVal pWinFormLabel As System.Windows.Forms.Label = Nothing) As Boolean
                 Dim blnRB1 As Boolean = SBOTools.CheckInstall(My.Application.Info.DirectoryPath & "\DI_ServiceContracts.o1umd", pAskUserConfirmation, pWaitForB1Notif, pUseB1ProgressBar, pUseB1StatusBar, pWinFormProgressBar, pWinFormLabel)
                 Dim oRecordSet As SAPbobsCOM.Recordset
-                oRecordSet = DirectCast(SBOTools.SBOcomp, SAPbobsCOM.Company).GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                oRecordSet = SBOTools.SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 oRecordSet.DoQuery("SELECT 1 from ""@OPT1_CTR_STATUS"" ")
                 If oRecordSet.EoF Then oRecordSet.DoQuery("Insert into ""@OPT1_CTR_STATUS"" (""Code"", ""Name"") values ('1','1')")
                 SBOTools.ReleaseComObject(oRecordSet)
