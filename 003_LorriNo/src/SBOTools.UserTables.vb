@@ -356,14 +356,12 @@ Partial Public Class SBOTools
 
             ''' <summary>Renvoie le nom du champ avec le préfixe U_ (Ex oPurchaseOrders, DocStatus => U_ASRDocStatus)</summary>
             Public Function GetDBFieldName(ByVal pDIObjectName As String, ByVal pDIPropertyName As String) As String
-                Dim s As String = pDIObjectName & "." & pDIPropertyName
-                Return Me.htDIObjectProperty_FieldName(s)
+                Return Me.htDIObjectProperty_FieldName(pDIObjectName & "." & pDIPropertyName)
             End Function
 
             ''' <summary>Renvoie le nom de la property DI associé à une ZU (ou champ) (Ex : ODPO => U_ASRDocStatus ==> oPurchaseOrders.DocStatus)</summary>
             Public Function GetDIPropertyName(ByVal pTableName As String, ByVal pFieldName As String) As String
-                Dim s As String = pTableName & "." & pFieldName
-                Return Me.htTableNameFieldName_DIProperty(s)
+                Return Me.htTableNameFieldName_DIProperty(pTableName & "." & pFieldName)
             End Function
 
             Private Shared Function GzFileToBytes(ByVal pSourceFile As String, Optional ByVal DecryptPassword As String = "") As Byte()
