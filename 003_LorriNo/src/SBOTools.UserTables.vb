@@ -196,13 +196,13 @@ Partial Public Class SBOTools
                     Throw New Exception("La ZU " & pTableID & ".U_" & pZUName & " n'est pas accessible pour l'ajout d'une ValidValue")
                 End If
 
-                Dim pExistingValidValue As Boolean = False
+                Dim bExistingValidValue As Boolean = False
                 oValidValue = oUserFields.ValidValues
                 For i = 0 To oValidValue.Count - 1
                     oValidValue.SetCurrentLine(i)
-                    If oValidValue.Value = pValidValue Then pExistingValidValue = True : Exit For
+                    If oValidValue.Value = pValidValue Then bExistingValidValue = True : Exit For
                 Next
-                If pExistingValidValue = False Then
+                If bExistingValidValue = False Then
                     oValidValue.Add()
                     oValidValue.Value = pValidValue
                     oValidValue.Description = pDescription
