@@ -470,8 +470,8 @@ Partial Public Class SBOTools
                 Dim Left As Integer = 0
 
                 For Each nodDet As Xml.XmlNode In xmlToCheck.SelectSingleNode("/Application/forms/action/form/items/action").ChildNodes
-                    ' Items of type 117 are left out of the extent.
-                    If CType(nodDet.Attributes("type").Value, Integer) <> 117 Then
+                    ' Picture items are left out of the extent.
+                    If CType(nodDet.Attributes("type").Value, Integer) <> SAPbouiCOM.BoFormItemTypes.it_PICTURE Then
                         ' Computes bottom and right edges; for example, top 100 plus height 20
                         ' gives 120. The largest value over all items is kept.
                         Dim currentTop As Integer = CType(nodDet.Attributes("top").Value, Integer) + CType(nodDet.Attributes("height").Value, Integer)
