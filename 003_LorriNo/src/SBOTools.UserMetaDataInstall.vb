@@ -190,7 +190,7 @@ Partial Public Class SBOTools
                     oCT.TableName = CurDesc("TableName")
                     oCT.TableDescription = CurDesc("Descr")
                     oCT.TableType = CurDesc("ObjectType")
-                    oCT.Archivable = IIf(CurDesc("Archivable") = "Y", 1, 0)
+                    oCT.Archivable = IIf(CurDesc("Archivable") = "Y", SAPbobsCOM.BoYesNoEnum.tYES, SAPbobsCOM.BoYesNoEnum.tNO)
                     rc = oCT.Add
                     ' A non-zero return code means failure; the DI last-error text is put into the
                     ' message.
