@@ -155,7 +155,7 @@ Partial Public Class SBOTools
                 Dim MaxValue As Integer = ColTablesToCreate.Count + ColFieldsToCreate.Count + ColIndexsToCreate.Count, FieldCounter As Integer = 0
                 Dim rc As Integer
                 Dim MetadataAutoRefresh As Boolean = False
-                Dim oCP30 As SAPbobsCOM.UserFieldsMD
+                Dim oField As SAPbobsCOM.UserFieldsMD
                 Dim oCT As SAPbobsCOM.UserTablesMD
                 Dim oIndex As SAPbobsCOM.UserKeysMD
                 Dim TableSeaching As String
@@ -222,67 +222,67 @@ Partial Public Class SBOTools
                     ' The row is found by TableID as stored in the collection, with "@", plus the
                     ' alias.
                     CurDesc = dtOutp.Select("TableID='" & TableSeaching & "' AND AliasID='" & CurField & "'")(0)
-                    oCP30 = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-                    oCP30.TableName = CurDesc("TableID")
-                    oCP30.Name = CurDesc("AliasID")
-                    oCP30.Description = CurDesc("Descr")
+                    oField = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
+                    oField.TableName = CurDesc("TableID")
+                    oField.Name = CurDesc("AliasID")
+                    oField.Description = CurDesc("Descr")
 
                     ' An unlisted TypeID leaves Type at the object's default.
                     Select Case CurDesc("TypeID")
-                        Case "A" : oCP30.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
-                        Case "D" : oCP30.Type = SAPbobsCOM.BoFieldTypes.db_Date
-                        Case "B" : oCP30.Type = SAPbobsCOM.BoFieldTypes.db_Float
-                        Case "M" : oCP30.Type = SAPbobsCOM.BoFieldTypes.db_Memo
-                        Case "N" : oCP30.Type = SAPbobsCOM.BoFieldTypes.db_Numeric
+                        Case "A" : oField.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
+                        Case "D" : oField.Type = SAPbobsCOM.BoFieldTypes.db_Date
+                        Case "B" : oField.Type = SAPbobsCOM.BoFieldTypes.db_Float
+                        Case "M" : oField.Type = SAPbobsCOM.BoFieldTypes.db_Memo
+                        Case "N" : oField.Type = SAPbobsCOM.BoFieldTypes.db_Numeric
                     End Select
 
                     ' An empty EditType gives no subtype. An unlisted code leaves the default
                     ' subtype.
-                    Dim obs As String = GetStr(CurDesc("EditType"), False)
-                    If obs = "" Then
-                        oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_None
+                    Dim sEditType As String = GetStr(CurDesc("EditType"), False)
+                    If sEditType = "" Then
+                        oField.SubType = SAPbobsCOM.BoFldSubTypes.st_None
                     Else
-                        Select Case obs
-                            Case "?" : oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_Address
-                            Case "Q" : oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_Quantity
-                            Case "%" : oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_Percentage
-                            Case "I" : oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_Image
-                            Case "B" : oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_Link
-                            Case "M" : oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_Measurement
-                            Case "#" : oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_Phone
-                            Case "P" : oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_Price
-                            Case "T" : oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_Time
-                            Case "R" : oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_Rate
-                            Case "S" : oCP30.SubType = SAPbobsCOM.BoFldSubTypes.st_Sum
+                        Select Case sEditType
+                            Case "?" : oField.SubType = SAPbobsCOM.BoFldSubTypes.st_Address
+                            Case "Q" : oField.SubType = SAPbobsCOM.BoFldSubTypes.st_Quantity
+                            Case "%" : oField.SubType = SAPbobsCOM.BoFldSubTypes.st_Percentage
+                            Case "I" : oField.SubType = SAPbobsCOM.BoFldSubTypes.st_Image
+                            Case "B" : oField.SubType = SAPbobsCOM.BoFldSubTypes.st_Link
+                            Case "M" : oField.SubType = SAPbobsCOM.BoFldSubTypes.st_Measurement
+                            Case "#" : oField.SubType = SAPbobsCOM.BoFldSubTypes.st_Phone
+                            Case "P" : oField.SubType = SAPbobsCOM.BoFldSubTypes.st_Price
+                            Case "T" : oField.SubType = SAPbobsCOM.BoFldSubTypes.st_Time
+                            Case "R" : oField.SubType = SAPbobsCOM.BoFldSubTypes.st_Rate
+                            Case "S" : oField.SubType = SAPbobsCOM.BoFldSubTypes.st_Sum
                         End Select
                     End If
 
-                    oCP30.Size = CInt(GetVal(CurDesc("SizeID"), 0))
-                    oCP30.EditSize = CInt(GetVal(CurDesc("EditSize"), 0))
+                    oField.Size = CInt(GetVal(CurDesc("SizeID"), 0))
+                    oField.EditSize = CInt(GetVal(CurDesc("EditSize"), 0))
                     If GetStr(CurDesc("Dflt"), False) <> "" Then
-                        oCP30.DefaultValue = GetStr(CurDesc("Dflt"), False)
+                        oField.DefaultValue = GetStr(CurDesc("Dflt"), False)
                     End If
                     ' Any value other than "N" makes the field mandatory.
                     If GetStr(CurDesc("NotNull"), False) <> "N" Then
-                        oCP30.Mandatory = SAPbobsCOM.BoYesNoEnum.tYES
+                        oField.Mandatory = SAPbobsCOM.BoYesNoEnum.tYES
                     End If
                     If GetStr(CurDesc("RTable"), False) <> "" Then
-                        oCP30.LinkedTable = GetStr(CurDesc("RTable"), False)
+                        oField.LinkedTable = GetStr(CurDesc("RTable"), False)
                     End If
                     ' Valid values are linked by table and the numeric FieldID. The current line
                     ' is filled first, and Add() appends a new line only between entries, so three
                     ' values need two Add calls and no blank line is left at the end.
                     CurLines = dtChild.Select("TableID='" + CurDesc("TableID") + "' AND FieldID=" + GetVal(CurDesc("FieldID"), 0).ToString)
                     For k As Integer = 0 To CurLines.Length - 1
-                        oCP30.ValidValues.Value = CurLines(k)("FldValue")
-                        oCP30.ValidValues.Description = CurLines(k)("Descr")
+                        oField.ValidValues.Value = CurLines(k)("FldValue")
+                        oField.ValidValues.Description = CurLines(k)("Descr")
                         If k < CurLines.Length - 1 Then
-                            oCP30.ValidValues.Add()
+                            oField.ValidValues.Add()
                         End If
                     Next
-                    rc = oCP30.Add
+                    rc = oField.Add
                     If rc <> 0 Then Throw New Exception("Impossible de créer le champ " & CurElt & " : " & SBOcomp.GetLastErrorDescription)
-                    SBOTools.ReleaseComObject(oCP30)
+                    SBOTools.ReleaseComObject(oField)
 
                     FieldCounter += 1
                     If b1ProgressBar Then
