@@ -87,8 +87,8 @@ Partial Public Class SBOTools
             If Not pFichierSauvegardeObjetsAutres = "" Then FileWrite(pFichierSauvegardeObjetsAutres, "-- ********************  REQSQL IN FIELDS ***************************" & vbCrLf, True)
             If Not pFichierCopieScriptDestinationAutres = "" Then FileWrite(pFichierCopieScriptDestinationAutres, "-- ********************  REQSQL IN FIELDS ***************************" & vbCrLf, True)
 
-            ' One recordset is reused for every field. Each Open at 155 is paired with the Close
-            ' at 188, which must run before the next Open.
+            ' One recordset is reused for every field. Each Open below is paired with the Close
+            ' after its loop, which must run before the next Open.
             Dim oRecordSet2 As New ADODB.Recordset
 
             Dim oXmlDoc As New XmlDocument
@@ -208,7 +208,7 @@ Partial Public Class SBOTools
                                                         Next
 
                                                         ' The backup file keeps the key label and the old
-                                                        ' text. The copy file at 180 gets the key label and
+                                                        ' text. The copy file gets the key label and
                                                         ' the UPDATE statement.
                                                         If Not pFichierSauvegardeObjetsAutres = "" Then _
                                                             FileWrite(pFichierSauvegardeObjetsAutres, "--" & whereUpdateSQL & vbCrLf & ReqSql & vbCrLf, True)
@@ -298,7 +298,7 @@ Partial Public Class SBOTools
                         Dim bases_Using As String = IIf(SBOcomp.DbServerType = BoDataServerTypes.dst_HANADB, _
                                                         "SET SCHEMA """ & Nom & """", "USE [" & Nom & "];")
 
-                        ' The table query at 292 uses the bare table name, so the current database
+                        ' The table query below uses the bare table name, so the current database
                         ' must be switched first. Nothing is written here because this method
                         ' writes no replay script.
                         ADOcnSBO.Execute(bases_Using)

@@ -197,7 +197,7 @@ Partial Public Class SBOTools
             SRed.Close()
 
             ' If the interop type cannot be resolved, objType is Nothing and GetValues throws,
-            ' which is reported at 183.
+            ' which the outer Catch reports.
             objType = Type.GetType("SAPbobsCOM.BoObjectTypes,Interop.SAPbobsCOM", False, True)
             'pour chaque objType on récupére dans le fichieer correspondant le nom DI
             For i = 0 To [Enum].GetValues(objType).Length - 1
@@ -274,7 +274,7 @@ Partial Public Class SBOTools
             While line <> ""
                 lines = line.Split(";"c)
                 ' Each value is "third field|fourth field": the table suffix and the document flag
-                ' read at 238.
+                ' read below.
                 hMapKey.Add(lines(0), lines(2) & "|" & lines(3))
                 line = SRed.ReadLine
             End While
@@ -283,7 +283,7 @@ Partial Public Class SBOTools
 
         Try
             ' The file's fourth field picks the case. Any failure in this block shows up as the
-            ' message at 247, including an unknown object type and the Case Else exception.
+            ' message of the Catch below, including an unknown object type and the Case Else exception.
             Select Case hMapKey(pStrObjectString).ToString.Split("|"c)(1)
                 Case 1
                     ' The table name is "O" plus the third field, so "INV" gives "OINV". The key
