@@ -10,14 +10,14 @@ Partial Public Class SBOTools
     ''' <remarks>Utilise principalement pour les connexions Out->SQL</remarks>
     Public Shared Function GetADONETcnx() As OleDb.OleDbConnection
         Dim lRet As New OleDb.OleDbConnection
-        Dim tmp As enSQLSaveMode
+        Dim lSavedMode As enSQLSaveMode
 
         lRet.ConnectionString = GetConnectionString(False, True)
 
         Try
             lRet.Open()
         Catch ex As Exception
-            tmp = SQLSaveMode
+            lSavedMode = SQLSaveMode
             SQLSaveMode = enSQLSaveMode.Global_Registre
             Try
                 lRet.ConnectionString = GetConnectionString(False, True)
@@ -28,25 +28,25 @@ Partial Public Class SBOTools
                     lRet.ConnectionString = GetConnectionString(False, True)
                     lRet.Open()
                 Catch exxx As Exception
-                    SQLSaveMode = tmp
+                    SQLSaveMode = lSavedMode
                     lRet.ConnectionString = GetConnectionString(True, True)
                     lRet.Open()
                 End Try
             End Try
-            SQLSaveMode = tmp
+            SQLSaveMode = lSavedMode
         End Try
         Return lRet
     End Function
     Public Shared Function GetADONETODBCcnx() As Odbc.OdbcConnection
         Dim lRet As New Odbc.OdbcConnection
-        Dim tmp As enSQLSaveMode
+        Dim lSavedMode As enSQLSaveMode
 
         lRet.ConnectionString = GetConnectionStringODBC(False)
 
         Try
             lRet.Open()
         Catch ex As Exception
-            tmp = SQLSaveMode
+            lSavedMode = SQLSaveMode
             SQLSaveMode = enSQLSaveMode.Global_Registre
             Try
                 lRet.ConnectionString = GetConnectionStringODBC(False)
@@ -57,12 +57,12 @@ Partial Public Class SBOTools
                     lRet.ConnectionString = GetConnectionStringODBC(False)
                     lRet.Open()
                 Catch exxx As Exception
-                    SQLSaveMode = tmp
+                    SQLSaveMode = lSavedMode
                     lRet.ConnectionString = GetConnectionStringODBC(True)
                     lRet.Open()
                 End Try
             End Try
-            SQLSaveMode = tmp
+            SQLSaveMode = lSavedMode
         End Try
         Return lRet
     End Function
@@ -72,7 +72,7 @@ Partial Public Class SBOTools
     ''' </summary>
     ''' <remarks>Utilise principalement pour les connexions Out->SQL</remarks>
     Public Shared Function GetADONETcnx(ByVal pCn) As Object
-        Dim tmp As enSQLSaveMode
+        Dim lSavedMode As enSQLSaveMode
         Dim lRet = pCn
 
         lRet.ConnectionString = GetConnectionString(pCn, False)
@@ -80,7 +80,7 @@ Partial Public Class SBOTools
         Try
             lRet.Open()
         Catch ex As Exception
-            tmp = SQLSaveMode
+            lSavedMode = SQLSaveMode
             SQLSaveMode = enSQLSaveMode.Global_Registre
             Try
                 lRet.ConnectionString = GetConnectionString(pCn, False)
@@ -91,12 +91,12 @@ Partial Public Class SBOTools
                     lRet.ConnectionString = GetConnectionString(pCn, False)
                     lRet.Open()
                 Catch exxx As Exception
-                    SQLSaveMode = tmp
+                    SQLSaveMode = lSavedMode
                     lRet.ConnectionString = GetConnectionString(pCn, False)
                     lRet.Open()
                 End Try
             End Try
-            SQLSaveMode = tmp
+            SQLSaveMode = lSavedMode
         End Try
         If SBOcomp.DbServerType = SAPbobsCOM.BoDataServerTypes.dst_HANADB Then
             Call IXVINOR_ClassLib.ADONETTools.SqlExecute(pCn, "SET SCHEMA """ & SBOcomp.CompanyDB & """")
@@ -109,12 +109,12 @@ Partial Public Class SBOTools
         Dim lRet As Integer
         Dim UDTMD As SAPbobsCOM.UserTablesMD
         Dim UDFMD As SAPbobsCOM.UserFieldsMD
-        Dim tmp As String
+        Dim lTableName As String
 
-        tmp = "IXVINOR_SBO_READPARAMS"
-        If UDTExists(tmp) = False Then
+        lTableName = "IXVINOR_SBO_READPARAMS"
+        If UDTExists(lTableName) = False Then
             UDTMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
-            UDTMD.TableName = tmp
+            UDTMD.TableName = lTableName
             UDTMD.TableDescription = "Paramètres B1A"
             UDTMD.TableType = SAPbobsCOM.BoUTBTableType.bott_NoObject
             lRet = UDTMD.Add
@@ -122,7 +122,7 @@ Partial Public Class SBOTools
             If lRet <> 0 Then Return False
 
             UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            UDFMD.TableName = tmp
+            UDFMD.TableName = lTableName
             UDFMD.Name = "Active"
             UDFMD.Description = "Connexion de lecture active"
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
@@ -132,7 +132,7 @@ Partial Public Class SBOTools
             If lRet <> 0 Then Return False
 
             UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            UDFMD.TableName = tmp
+            UDFMD.TableName = lTableName
             UDFMD.Name = "Server"
             UDFMD.Description = "Server SQL"
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
@@ -142,7 +142,7 @@ Partial Public Class SBOTools
             If lRet <> 0 Then Return False
 
             UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            UDFMD.TableName = tmp
+            UDFMD.TableName = lTableName
             UDFMD.Name = "Port"
             UDFMD.Description = "Port"
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
@@ -152,7 +152,7 @@ Partial Public Class SBOTools
             If lRet <> 0 Then Return False
 
             UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            UDFMD.TableName = tmp
+            UDFMD.TableName = lTableName
             UDFMD.Name = "Login"
             UDFMD.Description = "Login"
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
@@ -162,7 +162,7 @@ Partial Public Class SBOTools
             If lRet <> 0 Then Return False
 
             UDFMD = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            UDFMD.TableName = tmp
+            UDFMD.TableName = lTableName
             UDFMD.Name = "Password"
             UDFMD.Description = "Password"
             UDFMD.Type = SAPbobsCOM.BoFieldTypes.db_Alpha
