@@ -222,7 +222,6 @@ Partial Public Class SBOTools
     End Function
 
     Public Shared Function GetReadingCnxString(ByVal pAppname As String) As String
-        Dim lConStr As String
         Dim rs As SAPbobsCOM.Recordset
         Dim pass As Object
         rs = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -230,8 +229,7 @@ Partial Public Class SBOTools
 
         rs.DoQuery("Select * from [@IXVINOR_SBO_READPARAMS] where Name='" & StrClean(pAppname, False) & "'")
         If rs.EoF = False Then
-            lConStr = "DRIVER={HDBODBC32};UID=" & rs.Fields.Item("U_Login").Value & ";PWD=" & StrDecrypt(rs.Fields.Item("U_Password").Value, pass, False) & ";SERVERNODE=" & rs.Fields.Item("U_Server").Value & ":" & rs.Fields.Item("U_Port").Value & ";DATABASE=" & SBOcomp.CompanyDB
-            Return lConStr
+            Return "DRIVER={HDBODBC32};UID=" & rs.Fields.Item("U_Login").Value & ";PWD=" & StrDecrypt(rs.Fields.Item("U_Password").Value, pass, False) & ";SERVERNODE=" & rs.Fields.Item("U_Server").Value & ":" & rs.Fields.Item("U_Port").Value & ";DATABASE=" & SBOcomp.CompanyDB
         End If
 
         Return Nothing
