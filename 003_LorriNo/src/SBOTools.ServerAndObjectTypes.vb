@@ -176,7 +176,7 @@ Partial Public Class SBOTools
         Dim hName As Hashtable
         Dim SRed As IO.StreamReader
         Dim i As Integer
-        Dim realname As String
+        Dim line As String
         Dim objType As Type
         Dim objTypeValue As String = "-1"
         Dim objTypeName As String = ""
@@ -185,14 +185,14 @@ Partial Public Class SBOTools
             hName = New Hashtable
             'lecture du fichier d'association des noms
             SRed = New IO.StreamReader(GetEmbeddedFile("resObjectTypesNames.txt"))
-            realname = SRed.ReadLine
-            realname = SRed.ReadLine
+            line = SRed.ReadLine
+            line = SRed.ReadLine
             ' The first line is a header and is skipped. Reading stops at the first empty line or
             ' at end of file, since ReadLine then returns Nothing, which equals "". Each line
             ' needs at least two ";" fields. A repeated type code makes Add throw.
-            While realname <> ""
-                hName.Add(realname.Split(";"c)(0), realname.Split(";"c)(1))
-                realname = SRed.ReadLine
+            While line <> ""
+                hName.Add(line.Split(";"c)(0), line.Split(";"c)(1))
+                line = SRed.ReadLine
             End While
             SRed.Close()
 
