@@ -506,8 +506,7 @@ Public Class XMLHelper2_TEST
 
             ' ------------------------------------------------------------------------------------------------------------------------------
             ' Vérification du document pour corriger les erreurs possibles du DI-API (avec byPass Design)
-            Dim lBool As Boolean = CorrigeDoc(lDoc)
-            If lBool Then lUpdateNeeded = True ' On force l'update si CorrigeDoc à touché au doc
+            If CorrigeDoc(lDoc) Then lUpdateNeeded = True ' On force l'update si CorrigeDoc à touché au doc
 
             ' Update Design si erreurs
             If lUpdateNeeded Then
@@ -970,9 +969,7 @@ clean_loop:
         ''' Returns "" when the document can be sent; Add and Update throw with this text otherwise.
         ''' </summary>
         Public Function PreCheck() As String
-            Dim lReturnCode As String
-            lReturnCode = PreCheckBom()
-            Return lReturnCode
+            Return PreCheckBom()
         End Function
         Private Function PreCheckBom() As String
             Dim lReturnCode As String = ""
