@@ -857,11 +857,11 @@ VerifPoids:
             oDoc = SBOcomp.GetBusinessObject(DocType)
             Dim lReturnValue As Boolean = oDoc.GetByKey(pDocEntry)
             If lReturnValue Then
-                Dim lXMLAsString As BoXmlExportTypes = SBOcomp.XmlExportType
+                Dim lXmlExportType As BoXmlExportTypes = SBOcomp.XmlExportType
                 SBOcomp.XmlExportType = BoXmlExportTypes.xet_ExportImportMode
                 SBOcomp.XMLAsString = True
                 XMLDoc.LoadXml(StrCleanInnerXML(oDoc.GetAsXML))
-                SBOcomp.XmlExportType = lXMLAsString
+                SBOcomp.XmlExportType = lXmlExportType
                 ' Kept for VerifUpdate when the XML carries no DocEntry.
                 _DocEntry = pDocEntry
                 InitObjetsFromXML()
