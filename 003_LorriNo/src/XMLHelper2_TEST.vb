@@ -1174,7 +1174,7 @@ clean_loop:
             Dim htLignes As New Hashtable
             Dim lNumOld As Integer
             Dim lCount As Integer
-            Dim lNewIndex As Integer
+            Dim lNumTemp As Integer
 
             For lCount = 0 To Lines.Count - 1
                 Lines.SetCurrentLine(lCount)
@@ -1182,8 +1182,8 @@ clean_loop:
                 htLignes.Add(-2 - lNumOld, lCount)
                 RenumCurrentLigne(-2 - lNumOld)
             Next
-            For Each lNewIndex In htLignes.Keys
-                RenumLigne(lNewIndex, htLignes(lNewIndex))
+            For Each lNumTemp In htLignes.Keys
+                RenumLigne(lNumTemp, htLignes(lNumTemp))
             Next
         End Sub
         ' ------------------------------------------------------------------------------------------------------
