@@ -262,7 +262,7 @@ Public Class XMLHelper2_TEST
             Dim lpVal As String
             ' The XmlNode indexer returns the first child element with that name, or Nothing when
             ' the field is not in the row yet.
-            Dim lDocTaxNode As XmlNode = _DocNodes(pProperty)
+            Dim lPropNode As XmlNode = _DocNodes(pProperty)
             Dim lPropType As Type
             ' Static locals of an instance method exist once per clsDocument instance. The
             ' recordset, the bridge object and the type cache are created on first use and reused
@@ -341,28 +341,28 @@ Public Class XMLHelper2_TEST
                     End If
             End Select
 
-            If lDocTaxNode Is Nothing Then
-                lDocTaxNode = XMLDoc.CreateNode(XmlNodeType.Element, pProperty, "")
-                lDocTaxNode.InnerText = lpVal
-                _DocNodes.AppendChild(lDocTaxNode)
+            If lPropNode Is Nothing Then
+                lPropNode = XMLDoc.CreateNode(XmlNodeType.Element, pProperty, "")
+                lPropNode.InnerText = lpVal
+                _DocNodes.AppendChild(lPropNode)
             Else
-                lDocTaxNode.InnerText = lpVal
+                lPropNode.InnerText = lpVal
             End If
 
             ' Every attribute of the node is dropped, not only the marker, so any attribute loaded
             ' with the row is lost once the field is set.
-            lDocTaxNode.Attributes.RemoveAll()
-            lDocTaxNode.Attributes.Append(XMLDoc.CreateAttribute(RelevantAttributeName))
-            lDocTaxNode.Attributes(RelevantAttributeName).Value = "TRUE"
+            lPropNode.Attributes.RemoveAll()
+            lPropNode.Attributes.Append(XMLDoc.CreateAttribute(RelevantAttributeName))
+            lPropNode.Attributes(RelevantAttributeName).Value = "TRUE"
         End Sub
         ''' <summary>
         ''' True only for a field written through SetProp since the XML was last loaded. A field
         ''' read from SAP and never set returns False, even when it holds a value.
         ''' </summary>
         Public Overrides Function PropValueIsRelevant(pProperty As String) As Boolean
-            Dim lDocTaxNode As XmlNode = _DocNodes(pProperty)
-            If lDocTaxNode Is Nothing Then Return False
-            If lDocTaxNode.Attributes(RelevantAttributeName) Is Nothing OrElse lDocTaxNode.Attributes(RelevantAttributeName).Value <> "TRUE" Then
+            Dim lPropNode As XmlNode = _DocNodes(pProperty)
+            If lPropNode Is Nothing Then Return False
+            If lPropNode.Attributes(RelevantAttributeName) Is Nothing OrElse lPropNode.Attributes(RelevantAttributeName).Value <> "TRUE" Then
                 Return False
             Else
                 Return True
@@ -375,16 +375,16 @@ Public Class XMLHelper2_TEST
         ''' getter does.
         ''' </summary>
         Public Overrides Function GetProp(pProperty As String, Optional pTranslateEnum As Boolean = True) As String
-            Dim lDocTaxNode As XmlNode = _DocNodes(pProperty)
+            Dim lPropNode As XmlNode = _DocNodes(pProperty)
             Dim lGetProp As String
             ' HtmlDecode runs on top of the normal XML unescaping. Text that itself contains an
             ' entity changes on read: a stored "a &amp; b" comes back as "a & b".
-            If lDocTaxNode Is Nothing Then
+            If lPropNode Is Nothing Then
                 lGetProp = ""
             Else
                 ' - Décodage automatique de la valeur lue, pour ne pas retourner codé. On encode toujours depuis cette classe, on peut faire le contraire sans perte de temps
                 lGetProp = System.Web.HttpUtility.HtmlDecode( _
-                                                            lDocTaxNode.InnerText _
+                                                            lPropNode.InnerText _
                                                             )
             End If
             ' - Contrôle et traduction des valeurs de type EnumValue
@@ -1301,7 +1301,7 @@ clean_loop:
         ''' </summary>
         Public Overrides Sub SetProp(pProperty As String, pVal As String, Optional pTranslateEnum As Boolean = True, Optional pReformatDate As Boolean = True)
             Dim lpVal As String
-            Dim lDocTaxNode As XmlNode
+            Dim lPropNode As XmlNode
             Dim lPropType As Type
             Static rstFields As Recordset = Nothing
             Static oSBObob As SBObob = SBOcomp.GetBusinessObject(BoObjectTypes.BoBridge)
@@ -1362,31 +1362,31 @@ clean_loop:
             ' The conversion is done before the row is chosen. With no current row the value goes
             ' to row 0, which is created if the collection is empty.
             If _Row Is Nothing Then SetCurrentLine(0)
-            lDocTaxNode = _Row(pProperty)
+            lPropNode = _Row(pProperty)
 
-            If lDocTaxNode Is Nothing Then
-                lDocTaxNode = Doc.XMLDoc.CreateNode(XmlNodeType.Element, pProperty, "")
-                lDocTaxNode.InnerText = lpVal
-                _Row.AppendChild(lDocTaxNode)
+            If lPropNode Is Nothing Then
+                lPropNode = Doc.XMLDoc.CreateNode(XmlNodeType.Element, pProperty, "")
+                lPropNode.InnerText = lpVal
+                _Row.AppendChild(lPropNode)
             Else
-                lDocTaxNode.InnerText = lpVal
+                lPropNode.InnerText = lpVal
             End If
 
-            lDocTaxNode.Attributes.RemoveAll()
+            lPropNode.Attributes.RemoveAll()
             ' Must stay identical to RelevantAttributeName in clsDocument, since one text replace
             ' strips both.
-            lDocTaxNode.Attributes.Append(Doc.XMLDoc.CreateAttribute("OPT1_VALUE_RELEVANT"))
-            lDocTaxNode.Attributes("OPT1_VALUE_RELEVANT").Value = "TRUE"
+            lPropNode.Attributes.Append(Doc.XMLDoc.CreateAttribute("OPT1_VALUE_RELEVANT"))
+            lPropNode.Attributes("OPT1_VALUE_RELEVANT").Value = "TRUE"
         End Sub
         Public Overrides Function PropValueIsRelevant(pProperty As String) As Boolean
-            Dim lDocTaxNode As XmlNode
+            Dim lPropNode As XmlNode
             With Doc
                 If _Row Is Nothing Then Me.SetCurrentLine(0)
-                lDocTaxNode = _Row(pProperty)
-                If lDocTaxNode Is Nothing Then
+                lPropNode = _Row(pProperty)
+                If lPropNode Is Nothing Then
                     Return False
                 Else
-                    If lDocTaxNode.Attributes("OPT1_VALUE_RELEVANT") Is Nothing OrElse lDocTaxNode.Attributes("OPT1_VALUE_RELEVANT").Value <> "TRUE" Then
+                    If lPropNode.Attributes("OPT1_VALUE_RELEVANT") Is Nothing OrElse lPropNode.Attributes("OPT1_VALUE_RELEVANT").Value <> "TRUE" Then
                         Return False
                     Else
                         Return True
@@ -1395,17 +1395,17 @@ clean_loop:
             End With
         End Function
         Public Overrides Function GetProp(pProperty As String, Optional pTranslateEnum As Boolean = True) As String
-            Dim lDocTaxNode As XmlNode
+            Dim lPropNode As XmlNode
             Dim lGetProp As String
             With Doc
                 If _Row Is Nothing Then Me.SetCurrentLine(0)
-                lDocTaxNode = _Row(pProperty)
-                If lDocTaxNode Is Nothing Then
+                lPropNode = _Row(pProperty)
+                If lPropNode Is Nothing Then
                     lGetProp = ""
                 Else
                     ' - Décodage automatique de la valeur lue, pour ne pas retourner codé. On encode toujours depuis cette classe, on peut faire le contraire sans perte de temps
                     lGetProp = System.Web.HttpUtility.HtmlDecode( _
-                                                                lDocTaxNode.InnerText _
+                                                                lPropNode.InnerText _
                                                                 )
                 End If
 
