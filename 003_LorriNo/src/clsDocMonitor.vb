@@ -511,7 +511,7 @@ Public Class clsDocMonitor
             Dim rec As SAPbobsCOM.Recordset = SBOcomp.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             rec.DoQuery(req)
             If rec.EoF Then Return ""
-            Return "Ce document est déjà ouvert par '" + CType(rec.Fields.Item("U_LoginWin"), SAPbobsCOM.Field).Value + "' dans " + CType(rec.Fields.Item("U_AppName"), SAPbobsCOM.Field).Value + " avec le login '" + CType(rec.Fields.Item("U_LoginSBO"), SAPbobsCOM.Field).Value + "' sur le poste '" + CType(rec.Fields.Item("U_HostName"), SAPbobsCOM.Field).Value + "'"
+            Return "Ce document est déjà ouvert par '" + rec.Fields.Item("U_LoginWin").Value + "' dans " + rec.Fields.Item("U_AppName").Value + " avec le login '" + rec.Fields.Item("U_LoginSBO").Value + "' sur le poste '" + rec.Fields.Item("U_HostName").Value + "'"
         End If
         Return ""
     End Function
