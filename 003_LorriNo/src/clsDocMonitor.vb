@@ -660,7 +660,7 @@ Public Class clsDocMonitor
 
         If SBOcomp Is Nothing Then
             If Not SBOapp Is Nothing Then
-                SBOcomp = CType(CType(CType(SBOapp.Company, SAPbouiCOM.Company).GetDICompany(), SAPbobsCOM.Company), SAPbobsCOM.Company)
+                SBOcomp = CType(SBOapp.Company.GetDICompany(), SAPbobsCOM.Company)
             Else
                 SBOcomp = SBOTools.SBOcomp
             End If
