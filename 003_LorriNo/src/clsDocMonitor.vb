@@ -627,7 +627,6 @@ Public Class clsDocMonitor
                     ' This happens only when that form is of type "149" and outside find and add
                     ' mode.
                     If pVal.MenuUID = "1282" OrElse pVal.MenuUID = "1281" Then
-                        Dim FormsCol As SAPbouiCOM.Forms = SBOapp.Forms
                         If Not SBOTools.SboActiveForm Is Nothing AndAlso SBOTools.SboActiveForm.TypeEx = "149" AndAlso SBOTools.SboActiveForm.Mode <> SAPbouiCOM.BoFormMode.fm_FIND_MODE AndAlso SBOTools.SboActiveForm.Mode <> SAPbouiCOM.BoFormMode.fm_ADD_MODE Then
                             Dim form As SAPbouiCOM.Form = SBOTools.SboActiveForm
                             WriteClose(CType(form.Items.Item("88").Specific, SAPbouiCOM.ComboBox).Value, CType(form.Items.Item("8").Specific, SAPbouiCOM.EditText).Value, "SAP")
