@@ -433,9 +433,9 @@ Public Class clsDocMonitor
         For i As Integer = 0 To FormsCol.Count - 1
             Try
                 form = FormsCol.Item(i)
-                ' Only forms of type "149" in OK, edit or update mode are written. A form whose
+                ' Only forms of type FormDevis in OK, edit or update mode are written. A form whose
                 ' values fail to convert is skipped without any message.
-                If form.TypeEx = "149" Then
+                If form.TypeEx = SBOTools.FormStrings.FormDevis Then
                     If form.Mode = SAPbouiCOM.BoFormMode.fm_OK_MODE OrElse form.Mode = SAPbouiCOM.BoFormMode.fm_EDIT_MODE OrElse form.Mode = SAPbouiCOM.BoFormMode.fm_UPDATE_MODE Then
                         WriteOpen("SAP", CType(CType(form.Items.Item("88").Specific, SAPbouiCOM.ComboBox).Value, Long), CType(CType(form.Items.Item("8").Specific, SAPbouiCOM.EditText).Value, Long))
                     End If
@@ -530,7 +530,7 @@ Public Class clsDocMonitor
             ' report and falls back to a message box.
             Try
 
-                If BusinessObjectInfo.FormTypeEx = "149" AndAlso BusinessObjectInfo.EventType = SAPbouiCOM.BoEventTypes.et_FORM_DATA_LOAD Then
+                If BusinessObjectInfo.FormTypeEx = SBOTools.FormStrings.FormDevis AndAlso BusinessObjectInfo.EventType = SAPbouiCOM.BoEventTypes.et_FORM_DATA_LOAD Then
                     Dim f As SAPbouiCOM.Form = SBOapp.Forms.Item(BusinessObjectInfo.FormUID)
                     Dim Series As Integer = IXVINOR_ClassLib.Objets.xVal(CType(f.Items.Item("88").Specific, SAPbouiCOM.ComboBox).Value)
                     Dim DocNum As Long = IXVINOR_ClassLib.Objets.xVal(CType(f.Items.Item("8").Specific, SAPbouiCOM.EditText).Value)
@@ -592,7 +592,7 @@ Public Class clsDocMonitor
         If Not Enabled Then Exit Sub
         Try
             Try
-                If pVal.FormTypeEx = "149" Then
+                If pVal.FormTypeEx = SBOTools.FormStrings.FormDevis Then
                     ' Runs before the close or unload takes effect, so the form items can still be
                     ' read.
                     If (pVal.EventType = SAPbouiCOM.BoEventTypes.et_FORM_CLOSE OrElse pVal.EventType = SAPbouiCOM.BoEventTypes.et_FORM_UNLOAD) And pVal.BeforeAction Then
@@ -623,11 +623,11 @@ Public Class clsDocMonitor
         Try
             Try
                 If pVal.BeforeAction Then
-                    ' Before menu "1281" or "1282" acts, the row of the active form is removed.
-                    ' This happens only when that form is of type "149" and outside find and add
-                    ' mode.
-                    If pVal.MenuUID = "1282" OrElse pVal.MenuUID = "1281" Then
-                        If Not SBOTools.SboActiveForm Is Nothing AndAlso SBOTools.SboActiveForm.TypeEx = "149" AndAlso SBOTools.SboActiveForm.Mode <> SAPbouiCOM.BoFormMode.fm_FIND_MODE AndAlso SBOTools.SboActiveForm.Mode <> SAPbouiCOM.BoFormMode.fm_ADD_MODE Then
+                    ' Before menu MenuCherche or MenuNouveau acts, the row of the active form is
+                    ' removed. This happens only when that form is of type FormDevis and outside
+                    ' find and add mode.
+                    If pVal.MenuUID = SBOTools.MenuStrings.MenuNouveau OrElse pVal.MenuUID = SBOTools.MenuStrings.MenuCherche Then
+                        If Not SBOTools.SboActiveForm Is Nothing AndAlso SBOTools.SboActiveForm.TypeEx = SBOTools.FormStrings.FormDevis AndAlso SBOTools.SboActiveForm.Mode <> SAPbouiCOM.BoFormMode.fm_FIND_MODE AndAlso SBOTools.SboActiveForm.Mode <> SAPbouiCOM.BoFormMode.fm_ADD_MODE Then
                             Dim form As SAPbouiCOM.Form = SBOTools.SboActiveForm
                             WriteClose(CType(form.Items.Item("88").Specific, SAPbouiCOM.ComboBox).Value, CType(form.Items.Item("8").Specific, SAPbouiCOM.EditText).Value, "SAP")
                         End If
