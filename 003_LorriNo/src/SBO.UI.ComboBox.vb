@@ -13,14 +13,14 @@ Partial Public Class SBOTools
             ''' This connection is shared by every call. It is opened on first use and reused after
             ''' that.
             ''' </summary>
-            Private Shared bo As ADODB.Connection
+            Private Shared ADOcn As ADODB.Connection
             Public Shared Sub LoadValidValuesByXML(ByVal pFormUID As String, ByVal pItemUID As String, ByVal pReqSql As String, Optional ByVal pAppend As Boolean = False)
                 Dim xhasDesc As Boolean = False
                 Dim sState As String = ""
                 Dim xVal As String
                 Dim xDesc As String
-                If bo Is Nothing Then bo = SBOTools.GetADOcnx()
-                Dim xRstAll As ADODB.Recordset = bo.Execute(pReqSql)
+                If ADOcn Is Nothing Then ADOcn = SBOTools.GetADOcnx()
+                Dim xRstAll As ADODB.Recordset = ADOcn.Execute(pReqSql)
                 xhasDesc = (xRstAll.Fields.Count > 1)
 
                 ' Unless pAppend is set, existing values are cleared first, so the query result

@@ -10,7 +10,7 @@ Public Class ComboBoxTests
                                          "INSERT INTO UFD1 VALUES ('OITM', 0, 0, 'Y', 'Oui'), ('OITM', 0, 1, 'N', 'Non');"), ui As New TestClient(c)
             c.Company.UseTrusted = True
             ' The batch loader keeps its ADO connection for the process: the one of an earlier test's company is dropped.
-            GetType(SBOTools.UI.ComboBox).GetField("bo", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+            GetType(SBOTools.UI.ComboBox).GetField("ADOcn", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
             ui.App.LoadBatchActions(FormItemTests.FormXml)
             Dim cb As ComboBox = ui.App.Forms.Item("F1").Items.Item("cb").Specific
 
