@@ -114,17 +114,17 @@ Public MustInherit Class clsSBOForms
                 Else
                     ' When the key is Name or a user field, the row's Code is looked up through that
                     ' field. If nothing matches, a new row is added with the next numeric Code.
-                    Dim pKeyVal As String = SBOTools.GetSelect("SELECT Code FROM [@" & UserTable & "] WHERE [" & If(KeyField = "Name", "", "U_") & KeyField & _
+                    Dim KeyVal As String = SBOTools.GetSelect("SELECT Code FROM [@" & UserTable & "] WHERE [" & If(KeyField = "Name", "", "U_") & KeyField & _
                                                                "]='" & StrClean(oDataSources.Item(KeyField).ValueEx, False) & "'")
-                    If pKeyVal <> "" Then
-                        isUpdate = oTable.GetByKey(pKeyVal)
+                    If KeyVal <> "" Then
+                        isUpdate = oTable.GetByKey(KeyVal)
                     Else
                         isUpdate = False
                     End If
                     If isUpdate = False Then
-                        pKeyVal = Format(CInt(SBOTools.GetSelect("SELECT ISNULL(MAX(CAST(Code AS INT)),0)+1 " & _
+                        KeyVal = Format(CInt(SBOTools.GetSelect("SELECT ISNULL(MAX(CAST(Code AS INT)),0)+1 " & _
                                                                      " FROM [@" & UserTable & "]")), "00000000")
-                        oTable.Code = pKeyVal
+                        oTable.Code = KeyVal
                     End If
                 End If
                 CheckhtChampsTable()
@@ -393,7 +393,6 @@ Public MustInherit Class clsSBOForms
 
         End Sub
         Public Sub Search()
-            Dim Frm As String = "Search " & FormType
             CheckKeyField_ItemName()
             CheckSearchQuery()
             ' Opening the picker on the key item runs the saved search that CheckSearchQuery
@@ -403,10 +402,10 @@ Public MustInherit Class clsSBOForms
         End Sub
 
         Public Sub CheckSearchQuery(Optional ByVal pForceRebuild As Boolean = False)
-            Dim Frm As String = StrClean("Search " & FormType, False)
+            Dim QueryName As String = StrClean("Search " & FormType, False)
             ' The query is named "Search <FormType>". It is rebuilt only when no saved query has
             ' that name, or when a rebuild is forced.
-            If pForceRebuild OrElse SBOTools.GetSelect("SELECT 1 FROM OUQR WHERE QName='" & Frm & "'") <> "1" Then
+            If pForceRebuild OrElse SBOTools.GetSelect("SELECT 1 FROM OUQR WHERE QName='" & QueryName & "'") <> "1" Then
                 CheckhtChampsTable()
                 Dim ItemID As String
 
@@ -471,8 +470,8 @@ Public MustInherit Class clsSBOForms
                 Next
                 Dim strSql As String = sSELECT & sWHERE
 
-                AddLog(My.Application.Info.ProductName & " : (re)Build " & Frm & " = " & strSql, 5)
-                SBOTools.CheckFormatedSearch("IXVINOR_SBOTools", Frm, strSql, FormType, KeyField_ItemName, "-1", Nothing, pForceRebuild)
+                AddLog(My.Application.Info.ProductName & " : (re)Build " & QueryName & " = " & strSql, 5)
+                SBOTools.CheckFormatedSearch("IXVINOR_SBOTools", QueryName, strSql, FormType, KeyField_ItemName, "-1", Nothing, pForceRebuild)
             End If
         End Sub
 
