@@ -614,16 +614,16 @@ Public Class clsEcotaxe
     End Sub
     Private Shared Sub CheckInstallDEEE(ByRef pGS As SAPbobsCOM.GeneralService, pExpnsCode As Integer)
         Try
-            Dim c1 As Integer = 0
+            Dim OldRuleCount As Integer = 0
 
             Try
-                c1 = SBOTools.GetSelect("SELECT COUNT(""Code"") FROM ""@OPT1_DEEE""")
+                OldRuleCount = SBOTools.GetSelect("SELECT COUNT(""Code"") FROM ""@OPT1_DEEE""")
             Catch ex As Exception
             End Try
 
             ' The standard rules are installed only when the old DEEE table is empty or cannot be
-            ' read, since c1 then stays 0.
-            If c1 = 0 Then
+            ' read, since OldRuleCount then stays 0.
+            If OldRuleCount = 0 Then
                 ' Chemin du fichier Param standard
                 Dim sPath As String = My.Application.Info.DirectoryPath & "\Ecotaxe\ParamsStdO1_DEEE.csv"
 
@@ -693,16 +693,16 @@ Public Class clsEcotaxe
     End Sub
     Private Shared Sub CheckInstallSORECOP(ByRef pGS As SAPbobsCOM.GeneralService, pExpnsCode As Integer)
         Try
-            Dim c1 As Integer = 0
+            Dim OldRuleCount As Integer = 0
 
             Try
-                c1 = SBOTools.GetSelect("SELECT COUNT(""Code"") FROM ""@OPT1_SORECOP""")
+                OldRuleCount = SBOTools.GetSelect("SELECT COUNT(""Code"") FROM ""@OPT1_SORECOP""")
             Catch ex As Exception
             End Try
 
             ' The standard rules are installed only when the old SORECOP table is empty or cannot
             ' be read.
-            If c1 = 0 Then
+            If OldRuleCount = 0 Then
                 ' Chemin du fichier Param standard
                 Dim sPath As String = My.Application.Info.DirectoryPath & "\Ecotaxe\ParamsStdO1_SORECOP.csv"
 
